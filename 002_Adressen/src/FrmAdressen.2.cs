@@ -798,13 +798,6 @@ auch später wieder geändert werden.";
 
         string fileName = saveFileDialog.FileName;
 
-        // Ausschluss-Liste: "Id" (Gruppen werden explizit behandelt)
-        var exportColumns = dataFields.Where(f => f != "Id").ToList();
-        if (!exportColumns.Contains("Gruppen"))
-        {
-            exportColumns.Add("Gruppen");
-        }
-
         // Daten kopieren, um im Hintergrund-Thread nicht mit der UI/Binding-Quelle zu kollidieren
         var addressesToExport = addressBSource.OfType<Adresse>().ToList();
 
@@ -819,55 +812,7 @@ auch später wieder geändert werden.";
 
         try
         {
-            await Task.Run(async () =>
-            {
-                // Encoding.UTF8 writes a byte-order mark, which helps spreadsheet programs detect
-                // the encoding of the file.
-                using var writer = new StreamWriter(fileName, false, Encoding.UTF8);
-
-                // Header schreiben
-                await writer.WriteLineAsync(string.Join(";", exportColumns));
-
-                int processedCount = 0;
-                foreach (var adresse in addressesToExport)
-                {
-                    var fields = exportColumns.Select(columnName =>
-                    {
-                        string? valueStr;
-
-                        if (columnName == "Gruppen")
-                        {
-                            valueStr = string.Join(", ", adresse.Gruppen.Select(g => g.Name));
-                        }
-                        else if (columnName == nameof(Adresse.Geburtstag))
-                        {
-                            valueStr = adresse.Geburtstag?.ToString("dd.MM.yyyy");
-                        }
-                        else
-                        {
-                            var val = adresse.GetPropertyValue(columnName);
-                            valueStr = val?.ToString();
-                        }
-
-                        valueStr ??= string.Empty;
-
-                        // In Anführungszeichen einschließen und Anführungszeichen escapen
-                        return "\"" + valueStr.Replace("\"", "\"\"") + "\"";
-                    });
-
-                    await writer.WriteLineAsync(string.Join(";", fields));
-
-                    processedCount++;
-                    // Fortschritt nur alle 50 Datensätze melden
-                    if (processedCount % 50 == 0)
-                    {
-                        progress.Report(processedCount);
-                    }
-                }
-
-                // Letzten Fortschrittsstand setzen
-                progress.Report(addressesToExport.Count);
-            });
+            await WriteAddressCsvAsync(fileName, addressesToExport, progress);
 
             toolStripStatusLabel.Text = "Export abgeschlossen.";
             MsgTaskDlg(Handle, "Export abgeschlossen",
@@ -883,6 +828,69 @@ auch später wieder geändert werden.";
         {
             toolStripProgressBar.Visible = false;
         }
+    }
+
+    /// <summary>
+    /// Writes the addresses as CSV: ";" separated, every value quoted, UTF-8 with BOM, groups as a comma list.
+    /// </summary>
+    private async Task WriteAddressCsvAsync(string fileName, List<Adresse> addressesToExport, IProgress<int>? progress)
+    {
+        // Ausschluss-Liste: "Id" (Gruppen werden explizit behandelt)
+        var exportColumns = dataFields.Where(f => f != "Id").ToList();
+        if (!exportColumns.Contains("Gruppen"))
+        {
+            exportColumns.Add("Gruppen");
+        }
+
+        await Task.Run(async () =>
+        {
+            // Encoding.UTF8 writes a byte-order mark, which helps spreadsheet programs detect
+            // the encoding of the file.
+            using var writer = new StreamWriter(fileName, false, Encoding.UTF8);
+
+            // Header schreiben
+            await writer.WriteLineAsync(string.Join(";", exportColumns));
+
+            int processedCount = 0;
+            foreach (var adresse in addressesToExport)
+            {
+                var fields = exportColumns.Select(columnName =>
+                {
+                    string? valueStr;
+
+                    if (columnName == "Gruppen")
+                    {
+                        valueStr = string.Join(", ", adresse.Gruppen.Select(g => g.Name));
+                    }
+                    else if (columnName == nameof(Adresse.Geburtstag))
+                    {
+                        valueStr = adresse.Geburtstag?.ToString("dd.MM.yyyy");
+                    }
+                    else
+                    {
+                        var val = adresse.GetPropertyValue(columnName);
+                        valueStr = val?.ToString();
+                    }
+
+                    valueStr ??= string.Empty;
+
+                    // In Anführungszeichen einschließen und Anführungszeichen escapen
+                    return "\"" + valueStr.Replace("\"", "\"\"") + "\"";
+                });
+
+                await writer.WriteLineAsync(string.Join(";", fields));
+
+                processedCount++;
+                // Fortschritt nur alle 50 Datensätze melden
+                if (processedCount % 50 == 0)
+                {
+                    progress?.Report(processedCount);
+                }
+            }
+
+            // Letzten Fortschrittsstand setzen
+            progress?.Report(addressesToExport.Count);
+        });
     }
 
     private void RecentToolStripMenuItem_DropDownOpening(object sender, EventArgs e)
