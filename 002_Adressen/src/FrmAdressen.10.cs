@@ -207,7 +207,7 @@ namespace Adressen
                 case Keys.F12:
                     // The database switch runs without being awaited, so the key handler returns
                     // at once.
-                    _ = HandleSwitchDatabaseAsync(_databaseFilePath);
+                    HandleSwitchDatabaseAsync(_databaseFilePath);
                     return true;
                 case Keys.S | Keys.Control:
                     SaveTSButton_Click(null, EventArgs.Empty);

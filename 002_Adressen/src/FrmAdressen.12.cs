@@ -235,8 +235,6 @@ public partial class FrmAdressen
     {
         string name = string.IsNullOrEmpty(file) ? "(keine Datenbank)" : Path.GetFileName(file);
         Text = isLocal ? $"{appName} - {name}" : $"{appName} - {name} ({appCont})";
-        addressDGV.AllowUserToAddRows = false;
-        contactDGV.AllowUserToAddRows = false;
     }
 
     private void ApplyColumnSettings(DataGridView dgv)
@@ -381,4 +379,39 @@ public partial class FrmAdressen
     }
 
     #endregion
+}
+
+/// <summary>
+/// Bodies of the [GeneratedRegex] methods, built from the pattern in their own attribute
+/// (net48 has no regex source generator), and the form's unqualified InvokeAsync.
+/// </summary>
+public partial class FrmAdressen
+{
+    private static readonly Dictionary<string, Regex> _generatedRegexes = [];
+
+    private static partial Regex DeathDateRegex() => RegexFromAttribute(nameof(DeathDateRegex));
+
+    private static partial Regex PlaceholderRegex() => RegexFromAttribute(nameof(PlaceholderRegex));
+
+    private static Regex RegexFromAttribute(string methodName)
+    {
+        lock (_generatedRegexes)
+        {
+            if (!_generatedRegexes.TryGetValue(methodName, out var regex))
+            {
+                var attribute = typeof(FrmAdressen).GetMethod(methodName, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!
+                    .GetCustomAttributes(typeof(GeneratedRegexAttribute), false).Cast<GeneratedRegexAttribute>().First();
+                _generatedRegexes[methodName] = regex = new Regex(attribute.Pattern, attribute.Options);
+            }
+            return regex;
+        }
+    }
+
+    /// <summary>
+    /// True for the document and image types the letter folder is watched for ("*.pdf" and the like).
+    /// </summary>
+    private bool IsWatchedFileType(string? path)
+        => path != null && documentTypes.Concat(imageTypes).Any(p => path.EndsWith(p.TrimStart('*'), StringComparison.OrdinalIgnoreCase));
+
+    private Task InvokeAsync(Action callback) => ((Control)this).InvokeAsync(callback);
 }

@@ -136,9 +136,8 @@ public partial class FrmAdressen : Form
             (Char: "™", Description: "Trademark")
         };
 
-        // The 16×16 icon size is scaled to the current DPI, so the glyph icons match other menu
-        // images on high-DPI screens.
-        var iconSize = LogicalToDeviceUnits(new Size(16, 16));
+        // The icons are 16×16 like the other menu images (Mono has no LogicalToDeviceUnits).
+        var iconSize = new Size(16, 16);
 
         // The font is disposed after the loop, which works only if CreateIconFromText finishes
         // drawing into the image before it returns.
@@ -283,37 +282,12 @@ public partial class FrmAdressen : Form
             }
 
             addressBSource.DataSource = _context.Adressen.Local.ToBindingList();
+            addressDGV.DataSource = addressBSource;
             contactBSource.DataSource = _context.Contact.Local.ToBindingList();
 
             // A database file named exactly "Kontakt" (any extension) is treated as the contact
             // store; the comparison is case-sensitive, so "kontakt.adb" does not match.
             var isContactDb = Path.GetFileNameWithoutExtension(file) == "Kontakt";
-            // On the first open of the contact store the address side is locked down and the
-            // method returns early, so column state, migration and change tracking below are
-            // skipped; _allowOpenContactDb is then set so a later open takes the normal path.
-            if (isContactDb && !_allowOpenContactDb)
-            {
-                addressDGV.ReadOnly = true;
-                tabControl.TabPages.Remove(addressTabPage);
-                tabControl.SelectedTab = tabControl.TabPages[0]; // contactTabPage
-                bindingNavigatorAdd.Enabled = false;
-                saveTSButton.Visible = false;
-                saveSelectionMenuItem.Visible = false;
-                bindingNavigatorSeparator.Visible = false;
-                bindingNavigatorSaveItem.Visible = false;
-                toolStripButton25pct.Enabled = false;
-                toolStripButton50pct.Enabled = false;
-                toolStripButton75pct.Enabled = false;
-                toolStripButton100pct.Enabled = false;
-                tabControl.TabPages.Cast<TabPage>()
-                    .Where(p => p.Tag is null)
-                    .ToList()
-                    .ForEach(p => p.Visible = false);
-                _allowOpenContactDb = true;
-                UpdateFileName(file, false);
-                return;
-            }
-
             // Calling UpdateFileName with false before the call with true is what re-enables rows
             // when the contact store is opened again; the order of the two calls matters.
             if (isContactDb) // muss beim neu öffnen Zeilen aktivieren
@@ -494,6 +468,7 @@ public partial class FrmAdressen : Form
             {
                 // Erstellt die Tabellen basierend auf der Entity-Modell-Definition
                 tempContext.Database.EnsureCreated();
+                _isFreshlyCreatedDatabase = true;
 
                 if (addSampleRecord)
                 {

@@ -804,7 +804,7 @@ public partial class FrmAdressen : Form
                 await Clear_Search_Remove_Filter();
             }
 
-            if (await CopyGoogleToLocalAsync(selectedGoogleContact))
+            if (await CopyContactToAddressAsync(selectedGoogleContact))
             {
                 if (addressDGV.RowCount > 0)
                 {

@@ -566,13 +566,8 @@ namespace Adressen
 
 			// Einstellungen auf den FileSystemWatcher anwenden
 			this.fileSysWatcher.IncludeSubdirectories = true;
-			// The filters are rebuilt on every call so that repeated settings changes do not pile
-			// up duplicate patterns.
-			this.fileSysWatcher.Filters.Clear();
-
-			// Sicherstellen, dass die Filter immer alle unterstützten Typen enthalten
-			foreach (string ext in this.documentTypes.Concat(this.imageTypes))
-				this.fileSysWatcher.Filters.Add(ext);
+			// net48 watches one pattern: all files; the handlers keep the supported types.
+			this.fileSysWatcher.Filter = "*.*";
 
 			// Prüfen, ob Überwachung aktiviert ist und der Dokumentenordner existiert
 			var activateFileSysWatcher = this._settings.WatchFolder && !string.IsNullOrEmpty(docFolder) && Directory.Exists(docFolder);

@@ -252,6 +252,7 @@ namespace Adressen {
         //==========================  File System Watcher  ==========================
 
         private void FileSystemWatcher_OnChanged(object sender, FileSystemEventArgs e) {
+            if(!IsWatchedFileType(e.FullPath)) return;
             // Each event restarts the timer, so a burst of changes to one file leads to a single
             // prompt after the timer interval.
             debounceTimer.Stop(); // Laufenden Timer zurücksetzen
@@ -269,6 +270,7 @@ namespace Adressen {
         }
 
         private void FileSystemWatcher_OnRenamed(object sender, RenamedEventArgs e) {
+            if(!IsWatchedFileType(e.FullPath)) return;
             // Timer stoppen, um doppelte Meldung zu vermeiden, falls OnCreated oder OnChanged gefeuert hat
             debounceTimer.Stop();
             // Events without a name are ignored, but the timer has already been stopped, so any

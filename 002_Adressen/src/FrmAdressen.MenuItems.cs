@@ -208,7 +208,7 @@ namespace Adressen
             // the whole reset.
             if (tabControl.SelectedTab == contactTabPage && HasRealContactChanges(_lastActiveContact, _originalContactSnapshot))
             {
-                if (!await ContactChanges_Check(isAbortCheck: false)) return;
+                if (!await ContactChanges_Check(isClosing: false)) return;
             }
             // Zuerst die Bearbeitung im Grid beenden, um Datenverlust zu vermeiden
             if (contactDGV.IsCurrentCellInEditMode)
@@ -355,7 +355,7 @@ namespace Adressen
             searchTimer.Stop();
 
             // "true" erzwingt die Sortierung der neu gefilterten Daten im Grid (OrderByCustom)
-            ApplyGlobalSearch(searchTSTextBox.TextBox.Text, forceSort: true);
+            ApplyGlobalSearch(searchTSTextBox.TextBox.Text, jumpToFirstRow: true);
         }
 
         private void GlobalSearchToolStripMenuItem_Click(object sender, EventArgs e)

@@ -393,6 +393,8 @@ public partial class FrmAdressen : Form
 
         // 2. Änderungen ohne SQL-Abfrage im Speicher prüfen
         bool hasEFChanges = HasRealEFChanges();
+        // The title's trailing '*' marks unsaved address changes; SaveSQLDatabaseAsync reads it.
+        if (_context != null && Text.EndsWith('*') != hasEFChanges) Text = hasEFChanges ? Text + "*" : Text.TrimEnd('*');
         // Contact changes are judged against the snapshot of the last active contact, so this is
         // false when no contact has been loaded.
         bool hasGoogleChanges = HasRealContactChanges(_lastActiveContact, _originalContactSnapshot);
