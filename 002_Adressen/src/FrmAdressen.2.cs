@@ -560,7 +560,9 @@ auch später wieder geändert werden.";
 
             if (_context.ChangeTracker.HasChanges())
             {
-                await _context.SaveChangesAsync();
+                // Saving, the WAL checkpoint and the backups go through SaveChangesInDbAsync.
+                var saved = await SaveChangesInDbAsync(false, askNever, isFormClosing);
+                if (saved is DialogResult.Cancel or DialogResult.Abort) return DialogResult.Cancel;
             }
 
             _context.CleanupAnsicht();
