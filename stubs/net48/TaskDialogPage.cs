@@ -147,6 +147,13 @@ public class TaskDialogButton
 
     public event EventHandler? Click;
 
+    /// <summary>Clicks the button of the open dialog, as the user would.</summary>
+    public void PerformClick()
+    {
+        if (BoundControl is not IButtonControl control) throw new InvalidOperationException("Die Schaltfläche wird in keinem Dialog angezeigt.");
+        control.PerformClick();
+    }
+
     /// <summary>The control that shows this button in the open dialog.</summary>
     internal Control? BoundControl { get; set; }
 
