@@ -236,7 +236,7 @@ namespace Adressen.cls
             };
 
             TaskDialog.ShowDialog(owner, page, TaskDialogStartupLocation.CenterOwner);
-            if (error != null) ErrTaskDlg(owner.Handle, error);
+            if (error != null) ErrTaskDlg(owner?.Handle ?? IntPtr.Zero, error);
             return Task.FromResult(completed);
         }
 
