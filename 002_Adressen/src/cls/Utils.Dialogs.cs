@@ -213,26 +213,28 @@ namespace Adressen.cls
             bool completed = false;
             Exception? error = null;
             bool started = false;
-            page.Created += async (_, _) =>
+            // The end of the work closes the dialog from whichever thread it ends on (Close marshals
+            // to the dialog), so it does not wait for a particular synchronization context.
+            page.Created += (_, _) =>
             {
                 if (started) return;
                 started = true;
+                Task task;
                 try
                 {
-                    await work(cts.Token);
-                    completed = !cts.IsCancellationRequested;
-                }
-                catch (OperationCanceledException)
-                {
+                    task = work(cts.Token);
                 }
                 catch (Exception ex)
                 {
-                    error = ex;
+                    task = Task.FromException(ex);
                 }
-                finally
+                task.ContinueWith(t =>
                 {
+                    Exception? failure = t.Exception?.InnerExceptions.Count == 1 ? t.Exception.InnerException : t.Exception;
+                    if (failure != null && failure is not OperationCanceledException) error = failure;
+                    else if (t.Status == TaskStatus.RanToCompletion) completed = !cts.IsCancellationRequested;
                     page.BoundDialog?.Close();
-                }
+                }, TaskScheduler.Default);
             };
 
             TaskDialog.ShowDialog(owner, page, TaskDialogStartupLocation.CenterOwner);
