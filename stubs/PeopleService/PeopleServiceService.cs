@@ -46,12 +46,12 @@ namespace Google.Apis.PeopleService.v1
 
         protected void AddPathParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = true, ParameterType = "path" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = true, ParameterType = "path" });
         }
 
         protected void AddQueryParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = false, ParameterType = "query" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = false, ParameterType = "query" });
         }
     }
 
