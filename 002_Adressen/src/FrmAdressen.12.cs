@@ -31,9 +31,9 @@ public partial class FrmAdressen
         appCont = "Google Kontakte";
         appLong = "Adressen & Kontakte";
 
-        string appData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), appName);
+        _settingsPath = SettingsManager.DefaultPath;
+        string appData = Path.GetDirectoryName(_settingsPath)!;
         Directory.CreateDirectory(appData);
-        _settingsPath = Path.Combine(appData, "Einstellungen.json");
         _settings = SettingsManager.Load(_settingsPath);
         tokenDir = Path.Combine(appData, "Token");
         secretPath = Path.Combine(appData, "client_secret.json");
