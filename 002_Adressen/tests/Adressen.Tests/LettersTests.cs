@@ -53,6 +53,28 @@ public sealed class LettersTests : IDisposable
         Assert.Equal("bleibt", (string?)bookmarks["Eigene"]);
     }
 
+    [Fact]
+    public void TransferDataToActiveDocument_WithoutAMatchingBookmarkOffersTheSettings()
+    {
+        File.WriteAllText(_wordFile, """{"Documents":[{"FullName":"Brief.docx","Bookmarks":{"Eigene":"bleibt"}}]}""");
+        string? shown = null;
+        EventHandler answer = null!;
+        answer = (_, _) =>
+        {
+            if (Application.OpenForms.Cast<Form>().SelectMany(Controls).OfType<Button>().FirstOrDefault(b => b.Text == "&Einstellungen…") is not Button settings) return;
+            Application.Idle -= answer;
+            shown = settings.FindForm()!.Controls.Cast<Control>().SelectMany(Controls).Select(c => c.Text).FirstOrDefault(t => t.Contains("Brief.docx"));
+            settings.PerformClick();
+        };
+        Application.Idle += answer;
+
+        Assert.True(WordManager.TransferDataToActiveDocument(Bookmarks(), IntPtr.Zero));
+        Assert.Equal("»Brief.docx« enthält keine passende Textmarke", shown);
+        Assert.Equal("bleibt", (string?)WordDocument()["Bookmarks"]!["Eigene"]);
+    }
+
+    private static IEnumerable<Control> Controls(Control control) => control.Controls.Cast<Control>().SelectMany(Controls).Prepend(control);
+
     [Theory]
     [InlineData("Brief.docx", "FullName")]
     [InlineData("Vorlage.dotx", "Template")]
