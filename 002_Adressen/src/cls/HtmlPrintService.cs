@@ -1,6 +1,5 @@
 using System.Diagnostics;
 using System.Globalization;
-using System.Net;
 using System.Text;
 
 namespace Adressen.cls
@@ -40,7 +39,7 @@ namespace Adressen.cls
         /// <summary>Das HTML-Dokument mit den sichtbaren Zeilen und Spalten von <paramref name="dgv"/>.</summary>
         internal static string BuildHtml(DataGridView dgv, string name, bool compact)
         {
-            var columns = dgv.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).OrderBy(c => c.DisplayIndex).ToList();
+            var columns = dgv.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).OrderBy(c => c.DisplayIndex).ThenBy(c => c.Index).ToList();
             var rows = dgv.Rows.Cast<DataGridViewRow>().Where(r => r.Visible && !r.IsNewRow).ToList();
             var layout = BuildLayout(columns, compact);
 
@@ -149,6 +148,9 @@ namespace Adressen.cls
             };
         }
 
-        private static string Encode(string text) => WebUtility.HtmlEncode(text).Replace("\r\n", "<br>").Replace("\n", "<br>");
+        // Only the markup characters are replaced; umlauts stay readable in the UTF-8 file.
+        private static string Encode(string text) => text
+            .Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("\"", "&quot;")
+            .Replace("\r\n", "<br>").Replace("\n", "<br>");
     }
 }
