@@ -18,11 +18,11 @@ public class ControlsTests
     {
         var items = new List<ListViewItem>
         {
-            Doc("c", "900 Bytes", "02.01.2025 10:00"),
-            Doc("a", "1,5 KB", "15.12.2024 08:00"),
+            Doc("c", Utils.FormatBytes(900), "02.01.2025 10:00"),
+            Doc("a", Utils.FormatBytes(1536), "15.12.2024 08:00"),
             Doc("x", "", ""),
-            Doc("d", "12 KB", "03.03.2023 09:30"),
-            Doc("b", "2,1 MB", "20.12.2024 07:15")
+            Doc("d", Utils.FormatBytes(12 * 1024), "03.03.2023 09:30"),
+            Doc("b", Utils.FormatBytes(2_202_010), "20.12.2024 07:15")
         };
         var comparer = column < 0 ? new ListViewItemComparer() : new ListViewItemComparer(column, order);
 
