@@ -7,9 +7,11 @@ Public Class Form2Tests
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "termine-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _previousFolder As String = Environment.CurrentDirectory
     Private ReadOnly _previousOutput As Action(Of Printer) = Printer.Output
+    Private ReadOnly _previousCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
     Public Sub New()
-        ' Form2 reads adressen.dat from the current folder.
+        ' CDate in Form2 reads German dates; Form2 reads adressen.dat from the current folder.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Directory.CreateDirectory(_folder)
         Environment.CurrentDirectory = _folder
         WriteAddresses(Record("Müller", "Anna", "24.12.1980", "03.12.2020", "Zahnarzt", "", ""),
@@ -20,6 +22,7 @@ Public Class Form2Tests
     Public Sub Dispose() Implements IDisposable.Dispose
         Printer.Output = _previousOutput
         Environment.CurrentDirectory = _previousFolder
+        Threading.Thread.CurrentThread.CurrentCulture = _previousCulture
         Directory.Delete(_folder, True)
     End Sub
 
