@@ -60,7 +60,7 @@ public class AdressenDbContext : DbContext
         // DateOnly is stored as TEXT "yyyy-MM-dd" (EF Core 3.1 knows no DateOnly).
         var dateConverter = new ValueConverter<DateOnly, string>(
             date => date.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),
-            text => DateOnly.ParseExact(text, "yyyy-MM-dd", CultureInfo.InvariantCulture));
+            text => DateOnly.ParseExact(text, "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.None));
 
         modelBuilder.Entity<Adresse>(entity =>
         {
