@@ -72,7 +72,7 @@ Public Class Form2Tests
         End Using
     End Sub
 
-    <Fact(Skip:="waits for the winspool.drv stand-in")>
+    <Fact>
     Public Sub Druck_PrintsHeaderAndEveryLine_NewPageWithNumberFrom270mm()
         Dim pages As List(Of List(Of PrintedText)) = Nothing
         Printer.Output = Sub(p) pages = p.Pages
