@@ -378,6 +378,49 @@ public partial class FrmAdressen
         UpdateEditControlTooltips();
     }
 
+    #region Auswahl speichern
+
+    /// <summary>
+    /// A new, empty database file with the program's schema (made as CreateNewDatabase makes one).
+    /// </summary>
+    private void CreateDatabaseWithSchemaFrom(string targetPath, AdressenDbContext source) => CreateNewDatabase(targetPath);
+
+    /// <summary>
+    /// Copies the addresses shown (filtered and sorted as in the list) with their groups, photo and
+    /// documents into the database at targetPath.
+    /// </summary>
+    private void ExecuteCopyResAusgabe(string targetPath, AdressenDbContext source)
+    {
+        var shown = addressBSource.OfType<Adresse>().ToList();
+        using var target = new AdressenDbContext(targetPath);
+        var groups = new Dictionary<string, Gruppe>(StringComparer.OrdinalIgnoreCase);
+        foreach (var address in shown)
+        {
+            var copy = new Adresse();
+            foreach (var field in dataFields.Where(f => f != "Id"))
+            {
+                var property = typeof(Adresse).GetProperty(field);
+                if (property is { CanWrite: true }) property.SetValue(copy, property.GetValue(address));
+            }
+            if (address.Foto?.Fotodaten is { Length: > 0 } photo) copy.Foto = new Foto { Fotodaten = photo };
+            foreach (var group in address.Gruppen)
+            {
+                if (!groups.TryGetValue(group.Name, out var shared)) groups[group.Name] = shared = new Gruppe { Name = group.Name };
+                copy.Gruppen.Add(shared);
+            }
+            foreach (var document in address.Dokumente) copy.Dokumente.Add(new Dokument { Dateipfad = document.Dateipfad });
+            target.Adressen.Add(copy);
+        }
+        target.SaveChanges();
+    }
+
+    /// <summary>
+    /// The contacts shown become the addresses of a new database at targetPath.
+    /// </summary>
+    private void AuswahlBlockErzeugen(string targetPath, AdressenDbContext? source) => SaveGoogleContactsLocal(targetPath).GetAwaiter().GetResult();
+
+    #endregion
+
     #endregion
 }
 
