@@ -136,9 +136,8 @@ public partial class FrmAdressen : Form
             (Char: "™", Description: "Trademark")
         };
 
-        // The 16×16 icon size is scaled to the current DPI, so the glyph icons match other menu
-        // images on high-DPI screens.
-        var iconSize = LogicalToDeviceUnits(new Size(16, 16));
+        // The icons are 16×16 like the other menu images (Mono has no LogicalToDeviceUnits).
+        var iconSize = new Size(16, 16);
 
         // The font is disposed after the loop, which works only if CreateIconFromText finishes
         // drawing into the image before it returns.
@@ -283,37 +282,12 @@ public partial class FrmAdressen : Form
             }
 
             addressBSource.DataSource = _context.Adressen.Local.ToBindingList();
+            addressDGV.DataSource = addressBSource;
             contactBSource.DataSource = _context.Contact.Local.ToBindingList();
 
             // A database file named exactly "Kontakt" (any extension) is treated as the contact
             // store; the comparison is case-sensitive, so "kontakt.adb" does not match.
             var isContactDb = Path.GetFileNameWithoutExtension(file) == "Kontakt";
-            // On the first open of the contact store the address side is locked down and the
-            // method returns early, so column state, migration and change tracking below are
-            // skipped; _allowOpenContactDb is then set so a later open takes the normal path.
-            if (isContactDb && !_allowOpenContactDb)
-            {
-                addressDGV.ReadOnly = true;
-                tabControl.TabPages.Remove(addressTabPage);
-                tabControl.SelectedTab = tabControl.TabPages[0]; // contactTabPage
-                bindingNavigatorAdd.Enabled = false;
-                saveTSButton.Visible = false;
-                saveSelectionMenuItem.Visible = false;
-                bindingNavigatorSeparator.Visible = false;
-                bindingNavigatorSaveItem.Visible = false;
-                toolStripButton25pct.Enabled = false;
-                toolStripButton50pct.Enabled = false;
-                toolStripButton75pct.Enabled = false;
-                toolStripButton100pct.Enabled = false;
-                tabControl.TabPages.Cast<TabPage>()
-                    .Where(p => p.Tag is null)
-                    .ToList()
-                    .ForEach(p => p.Visible = false);
-                _allowOpenContactDb = true;
-                UpdateFileName(file, false);
-                return;
-            }
-
             // Calling UpdateFileName with false before the call with true is what re-enables rows
             // when the contact store is opened again; the order of the two calls matters.
             if (isContactDb) // muss beim neu öffnen Zeilen aktivieren
@@ -494,6 +468,7 @@ public partial class FrmAdressen : Form
             {
                 // Erstellt die Tabellen basierend auf der Entity-Modell-Definition
                 tempContext.Database.EnsureCreated();
+                _isFreshlyCreatedDatabase = true;
 
                 if (addSampleRecord)
                 {
@@ -585,7 +560,9 @@ auch später wieder geändert werden.";
 
             if (_context.ChangeTracker.HasChanges())
             {
-                await _context.SaveChangesAsync();
+                // Saving, the WAL checkpoint and the backups go through SaveChangesInDbAsync.
+                var saved = await SaveChangesInDbAsync(false, askNever, isFormClosing);
+                if (saved is DialogResult.Cancel or DialogResult.Abort) return DialogResult.Cancel;
             }
 
             _context.CleanupAnsicht();
@@ -798,13 +775,6 @@ auch später wieder geändert werden.";
 
         string fileName = saveFileDialog.FileName;
 
-        // Ausschluss-Liste: "Id" (Gruppen werden explizit behandelt)
-        var exportColumns = dataFields.Where(f => f != "Id").ToList();
-        if (!exportColumns.Contains("Gruppen"))
-        {
-            exportColumns.Add("Gruppen");
-        }
-
         // Daten kopieren, um im Hintergrund-Thread nicht mit der UI/Binding-Quelle zu kollidieren
         var addressesToExport = addressBSource.OfType<Adresse>().ToList();
 
@@ -819,55 +789,7 @@ auch später wieder geändert werden.";
 
         try
         {
-            await Task.Run(async () =>
-            {
-                // Encoding.UTF8 writes a byte-order mark, which helps spreadsheet programs detect
-                // the encoding of the file.
-                using var writer = new StreamWriter(fileName, false, Encoding.UTF8);
-
-                // Header schreiben
-                await writer.WriteLineAsync(string.Join(";", exportColumns));
-
-                int processedCount = 0;
-                foreach (var adresse in addressesToExport)
-                {
-                    var fields = exportColumns.Select(columnName =>
-                    {
-                        string? valueStr;
-
-                        if (columnName == "Gruppen")
-                        {
-                            valueStr = string.Join(", ", adresse.Gruppen.Select(g => g.Name));
-                        }
-                        else if (columnName == nameof(Adresse.Geburtstag))
-                        {
-                            valueStr = adresse.Geburtstag?.ToString("dd.MM.yyyy");
-                        }
-                        else
-                        {
-                            var val = adresse.GetPropertyValue(columnName);
-                            valueStr = val?.ToString();
-                        }
-
-                        valueStr ??= string.Empty;
-
-                        // In Anführungszeichen einschließen und Anführungszeichen escapen
-                        return "\"" + valueStr.Replace("\"", "\"\"") + "\"";
-                    });
-
-                    await writer.WriteLineAsync(string.Join(";", fields));
-
-                    processedCount++;
-                    // Fortschritt nur alle 50 Datensätze melden
-                    if (processedCount % 50 == 0)
-                    {
-                        progress.Report(processedCount);
-                    }
-                }
-
-                // Letzten Fortschrittsstand setzen
-                progress.Report(addressesToExport.Count);
-            });
+            await WriteAddressCsvAsync(fileName, addressesToExport, progress);
 
             toolStripStatusLabel.Text = "Export abgeschlossen.";
             MsgTaskDlg(Handle, "Export abgeschlossen",
@@ -883,6 +805,69 @@ auch später wieder geändert werden.";
         {
             toolStripProgressBar.Visible = false;
         }
+    }
+
+    /// <summary>
+    /// Writes the addresses as CSV: ";" separated, every value quoted, UTF-8 with BOM, groups as a comma list.
+    /// </summary>
+    private async Task WriteAddressCsvAsync(string fileName, List<Adresse> addressesToExport, IProgress<int>? progress)
+    {
+        // Ausschluss-Liste: "Id" (Gruppen werden explizit behandelt)
+        var exportColumns = dataFields.Where(f => f != "Id").ToList();
+        if (!exportColumns.Contains("Gruppen"))
+        {
+            exportColumns.Add("Gruppen");
+        }
+
+        await Task.Run(async () =>
+        {
+            // Encoding.UTF8 writes a byte-order mark, which helps spreadsheet programs detect
+            // the encoding of the file.
+            using var writer = new StreamWriter(fileName, false, Encoding.UTF8);
+
+            // Header schreiben
+            await writer.WriteLineAsync(string.Join(";", exportColumns));
+
+            int processedCount = 0;
+            foreach (var adresse in addressesToExport)
+            {
+                var fields = exportColumns.Select(columnName =>
+                {
+                    string? valueStr;
+
+                    if (columnName == "Gruppen")
+                    {
+                        valueStr = string.Join(", ", adresse.Gruppen.Select(g => g.Name));
+                    }
+                    else if (columnName == nameof(Adresse.Geburtstag))
+                    {
+                        valueStr = adresse.Geburtstag?.ToString("dd.MM.yyyy");
+                    }
+                    else
+                    {
+                        var val = adresse.GetPropertyValue(columnName);
+                        valueStr = val?.ToString();
+                    }
+
+                    valueStr ??= string.Empty;
+
+                    // In Anführungszeichen einschließen und Anführungszeichen escapen
+                    return "\"" + valueStr.Replace("\"", "\"\"") + "\"";
+                });
+
+                await writer.WriteLineAsync(string.Join(";", fields));
+
+                processedCount++;
+                // Fortschritt nur alle 50 Datensätze melden
+                if (processedCount % 50 == 0)
+                {
+                    progress?.Report(processedCount);
+                }
+            }
+
+            // Letzten Fortschrittsstand setzen
+            progress?.Report(addressesToExport.Count);
+        });
     }
 
     private void RecentToolStripMenuItem_DropDownOpening(object sender, EventArgs e)
