@@ -53,7 +53,9 @@ public class TaskDialog
             var dialog = new TaskDialog(page);
             using TaskDialogForm form = dialog._form;
             Form? ownerForm = owner?.FindForm();
-            form.StartPosition = ownerForm != null && startupLocation == TaskDialogStartupLocation.CenterOwner
+            // A hidden or minimized owner (e.g. the main window in the tray) has no place to centre on.
+            bool ownerShown = ownerForm is { Visible: true } && ownerForm.WindowState != FormWindowState.Minimized;
+            form.StartPosition = ownerShown && startupLocation == TaskDialogStartupLocation.CenterOwner
                 ? FormStartPosition.CenterParent
                 : FormStartPosition.CenterScreen;
             if (ownerForm != null)
