@@ -10,6 +10,63 @@ namespace Adressen.cls
     [DesignerCategory("Code")]
     public class PaddedTextBox : TextBox
     {
+        private const int WM_PAINT = 0x000F;
+        private string _placeholderText = string.Empty;
+
+        /// <summary>
+        /// Grauer Hinweistext, solange die Box leer ist und keinen Fokus hat (wie TextBox.PlaceholderText
+        /// neuerer .NET-Versionen, das net48 fehlt).
+        /// </summary>
+        [DefaultValue("")]
+        public string PlaceholderText
+        {
+            get => _placeholderText;
+            set
+            {
+                value ??= string.Empty;
+                if (value == _placeholderText) return;
+                _placeholderText = value;
+                Invalidate();
+            }
+        }
+
+        protected override void WndProc(ref Message m)
+        {
+            base.WndProc(ref m);
+            // The native edit control paints without OnPaint, so the hint is drawn over its result.
+            if (m.Msg == WM_PAINT && _placeholderText.Length > 0 && TextLength == 0 && !Focused) DrawPlaceholder();
+        }
+
+        private void DrawPlaceholder()
+        {
+            using var graphics = CreateGraphics();
+            var bounds = ClientRectangle;
+            bounds.Inflate(-TextMargins.Margin, 0);
+            var flags = TextFormatFlags.NoPadding | TextFormatFlags.EndEllipsis | (Multiline ? TextFormatFlags.WordBreak : TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine)
+                | (TextAlign == HorizontalAlignment.Right ? TextFormatFlags.Right : TextAlign == HorizontalAlignment.Center ? TextFormatFlags.HorizontalCenter : TextFormatFlags.Left);
+            // Halfway between text and background colour, so the hint is readable in light and dark mode.
+            var hint = Color.FromArgb((ForeColor.R + BackColor.R) / 2, (ForeColor.G + BackColor.G) / 2, (ForeColor.B + BackColor.B) / 2);
+            TextRenderer.DrawText(graphics, _placeholderText, Font, bounds, hint, flags);
+        }
+
+        protected override void OnTextChanged(EventArgs e)
+        {
+            base.OnTextChanged(e);
+            if (_placeholderText.Length > 0) Invalidate();
+        }
+
+        protected override void OnGotFocus(EventArgs e)
+        {
+            base.OnGotFocus(e);
+            if (_placeholderText.Length > 0) Invalidate();
+        }
+
+        protected override void OnLostFocus(EventArgs e)
+        {
+            base.OnLostFocus(e);
+            if (_placeholderText.Length > 0) Invalidate();
+        }
+
         protected override void OnHandleCreated(EventArgs e)
         {
             base.OnHandleCreated(e);
