@@ -45,6 +45,9 @@ namespace GoogleServer
         /// <summary>When true, token refreshes fail with invalid_grant (an expired or revoked sign-in).</summary>
         public bool RefuseRefresh { get; set; }
 
+        /// <summary>The most persons or groups one page holds (Google's limit is 1000).</summary>
+        public int MaxPageSize { get; set; } = 1000;
+
         public void Start()
         {
             listener.Start();
@@ -102,7 +105,11 @@ namespace GoogleServer
             try
             {
                 string body;
-                using (var reader = new StreamReader(context.Request.InputStream, Encoding.UTF8)) body = reader.ReadToEnd();
+                var input = context.Request.InputStream;
+                // The client library sends its request bodies gzip-compressed.
+                if (string.Equals(context.Request.Headers["Content-Encoding"], "gzip", StringComparison.OrdinalIgnoreCase))
+                    input = new System.IO.Compression.GZipStream(input, System.IO.Compression.CompressionMode.Decompress);
+                using (var reader = new StreamReader(input, Encoding.UTF8)) body = reader.ReadToEnd();
                 Reply reply;
                 lock (sync) { reply = Route(context.Request, body); }
                 response.StatusCode = reply.Status;
@@ -115,7 +122,7 @@ namespace GoogleServer
             {
                 try
                 {
-                    var bytes = Encoding.UTF8.GetBytes(Error(500, "INTERNAL", ex.Message).ToString());
+                    var bytes = Error(500, "INTERNAL", ex.ToString()).Body;
                     response.StatusCode = 500;
                     response.OutputStream.Write(bytes, 0, bytes.Length);
                 }
@@ -243,9 +250,9 @@ namespace GoogleServer
             return Reply.Json(answer);
         }
 
-        private static (List<JObject> Page, string Next) Page(List<JObject> all, System.Collections.Specialized.NameValueCollection query)
+        private (List<JObject> Page, string Next) Page(List<JObject> all, System.Collections.Specialized.NameValueCollection query)
         {
-            int size = int.TryParse(query["pageSize"], out var s) && s > 0 ? s : 100;
+            int size = Math.Min(int.TryParse(query["pageSize"], out var s) && s > 0 ? s : 100, MaxPageSize);
             int start = int.TryParse(query["pageToken"], out var t) ? t : 0;
             var page = all.Skip(start).Take(size).ToList();
             return (page, start + size < all.Count ? (start + size).ToString() : null);

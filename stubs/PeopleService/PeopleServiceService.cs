@@ -3,7 +3,6 @@
 // Built on the served Google.Apis (BaseClientService, ClientServiceRequest<T>) from the REST shape of the People API
 // v1, so every call goes over HTTP to BaseUri and a failed call comes back as GoogleApiException.
 using System.Collections.Generic;
-using Google.Apis.Discovery;
 using Google.Apis.PeopleService.v1.Data;
 using Google.Apis.Requests;
 using Google.Apis.Services;
@@ -46,12 +45,12 @@ namespace Google.Apis.PeopleService.v1
 
         protected void AddPathParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = true, ParameterType = "path" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = true, ParameterType = "path" });
         }
 
         protected void AddQueryParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = false, ParameterType = "query" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = false, ParameterType = "query" });
         }
     }
 
