@@ -53,7 +53,7 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
     private static readonly string[] UrlFields = [nameof(Contact.Internet)];
     private static readonly string[] UserDefinedFields = [nameof(Contact.Anrede), nameof(Contact.Betreff), nameof(Contact.Grussformel), nameof(Contact.Schlussformel)];
 
-    private static readonly SemaphoreSlim ServiceLock = new(1, 1);
+    private static readonly object CacheSync = new();
     private static PeopleServiceService? cachedService;
     private static string? cachedServiceKey;
 
@@ -63,14 +63,11 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
     /// <summary>Forgets the signed-in service, so the next call signs in again (after the token was deleted).</summary>
     public static void ClearServiceCache()
     {
-        ServiceLock.Wait();
-        try
+        lock (CacheSync)
         {
-            cachedService?.Dispose();
             cachedService = null;
             cachedServiceKey = null;
         }
-        finally { ServiceLock.Release(); }
     }
 
     /// <summary>All contacts (every page) and the contact groups as resourceName → name.</summary>
@@ -203,37 +200,38 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
     private async Task<PeopleServiceService> GetServiceAsync(CancellationToken token)
     {
         string key = string.Join("|", clientSecretPath, tokenDirectory, GoogleEndpoints.PeopleBaseUri, GoogleEndpoints.TokenServerUrl);
-        await ServiceLock.WaitAsync(token).ConfigureAwait(false);
-        try
+        lock (CacheSync)
         {
             if (cachedService != null && cachedServiceKey == key)
             {
                 LastAuthorizationWasInteractive = false;
                 return cachedService;
             }
-
-            var dataStore = new FileDataStore(tokenDirectory, true);
-            // The broker asks in the browser exactly when no token is stored or it can no longer be refreshed.
-            var stored = await dataStore.GetAsync<TokenResponse>(UserKey).ConfigureAwait(false);
-            LastAuthorizationWasInteractive = stored == null || (stored.RefreshToken == null && stored.IsExpired(Google.Apis.Util.SystemClock.Default));
-
-            var initializer = new FlowInitializer(GoogleEndpoints.AuthorizationUrl, GoogleEndpoints.TokenServerUrl)
-            {
-                ClientSecrets = GoogleClientSecrets.FromFile(clientSecretPath).Secrets
-            };
-            var credential = await GoogleWebAuthorizationBroker.AuthorizeAsync(initializer, [PeopleServiceService.Scope.Contacts], UserKey, token, dataStore).ConfigureAwait(false);
-
-            cachedService?.Dispose();
-            cachedService = new PeopleServiceService(new BaseClientService.Initializer
-            {
-                HttpClientInitializer = credential,
-                ApplicationName = "Adressen",
-                BaseUri = GoogleEndpoints.PeopleBaseUri
-            });
-            cachedServiceKey = key;
-            return cachedService;
         }
-        finally { ServiceLock.Release(); }
+
+        var dataStore = new FileDataStore(tokenDirectory, true);
+        // The broker asks in the browser exactly when no token is stored or it can no longer be refreshed.
+        var stored = await dataStore.GetAsync<TokenResponse>(UserKey).ConfigureAwait(false);
+        LastAuthorizationWasInteractive = stored == null || (stored.RefreshToken == null && stored.IsExpired(Google.Apis.Util.SystemClock.Default));
+
+        var initializer = new FlowInitializer(GoogleEndpoints.AuthorizationUrl, GoogleEndpoints.TokenServerUrl)
+        {
+            ClientSecrets = GoogleClientSecrets.FromFile(clientSecretPath).Secrets
+        };
+        var credential = await GoogleWebAuthorizationBroker.AuthorizeAsync(initializer, [PeopleServiceService.Scope.Contacts], UserKey, token, dataStore).ConfigureAwait(false);
+
+        var service = new PeopleServiceService(new BaseClientService.Initializer
+        {
+            HttpClientInitializer = credential,
+            ApplicationName = "Adressen",
+            BaseUri = GoogleEndpoints.PeopleBaseUri
+        });
+        lock (CacheSync)
+        {
+            cachedService = service;
+            cachedServiceKey = key;
+        }
+        return service;
     }
 
     /// <summary>The Google sign-in flow with the sign-in page and token endpoint of <see cref="GoogleEndpoints"/>.</summary>
