@@ -66,7 +66,7 @@ public class Adresse : IContactEntity
     {
         get
         {
-            var name = string.Join(" ", new[] { Vorname, Nachname }.Where(s => !string.IsNullOrWhiteSpace(s)));
+            var name = string.Join(" ", new[] { Vorname?.Trim(), Nachname?.Trim() }.Where(s => !string.IsNullOrEmpty(s)));
             return name.Length > 0 ? name : Firma ?? Mail1 ?? string.Empty;
         }
     }

@@ -57,6 +57,9 @@ public class AdressenDbContext : DbContext
 
     protected override void OnModelCreating(ModelBuilder modelBuilder)
     {
+        // Through the setters, so that loading and reverting also drop the cached SearchText.
+        modelBuilder.UsePropertyAccessMode(PropertyAccessMode.Property);
+
         // DateOnly is stored as TEXT "yyyy-MM-dd" (EF Core 3.1 knows no DateOnly).
         var dateConverter = new ValueConverter<DateOnly, string>(
             date => date.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),

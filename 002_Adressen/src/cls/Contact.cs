@@ -69,7 +69,7 @@ public class Contact : IContactEntity, ICloneable
     {
         get
         {
-            var name = string.Join(" ", new[] { Vorname, Nachname }.Where(s => !string.IsNullOrWhiteSpace(s)));
+            var name = string.Join(" ", new[] { Vorname?.Trim(), Nachname?.Trim() }.Where(s => !string.IsNullOrEmpty(s)));
             return name.Length > 0 ? name : Firma ?? Mail1 ?? string.Empty;
         }
     }

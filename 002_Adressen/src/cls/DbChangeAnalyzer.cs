@@ -47,9 +47,9 @@ public static class DbChangeAnalyzer
                     switch (entry.Entity)
                     {
                         case Adresse: if (isAdded) added++; else deleted++; break;
-                        case AdresseGruppe link: Note(link.Adresse, "Gruppen"); break;
-                        case Dokument document: Note(document.Adresse, "Dokumente"); break;
-                        case Foto foto: Note(OwnerOf(context, foto), "Foto"); break;
+                        case AdresseGruppe: Note(OwnerOf(context, entry, nameof(AdresseGruppe.AdressenId)), "Gruppen"); break;
+                        case Dokument: Note(OwnerOf(context, entry, nameof(Dokument.AdressId)), "Dokumente"); break;
+                        case Foto: Note(OwnerOf(context, entry, "AdresseId"), "Foto"); break;
                         default: other++; break;
                     }
                     break;
@@ -61,8 +61,8 @@ public static class DbChangeAnalyzer
                     switch (entry.Entity)
                     {
                         case Adresse address: foreach (var name in changed) Note(address, name); break;
-                        case Foto foto: Note(OwnerOf(context, foto), "Foto"); break;
-                        case Dokument document: Note(document.Adresse, "Dokumente"); break;
+                        case Foto: Note(OwnerOf(context, entry, "AdresseId"), "Foto"); break;
+                        case Dokument: Note(OwnerOf(context, entry, nameof(Dokument.AdressId)), "Dokumente"); break;
                         default: other++; break;
                     }
                     break;
@@ -91,7 +91,8 @@ public static class DbChangeAnalyzer
 
     /// <summary>
     /// Undoes the given changes: added entries are dropped, modified and deleted ones get their stored values
-    /// back. The group collections are rebuilt and <paramref name="bindingSource"/> (if given) is refreshed.
+    /// back; a photo or document taken away from an address is put back. The group collections are rebuilt
+    /// and <paramref name="bindingSource"/> (if given) is refreshed.
     /// </summary>
     public static Task RevertChangesAsync(IReadOnlyList<EntityEntry> changes, BindingSource? bindingSource = null)
     {
@@ -102,10 +103,25 @@ public static class DbChangeAnalyzer
                 case EntityState.Added:
                     entry.State = EntityState.Detached;
                     break;
+                case EntityState.Deleted when entry.Entity is Foto foto:
+                    // A photo taken from its address carries a pending "conceptual null" key that would delete it
+                    // again; it is tracked anew with its stored values and given back to its address.
+                    var original = entry.OriginalValues.Clone();
+                    var context = entry.Context;
+                    entry.State = EntityState.Detached;
+                    var fresh = context.Entry(foto);
+                    fresh.State = EntityState.Unchanged;
+                    fresh.CurrentValues.SetValues(original);
+                    fresh.OriginalValues.SetValues(original);
+                    fresh.State = EntityState.Unchanged;
+                    break;
                 case EntityState.Modified:
                 case EntityState.Deleted:
                     entry.CurrentValues.SetValues(entry.OriginalValues);
                     entry.State = EntityState.Unchanged;
+                    if (entry.Entity is Dokument document && entry.Context.Set<Adresse>().Local.FirstOrDefault(a => a.Id == document.AdressId) is { } owner
+                        && !owner.Dokumente.Contains(document))
+                        owner.Dokumente.Add(document);
                     break;
             }
         }
@@ -120,6 +136,16 @@ public static class DbChangeAnalyzer
             ? string.Equals(((original as string) ?? string.Empty).Trim(), ((current as string) ?? string.Empty).Trim(), StringComparison.Ordinal)
             : original is byte[] a && current is byte[] b ? a.SequenceEqual(b) : Equals(original, current);
 
-    private static Adresse? OwnerOf(AdressenDbContext context, Foto foto) =>
-        context.Set<Adresse>().Local.FirstOrDefault(a => a.Foto == foto);
+    /// <summary>The address a photo, document or link belongs (or belonged) to, found by its key.</summary>
+    private static Adresse? OwnerOf(AdressenDbContext context, EntityEntry entry, string foreignKey)
+    {
+        var property = entry.Property(foreignKey);
+        var id = entry.State == EntityState.Added ? property.CurrentValue : property.OriginalValue;
+        return entry.Entity switch
+        {
+            AdresseGruppe link when entry.State == EntityState.Added => link.Adresse,
+            Dokument { Adresse: { } address } when entry.State == EntityState.Added => address,
+            _ => context.Set<Adresse>().Local.FirstOrDefault(a => Equals(a.Id, id))
+        };
+    }
 }

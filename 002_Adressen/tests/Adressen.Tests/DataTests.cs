@@ -55,10 +55,12 @@ public sealed class DataTests : IDisposable
             Assert.Equal(AdressenDbContext.DbVersion, context.Database.SqlQueryRaw<int>("PRAGMA user_version").AsEnumerable().FirstOrDefault());
             Assert.True(context.Database.GetMigrations().Any());
 
-            var address = AddSample(context, "Mustermann", "Familie", "★");
-            address.Geburtstag = new DateOnly(1995, 3, 6);
-            address.Foto = new Foto { Fotodaten = [1, 2, 3] };
+            // As the Google backup builds it: groups not in the set yet, photo and document, all before Add.
+            var address = new Adresse { Nachname = "Mustermann", Geburtstag = new DateOnly(1995, 3, 6), Foto = new Foto { Fotodaten = [1, 2, 3] } };
             address.Dokumente.Add(new Dokument { Dateipfad = @"C:\Briefe\a.docx" });
+            address.Gruppen.Add(new Gruppe { Name = "Familie" });
+            address.Gruppen.Add(new Gruppe { Name = "★" });
+            context.Adressen.Add(address);
             AddSample(context, "Musterfrau", "familie");
             Assert.True(context.ChangeTracker.HasChanges());
             context.SaveChanges();
@@ -186,29 +188,39 @@ public sealed class DataTests : IDisposable
         var path = CreateNewDatabase(NewPath());
         using (var context = new AdressenDbContext(path))
         {
-            AddSample(context, "Mustermann", "Familie");
+            var sample = AddSample(context, "Mustermann", "Familie");
+            sample.Foto = new Foto { Fotodaten = [9] };
+            sample.Dokumente.Add(new Dokument { Dateipfad = "/brief.odt" });
             context.SaveChanges();
         }
         using (var context = new AdressenDbContext(path))
         {
             var address = context.Adressen.Local.Single();
+            context.Entry(address).Reference(a => a.Foto!).Load();
             address.Vorname = " Max ";
             Assert.False(DbChangeAnalyzer.AnalyzeChanges(context).HasChanges);
 
             address.Ort = "Gansingen";
+            Assert.Contains("gansingen", address.SearchText);
             address.Gruppen.Clear();
+            address.Foto = null;
+            address.Dokumente.Clear();
             context.Adressen.Add(new Adresse { Nachname = "Neu" });
             var analysis = DbChangeAnalyzer.AnalyzeChanges(context);
             Assert.True(analysis.HasChanges);
             Assert.Contains("1 neue Adresse", analysis.DialogText);
             Assert.Contains("1 geänderte Adresse", analysis.DialogText);
             Assert.Contains("Ort", analysis.ExpanderText);
-            Assert.Contains("Gruppen", analysis.ExpanderText);
+            Assert.Contains("Gruppen, Ort", analysis.ExpanderText);
+            Assert.Contains("Dokumente, Foto", analysis.ExpanderText);
             Assert.DoesNotContain("Vorname", analysis.ExpanderText);
 
             using var bindingSource = new BindingSource { DataSource = context.Adressen.Local.ToBindingList() };
             await DbChangeAnalyzer.RevertChangesAsync(analysis.RealChanges, bindingSource);
             Assert.Equal("Entenhausen", address.Ort);
+            Assert.DoesNotContain("gansingen", address.SearchText);
+            Assert.Equal(new byte[] { 9 }, address.Foto?.Fotodaten);
+            Assert.Equal("/brief.odt", address.Dokumente.Single().Dateipfad);
             Assert.Equal("Familie", address.Gruppen.Single().Name);
             Assert.Single(context.Adressen.Local);
             Assert.False(DbChangeAnalyzer.AnalyzeChanges(context).HasChanges);
@@ -273,6 +285,41 @@ public sealed class DataTests : IDisposable
         Assert.Equal(matches, criteria.BuildAdressePredicate()(address));
         Assert.Equal(matches, criteria.BuildContactPredicate()(contact));
         Assert.True(new AdvancedSearchCriteria { Conditions = [new("Ort", " ")] }.IsEmpty);
+    }
+
+    [Fact]
+    public async Task ContactPhoto_IsDownloadedOnce_UntilRemovedFromCache()
+    {
+        using var bitmap = new Bitmap(2, 2);
+        using var png = new MemoryStream();
+        bitmap.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+        var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+        listener.Start();
+        int port = ((System.Net.IPEndPoint)listener.LocalEndpoint).Port;
+        listener.Stop();
+        using var server = new System.Net.HttpListener();
+        server.Prefixes.Add($"http://127.0.0.1:{port}/");
+        server.Start();
+        int requests = 0;
+        _ = Task.Run(async () =>
+        {
+            while (server.IsListening)
+            {
+                var call = await server.GetContextAsync();
+                Interlocked.Increment(ref requests);
+                await call.Response.OutputStream.WriteAsync(png.ToArray(), 0, (int)png.Length);
+                call.Response.Close();
+            }
+        });
+
+        var contact = new Contact { PhotoUrl = $"http://127.0.0.1:{port}/foto-{Guid.NewGuid():N}.png" };
+        using (var first = await contact.GetPhotoAsync()) Assert.Equal(2, first!.Width);
+        using (var second = await contact.GetPhotoAsync()) Assert.NotNull(second);
+        Assert.Equal(1, requests);
+        Contact.RemoveFromPhotoCache(contact.PhotoUrl);
+        using (var third = await contact.GetPhotoAsync()) Assert.NotNull(third);
+        Assert.Equal(2, requests);
+        server.Stop();
     }
 
     [Fact]
