@@ -125,7 +125,7 @@ public sealed class LettersTests : IDisposable
     public void LibreHelper_FillsTheWriterBookmarksFromItsJsonArgument()
     {
         string documentFile = Path.Combine(_folder, "writer.json");
-        File.WriteAllText(documentFile, """{"Title":"Brief.odt","Bookmarks":{"NAMEN":"","ANSCHRIFT":"","Eigene":"bleibt"}}""");
+        File.WriteAllText(documentFile, """{"Title":"Brief.odt","WindowHandle":4242,"Bookmarks":{"NAMEN":"","ANSCHRIFT":"","Eigene":"bleibt"}}""");
         // The argument as LibreProcess (FrmAdressen.TextProcessing.cs) builds it.
         string arguments = $"\"{System.Text.Json.JsonSerializer.Serialize(Bookmarks()).Replace("\"", "\\\"")}\"";
         ProcessStartInfo start = new(Path.Combine(AppContext.BaseDirectory, "LibreOffice.exe"), arguments) { UseShellExecute = false, CreateNoWindow = true };
