@@ -20,9 +20,9 @@ partial class FrmAdressen
     /// </summary>
     private void WordTSButton_Click(object sender, EventArgs e)
     {
-        // Both tab conditions require a selected row in addressDGV.
+        // Each tab needs a selected row in its own grid.
         if (tabControl.SelectedTab == addressTabPage && addressDGV.SelectedRows.Count > 0
-        || tabControl.SelectedTab == contactTabPage && addressDGV.SelectedRows.Count > 0)
+        || tabControl.SelectedTab == contactTabPage && contactDGV.SelectedRows.Count > 0)
         {
             bool? useWord = _settings.WordProcessorProgram ?? cls.Utils.AskWordProcessingProgram(Handle);
             if (useWord.HasValue == false) return;
