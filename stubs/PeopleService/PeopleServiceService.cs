@@ -3,7 +3,6 @@
 // Built on the served Google.Apis (BaseClientService, ClientServiceRequest<T>) from the REST shape of the People API
 // v1, so every call goes over HTTP to BaseUri and a failed call comes back as GoogleApiException.
 using System.Collections.Generic;
-using Google.Apis.Discovery;
 using Google.Apis.PeopleService.v1.Data;
 using Google.Apis.Requests;
 using Google.Apis.Services;
