@@ -274,7 +274,7 @@ public partial class FrmAdressen
             foreach (var (control, field) in editControlsDictionary)
             {
                 control.DataBindings.Clear();
-                control.DataBindings.Add("Text", bs, field, true, DataSourceUpdateMode.Never, string.Empty);
+                control.DataBindings.Add("Text", bs, field, true, DataSourceUpdateMode.OnValidation, string.Empty);
             }
 
             maskedTextBox.DataBindings.Clear();
