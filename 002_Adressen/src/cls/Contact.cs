@@ -43,6 +43,9 @@ public class Contact : IContactEntity, ICloneable
     [GoogleField("homePage"), StringLength(500)] public string? Internet { get; set { field = value; _searchText = null; } }
     public string? Notizen { get; set { field = value; _searchText = null; } }
 
+    /// <summary>Birthday reminder (as <see cref="Adresse.Erinnerung"/>); kept only in this program, not at Google.</summary>
+    public bool Erinnerung { get; set; } = true;
+
     /// <summary>"people/c…" at Google; empty for a contact not yet created there.</summary>
     public string? ResourceName { get; set; }
 

@@ -14,6 +14,9 @@ public interface IContactEntity
 
     DateOnly? Geburtstag { get; }
 
+    /// <summary>Whether the birthday is to be reminded of.</summary>
+    bool Erinnerung { get; }
+
     /// <summary>Lower-case text of all fields that the quick search looks through.</summary>
     string SearchText { get; }
 
