@@ -68,7 +68,12 @@ public sealed class DataTests : IDisposable
 
         using (var context = new AdressenDbContext(path))
         {
-            // Nothing is loaded by the caller: the form binds Local straight away.
+            // Nothing is loaded by the caller: the form binds Local straight away, then tidies the view state
+            // and reads the parameters.
+            Assert.Equal(2, context.Adressen.Local.ToBindingList().Count);
+            Assert.Empty(context.Contact.Local.ToBindingList());
+            context.CleanupAnsicht();
+            Assert.Empty(Parameter.LoadFrom(context));
             var address = Assert.Single(context.Adressen.Local, a => a.Nachname == "Mustermann");
             Assert.Equal(new DateOnly(1995, 3, 6), address.Geburtstag);
             Assert.Equal(["Familie", "★"], address.Gruppen.Select(g => g.Name).OrderBy(n => n, StringComparer.Ordinal));
