@@ -212,7 +212,7 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
         var dataStore = new FileDataStore(tokenDirectory, true);
         // The broker asks in the browser exactly when no token is stored or it can no longer be refreshed.
         var stored = await dataStore.GetAsync<TokenResponse>(UserKey).ConfigureAwait(false);
-        LastAuthorizationWasInteractive = stored == null || (stored.RefreshToken == null && stored.IsExpired(Google.Apis.Util.SystemClock.Default));
+        LastAuthorizationWasInteractive = stored == null || (stored.RefreshToken == null && stored.IsStale);
 
         var initializer = new FlowInitializer(GoogleEndpoints.AuthorizationUrl, GoogleEndpoints.TokenServerUrl)
         {
