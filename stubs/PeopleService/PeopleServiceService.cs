@@ -297,7 +297,7 @@ namespace Google.Apis.PeopleService.v1
             public override string RestPath => "v1/contactGroups";
         }
 
-        /// <summary>Deletes a contact group; its contacts stay unless DeleteContacts is true.</summary>
+        /// <summary>Deletes a contact group; its contacts stay.</summary>
         public class DeleteRequest : PeopleServiceBaseServiceRequest<Empty>
         {
             public DeleteRequest(IClientService service, string resourceName) : base(service)
@@ -307,7 +307,6 @@ namespace Google.Apis.PeopleService.v1
             }
 
             [RequestParameter("resourceName", RequestParameterType.Path)] public virtual string ResourceName { get; private set; }
-            [RequestParameter("deleteContacts", RequestParameterType.Query)] public virtual bool? DeleteContacts { get; set; }
 
             public override string MethodName => "delete";
             public override string HttpMethod => "DELETE";
@@ -317,7 +316,6 @@ namespace Google.Apis.PeopleService.v1
             {
                 base.InitParameters();
                 AddPathParameter("resourceName");
-                AddQueryParameter("deleteContacts");
             }
         }
     }

@@ -373,7 +373,6 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
                 name.MiddleName = contact.Zwischenname;
                 name.FamilyName = contact.Nachname;
                 name.HonorificSuffix = contact.Suffix;
-                name.DisplayName = null;
                 body.Names = AnyText(contact.Praefix, contact.Vorname, contact.Zwischenname, contact.Nachname, contact.Suffix) ? [name] : [];
                 break;
             case "nicknames":

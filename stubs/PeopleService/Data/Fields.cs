@@ -8,7 +8,6 @@ namespace Google.Apis.PeopleService.v1.Data
     public class Name
     {
         [JsonProperty("metadata")] public virtual FieldMetadata Metadata { get; set; }
-        [JsonProperty("displayName")] public virtual string DisplayName { get; set; }
         [JsonProperty("honorificPrefix")] public virtual string HonorificPrefix { get; set; }
         [JsonProperty("givenName")] public virtual string GivenName { get; set; }
         [JsonProperty("middleName")] public virtual string MiddleName { get; set; }

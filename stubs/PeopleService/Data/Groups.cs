@@ -15,7 +15,6 @@ namespace Google.Apis.PeopleService.v1.Data
 
     public class ContactGroupMembership
     {
-        [JsonProperty("contactGroupId")] public virtual string ContactGroupId { get; set; }
         [JsonProperty("contactGroupResourceName")] public virtual string ContactGroupResourceName { get; set; }
     }
 
@@ -26,7 +25,6 @@ namespace Google.Apis.PeopleService.v1.Data
         [JsonProperty("groupType")] public virtual string GroupType { get; set; }
         [JsonProperty("name")] public virtual string Name { get; set; }
         [JsonProperty("formattedName")] public virtual string FormattedName { get; set; }
-        [JsonProperty("memberCount")] public virtual int? MemberCount { get; set; }
         [JsonProperty("etag")] public virtual string ETag { get; set; }
     }
 
@@ -39,7 +37,6 @@ namespace Google.Apis.PeopleService.v1.Data
     {
         [JsonProperty("connections")] public virtual IList<Person> Connections { get; set; }
         [JsonProperty("nextPageToken")] public virtual string NextPageToken { get; set; }
-        [JsonProperty("totalItems")] public virtual int? TotalItems { get; set; }
         public virtual string ETag { get; set; }
     }
 
@@ -47,7 +44,6 @@ namespace Google.Apis.PeopleService.v1.Data
     {
         [JsonProperty("contactGroups")] public virtual IList<ContactGroup> ContactGroups { get; set; }
         [JsonProperty("nextPageToken")] public virtual string NextPageToken { get; set; }
-        [JsonProperty("totalItems")] public virtual int? TotalItems { get; set; }
         public virtual string ETag { get; set; }
     }
 

@@ -29,15 +29,12 @@ namespace Google.Apis.PeopleService.v1.Data
     public class PersonMetadata
     {
         [JsonProperty("sources")] public virtual IList<Source> Sources { get; set; }
-        [JsonProperty("deleted")] public virtual bool? Deleted { get; set; }
     }
 
     /// <summary>A source of a person's data (type CONTACT for a contact) with its time of change.</summary>
     public class Source
     {
         [JsonProperty("type")] public virtual string Type { get; set; }
-        [JsonProperty("id")] public virtual string Id { get; set; }
-        [JsonProperty("etag")] public virtual string ETag { get; set; }
         /// <summary>RFC 3339 time of the last change, kept as the raw string.</summary>
         [JsonProperty("updateTime")] public virtual string UpdateTime { get; set; }
     }
