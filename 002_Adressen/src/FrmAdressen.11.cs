@@ -192,11 +192,11 @@ namespace Adressen {
                         if(string.IsNullOrWhiteSpace(gName) || gName == "★")
                             continue;
                         // Groups added earlier in this session are found first in Local,
-                        // case-insensitively by ordinal; after that the set is queried with a
-                        // culture-aware comparison. With no context, every name becomes a new
+                        // case-insensitively by ordinal; after that the set is queried by name (the
+                        // column ignores case). With no context, every name becomes a new
                         // Gruppe that is not added to any set.
                         Gruppe? gruppe = this._context?.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase))
-                            ?? this._context?.Gruppen.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.CurrentCultureIgnoreCase));
+                            ?? this._context?.Gruppen.FirstOrDefault(g => g.Name == gName);
                         if(gruppe == null) {
                             gruppe = new Gruppe { Name = gName };
                             this._context?.Gruppen.Add(gruppe);

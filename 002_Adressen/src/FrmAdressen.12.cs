@@ -35,6 +35,7 @@ public partial class FrmAdressen
         string appData = Path.GetDirectoryName(_settingsPath)!;
         Directory.CreateDirectory(appData);
         _settings = SettingsManager.Load(_settingsPath);
+        if (SettingsManager.LastLoadProblem is { } problem) Utils.MsgTaskDlg(IntPtr.Zero, "Einstellungen", problem, TaskDialogIcon.Warning);
         tokenDir = Path.Combine(appData, "Token");
         secretPath = Path.Combine(appData, "client_secret.json");
 
@@ -103,7 +104,6 @@ public partial class FrmAdressen
         DisplayPlaceholderText(_settings.ShowPlaceholderText);
         CloseDatabaseConnection();
         UpdateFileName(string.Empty, true);
-        InitFritzMonitor();
     }
 
     #region Hilfsmethoden

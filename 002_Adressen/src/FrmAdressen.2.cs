@@ -184,6 +184,12 @@ public partial class FrmAdressen : Form
         {
             _settings.HideColumnArr = [.. dgv.Columns.Cast<DataGridViewColumn>().Select(c => !c.Visible)];
             _settings.ColumnWidths = [.. dgv.Columns.Cast<DataGridViewColumn>().Select(c => c.Width)];
+            // The open database keeps the same column state in its view file, which the open path reads.
+            _context?.Ansicht[dgv == contactDGV ? "Contact" : "Address"] = new Adressen.data.AnsichtEintrag
+            {
+                Dgv = new Adressen.data.DgvAnsicht { HideColumnArr = _settings.HideColumnArr, ColumnWidths = _settings.ColumnWidths }
+            };
+            _context?.CleanupAnsicht();
         }
 
         SettingsManager.Save(_settings, _settingsPath);
@@ -259,6 +265,7 @@ public partial class FrmAdressen : Form
             }
 
             int currentDbVersion = _context.Database.SqlQueryRaw<int>("PRAGMA user_version").AsEnumerable().FirstOrDefault();
+            _currentDbVersion = currentDbVersion;
             
             if (currentDbVersion < AdressenDbContext.DbVersion)
             {
@@ -338,6 +345,7 @@ public partial class FrmAdressen : Form
                     try
                     {
                         _context.Database.Migrate();
+                        _currentDbVersion = AdressenDbContext.DbVersion;
                     }
                     catch (Exception ex)
                     {
@@ -435,13 +443,14 @@ public partial class FrmAdressen : Form
                     }
                 }
 
-                // Change tracking is wired only after loading and migration, so the initial load
-                // does not mark the file as modified.
-                _context.ChangeTracker.StateChanged += OnStateChanged;
-                _settings.SetDbPathFirst(file);
-                UpdateSaveButton();
                 AutoFitColumnsForCurrentTab();
             }
+
+            // Change tracking is wired only after loading and migration, so the initial load
+            // does not mark the file as modified.
+            _context.ChangeTracker.StateChanged += OnStateChanged;
+            _settings.SetDbPathFirst(file);
+            UpdateSaveButton();
         }
         catch (Exception ex)
         {

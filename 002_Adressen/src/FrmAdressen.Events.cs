@@ -175,6 +175,7 @@ namespace Adressen
             // Set splitter distance
             splitContainer.SplitterDistance = _settings.SplitterPosition;
             UpdateStatusLabelWidth();
+            InitFritzMonitor();
         }
 
         /// <summary>

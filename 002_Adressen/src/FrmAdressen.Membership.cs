@@ -45,15 +45,6 @@ namespace Adressen
             {
                 if (addressBSource.Current is Adresse ad && _context != null)
                 {
-                    var addressEntry = _context.Entry(ad);
-                    // Gruppen must be loaded before the duplicate check below. Otherwise an
-                    // unloaded collection looks empty and the same group could be attached twice.
-                    if (!addressEntry.Collection(a => a.Gruppen).IsLoaded)
-                    {
-                        addressEntry.Collection(a => a.Gruppen).Load();
-                        LoadGroupsForCurrentAddress();
-                    }
-
                     // The group is already on this address. The text is selected again so the user
                     // can overwrite it instead of getting a silent no-op.
                     if (ad.Gruppen.Any(g => g.Name.Equals(newMembershipName, StringComparison.OrdinalIgnoreCase)))
