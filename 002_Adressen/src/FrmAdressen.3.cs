@@ -603,6 +603,8 @@ public partial class FrmAdressen : Form
                 object newItem = addressBSource.AddNew();
 
                 addressBSource.EndEdit();
+                // Mono's BindingSource.EndEdit does not commit the new row to the list (and so to EF).
+                (addressBSource.List as System.ComponentModel.ICancelAddNew)?.EndNew(addressBSource.IndexOf(newItem));
 
                 int index = addressBSource.IndexOf(newItem);
 
@@ -675,6 +677,7 @@ public partial class FrmAdressen : Form
                     object newItem = addressBSource.AddNew();
 
                     addressBSource.EndEdit();
+                    (addressBSource.List as System.ComponentModel.ICancelAddNew)?.EndNew(addressBSource.IndexOf(newItem));
 
                     SelectNewRow(addressBSource, addressDGV, newItem);
                 }
