@@ -214,11 +214,12 @@ public class AdressenDbContext : DbContext
         return base.SaveChanges(acceptAllChangesOnSuccess);
     }
 
+    /// <summary>
+    /// Saves synchronously: under Mono, EF Core 3.1's asynchronous save fails in Microsoft.Data.Sqlite's
+    /// BeginTransactionAsync (two ValueTask types meet).
+    /// </summary>
     public override Task<int> SaveChangesAsync(bool acceptAllChangesOnSuccess, CancellationToken cancellationToken = default)
-    {
-        StampModified();
-        return base.SaveChangesAsync(acceptAllChangesOnSuccess, cancellationToken);
-    }
+        => Task.FromResult(SaveChanges(acceptAllChangesOnSuccess));
 
     public override void Dispose()
     {
