@@ -129,6 +129,16 @@ public class DialogTests
         Assert.False(again.RefineSearch);
     }
 
+    [Fact]
+    public void CopyScheme_FillsTheFields_AndLeavesOutLinesWhoseFieldsAreEmpty()
+    {
+        var bookmarks = new Dictionary<string, string> { ["ANSCHRIFT"] = "Max Muster\vWeg 1\v01234 Ort", ["Telefon1"] = "", ["Mail1"] = "m@x.de" };
+
+        string text = FrmCopyScheme.Expand("{ANSCHRIFT}\r\nTelefon: {Telefon1}\r\nE-Mail: {Mail1}\r\nGruß {Unbekannt}", bookmarks);
+
+        Assert.Equal(string.Join(Environment.NewLine, "Max Muster", "Weg 1", "01234 Ort", "E-Mail: m@x.de", "Gruß {Unbekannt}"), text);
+    }
+
     [Theory]
     [InlineData(1)]
     [InlineData(-1)]
