@@ -64,6 +64,7 @@ public partial class FrmAdressen
         addressBSource.CurrentChanged -= AddressBindingSource_CurrentChanged;
         addressBSource.CurrentChanged += AddressBindingSource_CurrentChanged;
         PopulateMemberships();
+        StartSearchCacheWarmup();
         BuildEmailDomains();
         SetCommonButtonState(addressBSource.Count > 0);
         UpdateAddressStatusBar();
