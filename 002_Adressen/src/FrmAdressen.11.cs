@@ -141,6 +141,9 @@ namespace Adressen {
                             dbRow.Foto.Id = 0;
                         int newIndex = Utils.GetAddressInsertIndex(this.addressBSource, dbRow);
                         this.addressBSource.Insert(newIndex, dbRow);
+                        // The local list starts tracking the address alone; its photo is added here.
+                        if(dbRow.Foto != null)
+                            this._context.Add(dbRow.Foto);
                         this.addressBSource.Position = newIndex;
                         if(this.addressDGV.RowCount > 0 && newIndex < this.addressDGV.RowCount) {
                             // Scroll 2 rows above for context
@@ -154,7 +157,9 @@ namespace Adressen {
                             if(firstCol != null)
                                 this.addressDGV.CurrentCell = this.addressDGV.Rows[newIndex].Cells[firstCol.Index];
                         }
-                        this.saveTSButton.Enabled = true;
+                        // The copy is only tracked as Added, which raises no state change, so the
+                        // title's "*" that saving reads is set here.
+                        this.UpdateSaveButton();
                         this.cbAnrede.Focus();
                     }
                 }

@@ -220,8 +220,8 @@ public partial class FrmAdressen
 
     private void AdressenMitBriefToolStripMenuItem_Click(object? sender, EventArgs e) => ApplyFieldFilter(a => a.Dokumente.Count > 0, null, "mit Briefen");
     private void AdressenOhneBriefToolStripMenuItem_Click(object? sender, EventArgs e) => ApplyFieldFilter(a => a.Dokumente.Count == 0, null, "ohne Briefe");
-    private async void PhotoPlusFilterToolStripMenuItem_Click(object? sender, EventArgs e) { await LoadPhotosAsync(); ApplyFieldFilter(a => a.Foto?.Fotodaten is { Length: > 0 }, c => Has(c.PhotoUrl), "mit Bild"); }
-    private async void PhotoMinusFilterToolStripMenuItem_Click(object? sender, EventArgs e) { await LoadPhotosAsync(); ApplyFieldFilter(a => a.Foto?.Fotodaten is not { Length: > 0 }, c => !Has(c.PhotoUrl), "ohne Bild"); }
+    private void PhotoPlusFilterToolStripMenuItem_Click(object? sender, EventArgs e) { LoadPhotos(); ApplyFieldFilter(a => a.Foto?.Fotodaten is { Length: > 0 }, c => Has(c.PhotoUrl), "mit Bild"); }
+    private void PhotoMinusFilterToolStripMenuItem_Click(object? sender, EventArgs e) { LoadPhotos(); ApplyFieldFilter(a => a.Foto?.Fotodaten is not { Length: > 0 }, c => !Has(c.PhotoUrl), "ohne Bild"); }
     private void MailPlusFilterToolStripMenuItem_Click(object? sender, EventArgs e) => ApplyFieldFilter(a => Has(a.Mail1) || Has(a.Mail2), c => Has(c.Mail1) || Has(c.Mail2), "mit E-Mail-Adresse");
     private void MailMinusFilterToolStripMenuItem_Click(object? sender, EventArgs e) => ApplyFieldFilter(a => !Has(a.Mail1) && !Has(a.Mail2), c => !Has(c.Mail1) && !Has(c.Mail2), "ohne E-Mail-Adresse");
     private void TelephonePlusFilterToolStripMenuItem_Click(object? sender, EventArgs e) => ApplyFieldFilter(a => Has(a.Telefon1) || Has(a.Telefon2), c => Has(c.Telefon1) || Has(c.Telefon2), "mit Telefonnummer");
@@ -248,13 +248,14 @@ public partial class FrmAdressen
         => ApplyFieldFilter(a => a.LastModified?.ToLocalTime() >= cutoff, c => c.LastModified?.ToLocalTime() >= cutoff, statusText);
 
     /// <summary>
-    /// Photos are loaded on demand; the photo filters need them for every address.
+    /// Photos are loaded on demand; the photo filters need them for every address. Loaded
+    /// synchronously: EF Core's asynchronous queries fail under Mono (two ValueTask types meet).
     /// </summary>
-    private async Task LoadPhotosAsync()
+    private void LoadPhotos()
     {
         if (tabControl.SelectedTab != addressTabPage || _context == null) return;
         var ids = _context.Adressen.Local.Where(a => a.Id > 0 && a.Foto == null).Select(a => a.Id).ToList();
-        if (ids.Count > 0) await _context.Adressen.Where(a => ids.Contains(a.Id)).Include(a => a.Foto).LoadAsync();
+        if (ids.Count > 0) _context.Adressen.Where(a => ids.Contains(a.Id)).Include(a => a.Foto).Load();
     }
 
     #endregion

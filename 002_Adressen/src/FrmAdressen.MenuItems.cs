@@ -171,6 +171,9 @@ namespace Adressen
                 // Binding and layout are resumed in the finally block so an exception inside the
                 // filter still leaves the grid drawing and bound.
                 if (cm != null) cm.ResumeBinding();
+                // Mono's ResumeBinding pushes nothing, so the edit boxes would keep the record shown
+                // before the filter; a reset binds them to the new current one.
+                bs.ResetBindings(false);
                 dgv.ResumeLayout();
                 // The selection is restored only when a positive index was passed; index 0 keeps
                 // the first-row selection made above.

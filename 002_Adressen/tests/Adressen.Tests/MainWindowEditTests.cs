@@ -1,0 +1,178 @@
+using Microsoft.EntityFrameworkCore;
+
+namespace Adressen.Tests;
+
+public class MainWindowEditTests
+{
+    /// <summary>
+    /// Four addresses: "Alpha" has every field, a photo, a letter and was changed today; "Beta" only a
+    /// name (changed 3 days ago); "Gamma" a post-box address, Telefon2 and Mail2 (20 days ago); "Delta"
+    /// nothing (60 days ago).
+    /// </summary>
+    private static string BuildDatabase(MainWindow w, string name = "Vier.adb")
+    {
+        string path = w.DbPath(name);
+        w.Call("CreateNewDatabase", path, false);
+        using (var context = new AdressenDbContext(path))
+        {
+            context.Adressen.AddRange(
+                new Adresse
+                {
+                    Nachname = "Alpha", Vorname = "Anna", Firma = "Alpha GmbH", Strasse = "Weg 1", PLZ = "50667", Ort = "Köln",
+                    Mail1 = "anna@alpha.de", Telefon1 = "0221 1", Mobil = "0170 1", Fax = "0221 2", Internet = "alpha.de",
+                    Geburtstag = new DateOnly(1980, 1, 2), Foto = new Foto { Fotodaten = [1, 2, 3] },
+                    Dokumente = [new Dokument { Dateipfad = "/tmp/brief.odt" }]
+                },
+                new Adresse { Nachname = "Beta", Vorname = "Bernd" },
+                new Adresse { Nachname = "Gamma", Postfach = "12 34", PLZ = "80331", Ort = "München", Telefon2 = "089 3", Mail2 = "g@gamma.de" },
+                new Adresse { Nachname = "Delta" });
+            context.SaveChanges();
+            foreach (var (who, days) in new[] { ("Beta", 3), ("Gamma", 20), ("Delta", 60) })
+                context.Database.ExecuteSqlRaw("UPDATE Adressen SET LastModified = {0} WHERE Nachname = {1}", DateTime.UtcNow.AddDays(-days), who);
+        }
+        Microsoft.Data.Sqlite.SqliteConnection.ClearAllPools();
+        return path;
+    }
+
+    private static List<string> Shown(MainWindow w)
+        => w.AddressGrid.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow).Select(r => ((Adresse)r.DataBoundItem).Nachname!).ToList();
+
+    private static void Open(MainWindow w, string path)
+    {
+        w.Call("ConnectSQLDatabaseAsync", path);
+        MainWindow.Pump(300);
+    }
+
+    private static void Search(MainWindow w, string text)
+    {
+        var box = w.Get<ToolStripTextBox>("searchTSTextBox");
+        box.Focus();
+        MainWindow.Pump();
+        box.Text = text;
+        MainWindow.Pump(500);
+    }
+
+    [Fact]
+    public void OpenDatabase_ShowsItsAddresses_AndF12SwitchesBack()
+    {
+        using var w = new MainWindow();
+        string four = BuildDatabase(w);
+        Open(w, four);
+        Assert.Equal(["Alpha", "Beta", "Delta", "Gamma"], Shown(w).OrderBy(n => n));
+        Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
+        Assert.Contains("Vier.adb", w.Form.Text);
+        Assert.Equal("4 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
+
+        w.OpenNewDatabase();
+        Assert.Equal(["Mustermann"], Shown(w));
+        w.Call("HandleSwitchDatabaseAsync", w.DbPath());
+        MainWindow.Pump(300);
+        Assert.Equal(4, Shown(w).Count);
+        Assert.Contains("Vier.adb", w.Form.Text);
+    }
+
+    [Fact]
+    public void Delete_ThenRejectChanges_BringsTheAddressBack()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        w.Addresses.Position = w.Addresses.IndexOf(w.Addresses.Cast<Adresse>().Single(a => a.Nachname == "Beta"));
+        MainWindow.Pump(300);
+
+        w.Answer("Ja");
+        w.Click("DeleteTSButton_Click");
+        Assert.DoesNotContain("Beta", Shown(w));
+        Assert.Equal(3, Shown(w).Count);
+        Assert.EndsWith("*", w.Form.Text);
+
+        w.Answer("Änderungen verwerfen");
+        w.Click("RejectChangesToolStripMenuItem_Click");
+        Assert.Contains("Beta", Shown(w));
+        Assert.Equal(4, Shown(w).Count);
+        Assert.False(w.Form.Text.EndsWith("*"));
+        Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
+    }
+
+    [Fact]
+    public void GlobalSearch_ShowsOnlyMatches_AndClearingShowsAll()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+
+        Search(w, "köln");
+        Assert.Equal(["Alpha"], Shown(w));
+        Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
+
+        Search(w, "de m");
+        Assert.Equal(["Alpha", "Gamma"], Shown(w).OrderBy(n => n));
+
+        Search(w, "");
+        Assert.Equal(4, Shown(w).Count);
+    }
+
+    [Theory]
+    [InlineData("AdressenMitBriefToolStripMenuItem_Click", 1)]
+    [InlineData("AdressenOhneBriefToolStripMenuItem_Click", 3)]
+    [InlineData("PhotoPlusFilterToolStripMenuItem_Click", 1)]
+    [InlineData("PhotoMinusFilterToolStripMenuItem_Click", 3)]
+    [InlineData("MailPlusFilterToolStripMenuItem_Click", 2)]
+    [InlineData("MailMinusFilterToolStripMenuItem_Click", 2)]
+    [InlineData("TelephonePlusFilterToolStripMenuItem_Click", 2)]
+    [InlineData("TelephoneMinusFilterToolStripMenuItem_Click", 2)]
+    [InlineData("MobilePlusFilterToolStripMenuItem_Click", 1)]
+    [InlineData("MobileMinusFilterToolStripMenuItem_Click", 3)]
+    [InlineData("FaxPlusFilterToolStripMenuItem_Click", 1)]
+    [InlineData("FaxMinusFilterToolStripMenuItem_Click", 3)]
+    [InlineData("InternetPlusToolStripMenuItem_Click", 1)]
+    [InlineData("InternetMinusToolStripMenuItem_Click", 3)]
+    [InlineData("CompanyPlusFilterToolStripMenuItem_Click", 1)]
+    [InlineData("CompanyMinusFilterToolStripMenuItem_Click", 3)]
+    [InlineData("DatePlusFilterMenuItem_Click", 1)]
+    [InlineData("DateMinusFilterMenuItem_Click", 3)]
+    [InlineData("AddressCompletePlusToolStripMenuItem_Click", 2)]
+    [InlineData("AddressCompleteMinusToolStripMenuItem_Click", 2)]
+    [InlineData("TodayModifiedToolStripMenuItem_Click", 1)]
+    [InlineData("ModifiedLast7DaysToolStripMenuItem_Click", 2)]
+    [InlineData("ModifiedLast30DaysToolStripMenuItem_Click", 3)]
+    public void FilterMenu_ShowsOnlyMatches_AndRemovingTheFilterShowsAll(string handler, int expected)
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+
+        w.Click(handler);
+        Assert.Equal(expected, Shown(w).Count);
+        Assert.StartsWith($"{expected}/4 Adressen (", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
+        Assert.True(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
+        Assert.Equal(Shown(w)[0], w.Get<TextBox>("tbNachname").Text);
+
+        w.Click("FilterRemoveToolStripMenuItem_Click");
+        Assert.Equal(4, Shown(w).Count);
+        Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
+        Assert.Equal("4 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
+        Assert.Equal(((Adresse)w.Addresses.Current).Nachname, w.Get<TextBox>("tbNachname").Text);
+    }
+
+    [Fact]
+    public void Duplicate_IsSavedAsANewRow_WithItsPhoto()
+    {
+        using var w = new MainWindow();
+        string path = BuildDatabase(w);
+        Open(w, path);
+        w.Addresses.Position = w.Addresses.IndexOf(w.Addresses.Cast<Adresse>().Single(a => a.Nachname == "Alpha"));
+        MainWindow.Pump(300);
+
+        w.Click("CopyTSButton_Click");
+        Assert.Equal(2, Shown(w).Count(n => n == "Alpha"));
+        var copy = (Adresse)w.Addresses.Current;
+        Assert.Equal(0, copy.Id);
+        Assert.EndsWith("*", w.Form.Text);
+
+        w.Click("SaveTSButton_Click");
+        Assert.False(w.Form.Text.EndsWith("*"), string.Join(";", w.DialogTexts));
+        using var context = new AdressenDbContext(path);
+        var rows = context.Adressen.Include(a => a.Foto).Where(a => a.Nachname == "Alpha").ToList();
+        Assert.Equal(2, rows.Select(a => a.Id).Distinct().Count());
+        Assert.All(rows, a => Assert.Equal(new byte[] { 1, 2, 3 }, a.Foto!.Fotodaten));
+        Assert.All(rows, a => Assert.Equal("Köln", a.Ort));
+    }
+}
