@@ -480,7 +480,11 @@ public partial class FrmAdressen : Form
         if (contactToSave == null || _originalContactSnapshot == null)
             return;
 
-        // EndEdit commits pending binding values before the comparison with the snapshot.
+        // EndEdit commits pending binding values before the comparison with the snapshot. Mono's
+        // EndEdit does not pull them from the controls, so the box still being typed in (Ctrl+S)
+        // is written first.
+        foreach (Binding binding in contactBSource.CurrencyManager.Bindings)
+            if (binding.DataSourceUpdateMode != DataSourceUpdateMode.Never) binding.WriteValue();
         contactBSource.EndEdit();
 
         var changedFields = contactToSave.GetChangedFields(_originalContactSnapshot);

@@ -512,6 +512,9 @@ namespace Adressen
                 duplicateToolStripMenuItem.Enabled = false;
                 btnEditContact.Visible = true;
 
+                // The loader returns early while _isFiltering is set, so it is cleared before the
+                // first contact's details are loaded.
+                _isFiltering = false;
                 if (hasRows)
                 {
                     contactDGV.ClearSelection();

@@ -78,7 +78,10 @@ public class Adresse : IContactEntity
             Anrede, Praefix, Vorname, Zwischenname, Nachname, Nickname, Suffix, Firma, Position, Strasse, Postfach,
             PLZ, Ort, Land, Betreff, Grussformel, Schlussformel, Geburtstag?.ToString("dd.MM.yyyy", CultureInfo.InvariantCulture),
             Mail1, Mail2, Telefon1, Telefon2, Mobil, Fax, Internet, Notizen
-        }.Concat(Gruppen.Select(g => g.Name)).Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
+        }.Concat(Gruppen.Select(g => g.Name))
+        // Phone numbers also in digits only, so a caller's number (FRITZ!Box) finds them.
+        .Concat(new[] { Telefon1, Telefon2, Mobil, Fax }.Select(n => Utils.NormalizePhoneNumber(n ?? string.Empty)))
+        .Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
 
     /// <summary>The database key, or for an address not yet stored a key of this object.</summary>
     [NotMapped]

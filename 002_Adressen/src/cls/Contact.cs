@@ -81,7 +81,10 @@ public class Contact : IContactEntity, ICloneable
     [NotMapped]
     public string SearchText => _searchText ??= string.Join(" ", DataProperties
         .Select(p => p.GetValue(this) is DateOnly d ? d.ToString("dd.MM.yyyy", CultureInfo.InvariantCulture) : p.GetValue(this) as string)
-        .Concat(GroupNames).Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
+        .Concat(GroupNames)
+        // Phone numbers also in digits only, so a caller's number (FRITZ!Box) finds them.
+        .Concat(new[] { Telefon1, Telefon2, Mobil, Fax }.Select(n => Utils.NormalizePhoneNumber(n ?? string.Empty)))
+        .Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
 
     /// <summary>Drops the cached <see cref="SearchText"/> (after changes the setters do not see, e.g. in GroupNames).</summary>
     public void ResetSearchCache() => _searchText = null;
