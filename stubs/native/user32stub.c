@@ -2,10 +2,11 @@
  * Stand-in for user32.dll and winspool.drv, which do not exist on Linux (Mono maps neither).
  * Exports the functions the program's NativeMethods (002_Adressen/src/cls/NativeMethods.cs), LibreHelper
  * (001_part/src/Program.cs) and the Termine form (src/WindowsApplication1/Form2.vb) declare, answering as a
- * Windows desktop would on which no other program has a window:
- *   - EnumWindows enumerates nothing; window text, class name, visibility and owner process of any handle are
- *     empty / FALSE / 0; GetActiveWindow gives NULL; SendMessage answers 0; SetForegroundWindow, SetWindowPos
- *     and ShowWindow find no such window (FALSE / "was hidden").
+ * Windows desktop would on which no other program but the stand-in office has a window:
+ *   - EnumWindows enumerates nothing but, while the office of the UNO stand-in (stubs/Uno) has a document open,
+ *     its Writer window (title and visibility; SetForegroundWindow finds it); window text, class name,
+ *     visibility and owner process of any other handle are empty / FALSE / 0; GetActiveWindow gives NULL;
+ *     SendMessage answers 0; SetWindowPos and ShowWindow find no such window (FALSE / "was hidden").
  *   - RegisterHotKey / UnregisterHotKey keep a real table: a key combination can be held by one (window, id)
  *     at a time, a second registration of it fails, unregistering an unknown (window, id) fails.
  *   - SetCursorPos moves the X pointer of $DISPLAY (libX11 loaded at run time); FALSE without a display.
@@ -17,6 +18,7 @@
 #include <dlfcn.h>
 #include <pthread.h>
 #include <stdint.h>
+#include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
 
@@ -30,7 +32,83 @@ typedef intptr_t LRESULT;
 typedef uint16_t WCHAR;
 typedef BOOL (*WNDENUMPROC)(HWND hWnd, LPARAM lParam);
 
-/* ---- windows: no window of another program exists ---- */
+/* ---- the office of the UNO stand-in (stubs/Uno): its Writer window ----
+ * While that office has a document open (the JSON file named by ADRESSEN_UNO_STANDIN, else UnoStandIn.json in
+ * the temp folder, exists), the desktop shows one window: handle "WindowHandle" (1 when 0), visible, titled
+ * "<Title> – LibreOffice Writer" as LibreOffice titles it. */
+
+#define TITLE_CAPACITY 512
+
+/* Reads the window from the stand-in's file; returns its handle, or 0 when no document is open. */
+static HWND office_window(WCHAR *title, int capacity)
+{
+    const char *path = getenv("ADRESSEN_UNO_STANDIN");
+    char fallback[1024];
+    if (path == NULL || path[0] == 0)
+    {
+        const char *tmp = getenv("TMPDIR");
+        if (tmp == NULL || tmp[0] == 0) tmp = "/tmp";
+        size_t length = strlen(tmp);
+        snprintf(fallback, sizeof fallback, "%s%sUnoStandIn.json", tmp, tmp[length - 1] == '/' ? "" : "/");
+        path = fallback;
+    }
+    FILE *file = fopen(path, "rb");
+    if (file == NULL) return 0;
+    char *json = malloc(65536);
+    if (json == NULL) { fclose(file); return 0; }
+    size_t size = fread(json, 1, 65535, file);
+    fclose(file);
+    json[size] = 0;
+
+    long long handle = 0;
+    const char *field = strstr(json, "\"WindowHandle\"");
+    if (field != NULL && (field = strchr(field, ':')) != NULL) handle = strtoll(field + 1, NULL, 10);
+
+    /* The title: a JSON string in UTF-8 (escapes \" \\ \/ \uXXXX), written as UTF-16. */
+    static const char suffix[] = " \xE2\x80\x93 LibreOffice Writer";
+    int n = 0;
+    const char *c = strstr(json, "\"Title\"");
+    if (c != NULL && (c = strchr(c + 7, '"')) != NULL)
+    {
+        for (c++; *c != 0 && *c != '"' && n < capacity - (int)sizeof suffix; n++)
+        {
+            unsigned int code = (unsigned char)*c++;
+            if (code == '\\')
+            {
+                char escaped = *c++;
+                if (escaped == 'u')
+                {
+                    char hex[5] = { c[0], c[1], c[2], c[3], 0 };
+                    code = (unsigned int)strtoul(hex, NULL, 16);
+                    c += 4;
+                }
+                else code = escaped == 'n' ? '\n' : escaped == 't' ? '\t' : (unsigned char)escaped;
+            }
+            else if (code >= 0xE0) { code = ((code & 0x0F) << 12) | ((c[0] & 0x3F) << 6) | (c[1] & 0x3F); c += 2; }
+            else if (code >= 0xC0) { code = ((code & 0x1F) << 6) | (c[0] & 0x3F); c += 1; }
+            title[n] = (WCHAR)code;
+        }
+    }
+    free(json);
+    /* The suffix is ASCII but for the en dash. */
+    for (const char *s = suffix; *s != 0; s++)
+    {
+        if ((unsigned char)*s == 0xE2) { title[n++] = 0x2013; s += 2; }
+        else title[n++] = (WCHAR)*s;
+    }
+    title[n] = 0;
+    return handle != 0 ? (HWND)handle : 1;
+}
+
+static int office_title(HWND hWnd, WCHAR *title)
+{
+    if (hWnd == 0 || office_window(title, TITLE_CAPACITY) != hWnd) return -1;
+    int n = 0;
+    while (title[n] != 0) n++;
+    return n;
+}
+
+/* ---- windows: no window of another program exists but the office's ---- */
 
 EXPORT LRESULT SendMessageW(HWND hWnd, unsigned int msg, WPARAM wParam, LPARAM lParam)
 {
@@ -40,8 +118,8 @@ EXPORT LRESULT SendMessageW(HWND hWnd, unsigned int msg, WPARAM wParam, LPARAM l
 
 EXPORT BOOL SetForegroundWindow(HWND hWnd)
 {
-    (void)hWnd;
-    return 0;
+    WCHAR title[TITLE_CAPACITY];
+    return office_title(hWnd, title) >= 0;
 }
 
 EXPORT HWND GetActiveWindow(void)
@@ -64,27 +142,35 @@ EXPORT BOOL ShowWindow(HWND hWnd, int nCmdShow)
 
 EXPORT BOOL EnumWindows(WNDENUMPROC lpEnumFunc, LPARAM lParam)
 {
-    (void)lpEnumFunc; (void)lParam;
+    WCHAR title[TITLE_CAPACITY];
+    HWND office = office_window(title, TITLE_CAPACITY);
+    if (office != 0) lpEnumFunc(office, lParam);
     return 1;
 }
 
 EXPORT BOOL IsWindowVisible(HWND hWnd)
 {
-    (void)hWnd;
-    return 0;
+    WCHAR title[TITLE_CAPACITY];
+    return office_title(hWnd, title) >= 0;
 }
 
 EXPORT int GetWindowTextLengthW(HWND hWnd)
 {
-    (void)hWnd;
-    return 0;
+    WCHAR title[TITLE_CAPACITY];
+    int length = office_title(hWnd, title);
+    return length < 0 ? 0 : length;
 }
 
 EXPORT int GetWindowTextW(HWND hWnd, WCHAR *lpString, int nMaxCount)
 {
-    (void)hWnd;
-    if (lpString != NULL && nMaxCount > 0) lpString[0] = 0;
-    return 0;
+    WCHAR title[TITLE_CAPACITY];
+    int length = office_title(hWnd, title);
+    if (lpString == NULL || nMaxCount <= 0) return 0;
+    if (length < 0) length = 0;
+    if (length > nMaxCount - 1) length = nMaxCount - 1;
+    memcpy(lpString, title, (size_t)length * sizeof(WCHAR));
+    lpString[length] = 0;
+    return length;
 }
 
 EXPORT int GetClassNameW(HWND hWnd, WCHAR *lpClassName, int nMaxCount)

@@ -73,6 +73,60 @@ public sealed class MainWindowLettersTests : IDisposable
     }
 
     [Fact]
+    public void Serienbrief_WithLibreOffice_WritesTheBaseFileBesideTheCsv()
+    {
+        using var office = new LibreOfficeInstallPath(_folder);
+        using var w = Open(word: false);
+        w.Answer("Schließen");
+        DateTime start = DateTime.UtcNow.AddSeconds(-2);
+
+        w.Click("SerienbriefToolStripMenuItem_Click");
+        WaitFor(() => w.DialogTexts.Count > 0);
+
+        string odb = Path.Combine(Path.GetTempPath(), "Adressen_Serienbrief", "Serienbrief.odb");
+        Assert.Contains(w.DialogTexts, t => t.Contains("1 Adressen wurden in der Datenbankdatei gespeichert:\n" + odb));
+        Assert.Contains("\"Mustermann\"", File.ReadAllText(Path.Combine(Path.GetDirectoryName(odb)!, "Adressen.csv")));
+        Assert.True(File.GetLastWriteTimeUtc(odb) > start);
+    }
+
+    [Fact]
+    public void CtrlW_WithLibreOffice_RunsLibreHelperOnTheOpenWriterDocument()
+    {
+        string writerFile = Path.Combine(_folder, "writer.json");
+        File.WriteAllText(writerFile, """{"Title":"Brief.odt","WindowHandle":4242,"Bookmarks":{"ANSCHRIFT":"","Nachname":""}}""");
+        Environment.SetEnvironmentVariable("ADRESSEN_UNO_STANDIN", writerFile);
+        using var office = new LibreOfficeInstallPath(_folder);
+        using var w = Open(word: false);
+        // The program as built, with LibreHelper\LibreOffice.exe beside it (the test host runs elsewhere).
+        FieldInfo appPath = typeof(FrmAdressen).GetField("appPath", BindingFlags.Static | BindingFlags.NonPublic)!;
+        object hostPath = appPath.GetValue(null)!;
+        appPath.SetValue(null, Path.Combine(AppContext.BaseDirectory.Replace(Path.Combine("tests", "Adressen.Tests") + "/", ""), "Adressen.exe"));
+        try
+        {
+            w.Click("WordTSButton_Click");
+            WaitFor(() => File.ReadAllText(writerFile).Contains("Mustermann"), 30000);
+        }
+        finally
+        {
+            appPath.SetValue(null, hostPath);
+            Environment.SetEnvironmentVariable("ADRESSEN_UNO_STANDIN", null);
+        }
+
+        Assert.Empty(w.DialogTexts);
+        Assert.Equal(Anschrift.Replace('\v', '\n'), (string?)JObject.Parse(File.ReadAllText(writerFile))["Bookmarks"]!["ANSCHRIFT"]);
+    }
+
+    [Fact]
+    public void CtrlW_WithLibreOfficeNotInstalled_SaysSoAndStartsNothing()
+    {
+        using var w = Open(word: false);
+
+        w.Click("WordTSButton_Click");
+
+        Assert.Equal(["LibreOffice fehlt | LibreOffice Writer wurde nicht gefunden. Bitte installiere es."], w.DialogTexts);
+    }
+
+    [Fact]
     public void WordHelp_F11_NamesTheBookmarks()
     {
         using var w = Open(word: null);
@@ -106,4 +160,22 @@ public sealed class MainWindowLettersTests : IDisposable
         Assert.Equal(Anschrift.Replace("\v", Environment.NewLine), recipient);
         Assert.Empty(Application.OpenForms.OfType<Adressen.frm.FrmPrintSetting>());
     }
+}
+
+/// <summary>
+/// LibreOffice's install path in the registry, as its setup writes it. Mono keeps the registry in files that
+/// every process of the machine shares; this test run gets its own (set before the registry's first use).
+/// </summary>
+internal sealed class LibreOfficeInstallPath : IDisposable
+{
+    [System.Runtime.CompilerServices.ModuleInitializer]
+    internal static void UseOwnRegistry() => Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(AppContext.BaseDirectory, "registry"));
+
+    public LibreOfficeInstallPath(string folder)
+    {
+        using var key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\LibreOffice\UNO\InstallPath");
+        key.SetValue(null, folder);
+    }
+
+    public void Dispose() => Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\LibreOffice");
 }
