@@ -22,10 +22,10 @@ public sealed class MainWindowLettersTests : IDisposable
         try { Directory.Delete(_folder, true); } catch { }
     }
 
-    private static MainWindow Open(bool? word, string extra = "")
+    private static MainWindow Open(bool? word)
     {
         string choice = word == null ? "" : $",\"WordProcessorProgram\":{word.Value.ToString().ToLowerInvariant()}";
-        var w = new MainWindow(settingsJson: "{\"UpdateIndex\":3" + choice + extra + "}");
+        var w = new MainWindow(settingsJson: "{\"UpdateIndex\":3" + choice + "}");
         w.OpenNewDatabase();
         return w;
     }
@@ -39,7 +39,7 @@ public sealed class MainWindowLettersTests : IDisposable
     // The address block of the new database's sample record, lines separated by Word's line break.
     private const string Anschrift = "Herrn Dr. Max Mustermann\vLanger Weg 144\v01234 Entenhausen";
 
-    private JObject WordDocument(int index = 0) => (JObject)JObject.Parse(File.ReadAllText(_wordFile))["Documents"]![index]!;
+    private JObject WordDocument() => (JObject)JObject.Parse(File.ReadAllText(_wordFile))["Documents"]![0]!;
 
     [Fact]
     public void CtrlW_WithWord_FillsTheBookmarksOfTheActiveDocument()
@@ -60,7 +60,7 @@ public sealed class MainWindowLettersTests : IDisposable
     {
         File.WriteAllText(_wordFile, """{"Documents":[]}""");
         using var w = Open(word: true);
-        w.Answer("Cancel", "Weiter");
+        w.Answer("Cancel", "Weiter"); // no main document chosen: a new one
 
         w.Click("SerienbriefToolStripMenuItem_Click");
         WaitFor(() => File.ReadAllText(_wordFile).Contains("MailMergeDataSource\": \""));
@@ -76,12 +76,12 @@ public sealed class MainWindowLettersTests : IDisposable
     public void Serienbrief_WithLibreOffice_WritesTheBaseFileBesideTheCsv()
     {
         using var office = new LibreOfficeInstallPath(_folder);
-        using var w = Open(word: false);
-        w.Answer("Schließen");
+        using var w = Open(word: null);
+        w.Answer("LibreOffice", "Schließen");
         DateTime start = DateTime.UtcNow.AddSeconds(-2);
 
         w.Click("SerienbriefToolStripMenuItem_Click");
-        WaitFor(() => w.DialogTexts.Count > 0);
+        WaitFor(() => w.DialogTexts.Count == 2);
 
         string odb = Path.Combine(Path.GetTempPath(), "Adressen_Serienbrief", "Serienbrief.odb");
         Assert.Contains(w.DialogTexts, t => t.Contains("1 Adressen wurden in der Datenbankdatei gespeichert:\n" + odb));
@@ -117,7 +117,7 @@ public sealed class MainWindowLettersTests : IDisposable
     }
 
     [Fact]
-    public void CtrlW_WithLibreOfficeNotInstalled_SaysSoAndStartsNothing()
+    public void CtrlW_WithLibreOfficeNotInstalled_SaysSo()
     {
         using var w = Open(word: false);
 
@@ -127,13 +127,18 @@ public sealed class MainWindowLettersTests : IDisposable
     }
 
     [Fact]
-    public void WordHelp_F11_NamesTheBookmarks()
+    public void WordHelp_F11_NamesTheBookmarksAndOpensTheSettings()
     {
         using var w = Open(word: null);
+        w.Answer("Einstellungen", "Abbrechen");
 
         w.Click("WordHelpToolStripMenuItem_Click");
+        WaitFor(() => w.DialogTexts.Count == 2);
 
-        Assert.Contains(w.DialogTexts, t => t.Contains("ANSCHRIFT") && t.Contains("Grussformel"));
+        Assert.Contains("ANSCHRIFT", w.DialogTexts[0]);
+        Assert.Contains("Grussformel", w.DialogTexts[0]);
+        Assert.Contains("Farbschema", w.DialogTexts[1]);
+        Assert.Empty(Application.OpenForms.OfType<Adressen.frm.FrmProgSettings>());
     }
 
     [Fact]
