@@ -141,6 +141,9 @@ namespace Adressen {
                             dbRow.Foto.Id = 0;
                         int newIndex = Utils.GetAddressInsertIndex(this.addressBSource, dbRow);
                         this.addressBSource.Insert(newIndex, dbRow);
+                        // The local list starts tracking the address alone; its photo is added here.
+                        if(dbRow.Foto != null)
+                            this._context.Add(dbRow.Foto);
                         this.addressBSource.Position = newIndex;
                         if(this.addressDGV.RowCount > 0 && newIndex < this.addressDGV.RowCount) {
                             // Scroll 2 rows above for context
@@ -154,7 +157,9 @@ namespace Adressen {
                             if(firstCol != null)
                                 this.addressDGV.CurrentCell = this.addressDGV.Rows[newIndex].Cells[firstCol.Index];
                         }
-                        this.saveTSButton.Enabled = true;
+                        // The copy is only tracked as Added, which raises no state change, so the
+                        // title's "*" that saving reads is set here.
+                        this.UpdateSaveButton();
                         this.cbAnrede.Focus();
                     }
                 }
@@ -192,11 +197,11 @@ namespace Adressen {
                         if(string.IsNullOrWhiteSpace(gName) || gName == "★")
                             continue;
                         // Groups added earlier in this session are found first in Local,
-                        // case-insensitively by ordinal; after that the set is queried with a
-                        // culture-aware comparison. With no context, every name becomes a new
+                        // case-insensitively by ordinal; after that the set is queried by name (the
+                        // column ignores case). With no context, every name becomes a new
                         // Gruppe that is not added to any set.
                         Gruppe? gruppe = this._context?.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase))
-                            ?? this._context?.Gruppen.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.CurrentCultureIgnoreCase));
+                            ?? this._context?.Gruppen.FirstOrDefault(g => g.Name == gName);
                         if(gruppe == null) {
                             gruppe = new Gruppe { Name = gName };
                             this._context?.Gruppen.Add(gruppe);

@@ -480,7 +480,11 @@ public partial class FrmAdressen : Form
         if (contactToSave == null || _originalContactSnapshot == null)
             return;
 
-        // EndEdit commits pending binding values before the comparison with the snapshot.
+        // EndEdit commits pending binding values before the comparison with the snapshot. Mono's
+        // EndEdit does not pull them from the controls, so the box still being typed in (Ctrl+S)
+        // is written first.
+        foreach (Binding binding in contactBSource.CurrencyManager.Bindings)
+            if (binding.DataSourceUpdateMode != DataSourceUpdateMode.Never) binding.WriteValue();
         contactBSource.EndEdit();
 
         var changedFields = contactToSave.GetChangedFields(_originalContactSnapshot);
@@ -603,6 +607,8 @@ public partial class FrmAdressen : Form
                 object newItem = addressBSource.AddNew();
 
                 addressBSource.EndEdit();
+                // Mono's BindingSource.EndEdit does not commit the new row to the list (and so to EF).
+                (addressBSource.List as System.ComponentModel.ICancelAddNew)?.EndNew(addressBSource.IndexOf(newItem));
 
                 int index = addressBSource.IndexOf(newItem);
 
@@ -675,6 +681,7 @@ public partial class FrmAdressen : Form
                     object newItem = addressBSource.AddNew();
 
                     addressBSource.EndEdit();
+                    (addressBSource.List as System.ComponentModel.ICancelAddNew)?.EndNew(addressBSource.IndexOf(newItem));
 
                     SelectNewRow(addressBSource, addressDGV, newItem);
                 }

@@ -3,7 +3,6 @@
 // Built on the served Google.Apis (BaseClientService, ClientServiceRequest<T>) from the REST shape of the People API
 // v1, so every call goes over HTTP to BaseUri and a failed call comes back as GoogleApiException.
 using System.Collections.Generic;
-using Google.Apis.Discovery;
 using Google.Apis.PeopleService.v1.Data;
 using Google.Apis.Requests;
 using Google.Apis.Services;
@@ -46,12 +45,12 @@ namespace Google.Apis.PeopleService.v1
 
         protected void AddPathParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = true, ParameterType = "path" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = true, ParameterType = "path" });
         }
 
         protected void AddQueryParameter(string name)
         {
-            RequestParameters.Add(name, new Parameter { Name = name, IsRequired = false, ParameterType = "query" });
+            RequestParameters.Add(name, new Google.Apis.Discovery.Parameter { Name = name, IsRequired = false, ParameterType = "query" });
         }
     }
 
@@ -298,7 +297,7 @@ namespace Google.Apis.PeopleService.v1
             public override string RestPath => "v1/contactGroups";
         }
 
-        /// <summary>Deletes a contact group; its contacts stay unless DeleteContacts is true.</summary>
+        /// <summary>Deletes a contact group; its contacts stay.</summary>
         public class DeleteRequest : PeopleServiceBaseServiceRequest<Empty>
         {
             public DeleteRequest(IClientService service, string resourceName) : base(service)
@@ -308,7 +307,6 @@ namespace Google.Apis.PeopleService.v1
             }
 
             [RequestParameter("resourceName", RequestParameterType.Path)] public virtual string ResourceName { get; private set; }
-            [RequestParameter("deleteContacts", RequestParameterType.Query)] public virtual bool? DeleteContacts { get; set; }
 
             public override string MethodName => "delete";
             public override string HttpMethod => "DELETE";
@@ -318,7 +316,6 @@ namespace Google.Apis.PeopleService.v1
             {
                 base.InitParameters();
                 AddPathParameter("resourceName");
-                AddQueryParameter("deleteContacts");
             }
         }
     }

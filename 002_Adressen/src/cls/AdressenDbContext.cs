@@ -57,10 +57,13 @@ public class AdressenDbContext : DbContext
 
     protected override void OnModelCreating(ModelBuilder modelBuilder)
     {
+        // Through the setters, so that loading and reverting also drop the cached SearchText.
+        modelBuilder.UsePropertyAccessMode(PropertyAccessMode.Property);
+
         // DateOnly is stored as TEXT "yyyy-MM-dd" (EF Core 3.1 knows no DateOnly).
         var dateConverter = new ValueConverter<DateOnly, string>(
             date => date.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),
-            text => DateOnly.ParseExact(text, "yyyy-MM-dd", CultureInfo.InvariantCulture));
+            text => DateOnly.ParseExact(text, "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.None));
 
         modelBuilder.Entity<Adresse>(entity =>
         {
@@ -211,11 +214,12 @@ public class AdressenDbContext : DbContext
         return base.SaveChanges(acceptAllChangesOnSuccess);
     }
 
+    /// <summary>
+    /// Saves synchronously: under Mono, EF Core 3.1's asynchronous save fails in Microsoft.Data.Sqlite's
+    /// BeginTransactionAsync (two ValueTask types meet).
+    /// </summary>
     public override Task<int> SaveChangesAsync(bool acceptAllChangesOnSuccess, CancellationToken cancellationToken = default)
-    {
-        StampModified();
-        return base.SaveChangesAsync(acceptAllChangesOnSuccess, cancellationToken);
-    }
+        => Task.FromResult(SaveChanges(acceptAllChangesOnSuccess));
 
     public override void Dispose()
     {

@@ -43,6 +43,9 @@ public class Contact : IContactEntity, ICloneable
     [GoogleField("homePage"), StringLength(500)] public string? Internet { get; set { field = value; _searchText = null; } }
     public string? Notizen { get; set { field = value; _searchText = null; } }
 
+    /// <summary>Birthday reminder (as <see cref="Adresse.Erinnerung"/>); kept only in this program, not at Google.</summary>
+    public bool Erinnerung { get; set; } = true;
+
     /// <summary>"people/c…" at Google; empty for a contact not yet created there.</summary>
     public string? ResourceName { get; set; }
 
@@ -69,7 +72,7 @@ public class Contact : IContactEntity, ICloneable
     {
         get
         {
-            var name = string.Join(" ", new[] { Vorname, Nachname }.Where(s => !string.IsNullOrWhiteSpace(s)));
+            var name = string.Join(" ", new[] { Vorname?.Trim(), Nachname?.Trim() }.Where(s => !string.IsNullOrEmpty(s)));
             return name.Length > 0 ? name : Firma ?? Mail1 ?? string.Empty;
         }
     }
@@ -78,7 +81,10 @@ public class Contact : IContactEntity, ICloneable
     [NotMapped]
     public string SearchText => _searchText ??= string.Join(" ", DataProperties
         .Select(p => p.GetValue(this) is DateOnly d ? d.ToString("dd.MM.yyyy", CultureInfo.InvariantCulture) : p.GetValue(this) as string)
-        .Concat(GroupNames).Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
+        .Concat(GroupNames)
+        // Phone numbers also in digits only, so a caller's number (FRITZ!Box) finds them.
+        .Concat(new[] { Telefon1, Telefon2, Mobil, Fax }.Select(n => Utils.NormalizePhoneNumber(n ?? string.Empty)))
+        .Where(s => !string.IsNullOrEmpty(s))).ToLowerInvariant();
 
     /// <summary>Drops the cached <see cref="SearchText"/> (after changes the setters do not see, e.g. in GroupNames).</summary>
     public void ResetSearchCache() => _searchText = null;

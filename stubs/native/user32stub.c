@@ -1,0 +1,290 @@
+/*
+ * Stand-in for user32.dll and winspool.drv, which do not exist on Linux (Mono maps neither).
+ * Exports the functions the program's NativeMethods (002_Adressen/src/cls/NativeMethods.cs), LibreHelper
+ * (001_part/src/Program.cs) and the Termine form (src/WindowsApplication1/Form2.vb) declare, answering as a
+ * Windows desktop would on which no other program but the stand-in office has a window:
+ *   - EnumWindows enumerates nothing but, while the office of the UNO stand-in (stubs/Uno) has a document open,
+ *     its Writer window (title and visibility; SetForegroundWindow finds it); window text, class name,
+ *     visibility and owner process of any other handle are empty / FALSE / 0; GetActiveWindow gives NULL;
+ *     SendMessage answers 0; SetWindowPos and ShowWindow find no such window (FALSE / "was hidden").
+ *   - RegisterHotKey / UnregisterHotKey keep a real table: a key combination can be held by one (window, id)
+ *     at a time, a second registration of it fails, unregistering an unknown (window, id) fails.
+ *   - SetCursorPos moves the X pointer of $DISPLAY (libX11 loaded at run time); FALSE without a display.
+ *   - SetDefaultPrinter (winspool.drv) sets the process's PRINTER variable, which CUPS takes as the default
+ *     printer of this process.
+ * Built by stubs/native/native.targets with gcc into the output folder as libuser32stub.so; the program's
+ * App.config maps user32.dll and winspool.drv to it (<dllmap>).
+ */
+#include <dlfcn.h>
+#include <pthread.h>
+#include <stdint.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+
+#define EXPORT __attribute__((visibility("default")))
+
+typedef int BOOL;
+typedef intptr_t HWND;
+typedef intptr_t LPARAM;
+typedef intptr_t WPARAM;
+typedef intptr_t LRESULT;
+typedef uint16_t WCHAR;
+typedef BOOL (*WNDENUMPROC)(HWND hWnd, LPARAM lParam);
+
+/* ---- the office of the UNO stand-in (stubs/Uno): its Writer window ----
+ * While that office has a document open (the JSON file named by ADRESSEN_UNO_STANDIN, else UnoStandIn.json in
+ * the temp folder, exists), the desktop shows one window: handle "WindowHandle" (1 when 0), visible, titled
+ * "<Title> – LibreOffice Writer" as LibreOffice titles it. */
+
+#define TITLE_CAPACITY 512
+
+/* Reads the window from the stand-in's file; returns its handle, or 0 when no document is open. */
+static HWND office_window(WCHAR *title, int capacity)
+{
+    const char *path = getenv("ADRESSEN_UNO_STANDIN");
+    char fallback[1024];
+    if (path == NULL || path[0] == 0)
+    {
+        const char *tmp = getenv("TMPDIR");
+        if (tmp == NULL || tmp[0] == 0) tmp = "/tmp";
+        size_t length = strlen(tmp);
+        snprintf(fallback, sizeof fallback, "%s%sUnoStandIn.json", tmp, tmp[length - 1] == '/' ? "" : "/");
+        path = fallback;
+    }
+    FILE *file = fopen(path, "rb");
+    if (file == NULL) return 0;
+    char *json = malloc(65536);
+    if (json == NULL) { fclose(file); return 0; }
+    size_t size = fread(json, 1, 65535, file);
+    fclose(file);
+    json[size] = 0;
+
+    long long handle = 0;
+    const char *field = strstr(json, "\"WindowHandle\"");
+    if (field != NULL && (field = strchr(field, ':')) != NULL) handle = strtoll(field + 1, NULL, 10);
+
+    /* The title: a JSON string in UTF-8 (escapes \" \\ \/ \uXXXX), written as UTF-16. */
+    static const char suffix[] = " \xE2\x80\x93 LibreOffice Writer";
+    int n = 0;
+    const char *c = strstr(json, "\"Title\"");
+    if (c != NULL && (c = strchr(c + 7, '"')) != NULL)
+    {
+        for (c++; *c != 0 && *c != '"' && n < capacity - (int)sizeof suffix; n++)
+        {
+            unsigned int code = (unsigned char)*c++;
+            if (code == '\\')
+            {
+                char escaped = *c++;
+                if (escaped == 'u')
+                {
+                    char hex[5] = { c[0], c[1], c[2], c[3], 0 };
+                    code = (unsigned int)strtoul(hex, NULL, 16);
+                    c += 4;
+                }
+                else code = escaped == 'n' ? '\n' : escaped == 't' ? '\t' : (unsigned char)escaped;
+            }
+            else if (code >= 0xE0) { code = ((code & 0x0F) << 12) | ((c[0] & 0x3F) << 6) | (c[1] & 0x3F); c += 2; }
+            else if (code >= 0xC0) { code = ((code & 0x1F) << 6) | (c[0] & 0x3F); c += 1; }
+            title[n] = (WCHAR)code;
+        }
+    }
+    free(json);
+    /* The suffix is ASCII but for the en dash. */
+    for (const char *s = suffix; *s != 0; s++)
+    {
+        if ((unsigned char)*s == 0xE2) { title[n++] = 0x2013; s += 2; }
+        else title[n++] = (WCHAR)*s;
+    }
+    title[n] = 0;
+    return handle != 0 ? (HWND)handle : 1;
+}
+
+static int office_title(HWND hWnd, WCHAR *title)
+{
+    if (hWnd == 0 || office_window(title, TITLE_CAPACITY) != hWnd) return -1;
+    int n = 0;
+    while (title[n] != 0) n++;
+    return n;
+}
+
+/* ---- windows: no window of another program exists but the office's ---- */
+
+EXPORT LRESULT SendMessageW(HWND hWnd, unsigned int msg, WPARAM wParam, LPARAM lParam)
+{
+    (void)hWnd; (void)msg; (void)wParam; (void)lParam;
+    return 0;
+}
+
+EXPORT BOOL SetForegroundWindow(HWND hWnd)
+{
+    WCHAR title[TITLE_CAPACITY];
+    return office_title(hWnd, title) >= 0;
+}
+
+EXPORT HWND GetActiveWindow(void)
+{
+    return 0;
+}
+
+EXPORT BOOL SetWindowPos(HWND hWnd, HWND hWndInsertAfter, int x, int y, int cx, int cy, unsigned int flags)
+{
+    (void)hWnd; (void)hWndInsertAfter; (void)x; (void)y; (void)cx; (void)cy; (void)flags;
+    return 0;
+}
+
+/* Returns whether the window was visible before: there is no such window, so it was not. */
+EXPORT BOOL ShowWindow(HWND hWnd, int nCmdShow)
+{
+    (void)hWnd; (void)nCmdShow;
+    return 0;
+}
+
+EXPORT BOOL EnumWindows(WNDENUMPROC lpEnumFunc, LPARAM lParam)
+{
+    WCHAR title[TITLE_CAPACITY];
+    HWND office = office_window(title, TITLE_CAPACITY);
+    if (office != 0) lpEnumFunc(office, lParam);
+    return 1;
+}
+
+EXPORT BOOL IsWindowVisible(HWND hWnd)
+{
+    WCHAR title[TITLE_CAPACITY];
+    return office_title(hWnd, title) >= 0;
+}
+
+EXPORT int GetWindowTextLengthW(HWND hWnd)
+{
+    WCHAR title[TITLE_CAPACITY];
+    int length = office_title(hWnd, title);
+    return length < 0 ? 0 : length;
+}
+
+EXPORT int GetWindowTextW(HWND hWnd, WCHAR *lpString, int nMaxCount)
+{
+    WCHAR title[TITLE_CAPACITY];
+    int length = office_title(hWnd, title);
+    if (lpString == NULL || nMaxCount <= 0) return 0;
+    if (length < 0) length = 0;
+    if (length > nMaxCount - 1) length = nMaxCount - 1;
+    memcpy(lpString, title, (size_t)length * sizeof(WCHAR));
+    lpString[length] = 0;
+    return length;
+}
+
+EXPORT int GetClassNameW(HWND hWnd, WCHAR *lpClassName, int nMaxCount)
+{
+    (void)hWnd;
+    if (lpClassName != NULL && nMaxCount > 0) lpClassName[0] = 0;
+    return 0;
+}
+
+EXPORT unsigned int GetWindowThreadProcessId(HWND hWnd, unsigned int *lpdwProcessId)
+{
+    (void)hWnd;
+    if (lpdwProcessId != NULL) *lpdwProcessId = 0;
+    return 0;
+}
+
+/* ---- hot keys: a real table, so a key combination is held once ---- */
+
+#define MAX_HOTKEYS 64
+
+struct hotkey
+{
+    HWND hWnd;
+    int id;
+    unsigned int modifiers;
+    unsigned int vk;
+};
+
+static struct hotkey hotkeys[MAX_HOTKEYS];
+static int hotkeyCount;
+static pthread_mutex_t hotkeyLock = PTHREAD_MUTEX_INITIALIZER;
+
+/* MOD_NOREPEAT (0x4000) does not change which key combination is meant. */
+#define MODIFIER_MASK 0x000F
+
+EXPORT BOOL RegisterHotKey(HWND hWnd, int id, unsigned int fsModifiers, unsigned int vk)
+{
+    BOOL result = 1;
+    pthread_mutex_lock(&hotkeyLock);
+    for (int i = 0; i < hotkeyCount; i++)
+    {
+        if (hotkeys[i].modifiers == (fsModifiers & MODIFIER_MASK) && hotkeys[i].vk == vk)
+            result = 0;
+    }
+    if (result && hotkeyCount == MAX_HOTKEYS)
+        result = 0;
+    if (result)
+    {
+        hotkeys[hotkeyCount].hWnd = hWnd;
+        hotkeys[hotkeyCount].id = id;
+        hotkeys[hotkeyCount].modifiers = fsModifiers & MODIFIER_MASK;
+        hotkeys[hotkeyCount].vk = vk;
+        hotkeyCount++;
+    }
+    pthread_mutex_unlock(&hotkeyLock);
+    return result;
+}
+
+EXPORT BOOL UnregisterHotKey(HWND hWnd, int id)
+{
+    BOOL result = 0;
+    pthread_mutex_lock(&hotkeyLock);
+    for (int i = 0; i < hotkeyCount; i++)
+    {
+        if (hotkeys[i].hWnd == hWnd && hotkeys[i].id == id)
+        {
+            hotkeys[i] = hotkeys[--hotkeyCount];
+            result = 1;
+            break;
+        }
+    }
+    pthread_mutex_unlock(&hotkeyLock);
+    return result;
+}
+
+/* ---- mouse pointer: moved on the X display ---- */
+
+typedef void *(*XOpenDisplayFn)(const char *);
+typedef int (*XCloseDisplayFn)(void *);
+typedef unsigned long (*XDefaultRootWindowFn)(void *);
+typedef int (*XWarpPointerFn)(void *, unsigned long, unsigned long, int, int, unsigned int, unsigned int, int, int);
+typedef int (*XFlushFn)(void *);
+
+EXPORT BOOL SetCursorPos(int x, int y)
+{
+    void *x11 = dlopen("libX11.so.6", RTLD_LAZY);
+    if (x11 == NULL) return 0;
+    XOpenDisplayFn openDisplay = (XOpenDisplayFn)dlsym(x11, "XOpenDisplay");
+    XCloseDisplayFn closeDisplay = (XCloseDisplayFn)dlsym(x11, "XCloseDisplay");
+    XDefaultRootWindowFn defaultRootWindow = (XDefaultRootWindowFn)dlsym(x11, "XDefaultRootWindow");
+    XWarpPointerFn warpPointer = (XWarpPointerFn)dlsym(x11, "XWarpPointer");
+    XFlushFn flush = (XFlushFn)dlsym(x11, "XFlush");
+    BOOL result = 0;
+    if (openDisplay && closeDisplay && defaultRootWindow && warpPointer && flush)
+    {
+        void *display = openDisplay(NULL);
+        if (display != NULL)
+        {
+            warpPointer(display, 0, defaultRootWindow(display), 0, 0, 0, 0, x, y);
+            flush(display);
+            closeDisplay(display);
+            result = 1;
+        }
+    }
+    dlclose(x11);
+    return result;
+}
+
+/* ---- winspool.drv ---- */
+
+EXPORT BOOL SetDefaultPrinter(const char *pszPrinter)
+{
+    if (pszPrinter == NULL || pszPrinter[0] == 0)
+        return unsetenv("PRINTER") == 0;
+    return setenv("PRINTER", pszPrinter, 1) == 0;
+}
+
