@@ -24,11 +24,26 @@ internal sealed class MainWindow : IDisposable
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Dir, "config"));
         Environment.SetEnvironmentVariable("ADRESSEN_RELEASE_BASE", "http://127.0.0.1:9/");
         File.WriteAllText(SettingsManager.DefaultPath, settingsJson);
+        UseThisThreadForUiContinuations();
         _answerTimer.Tick += (_, _) => AnswerOpenDialog();
         _answerTimer.Start();
         Form = new FrmAdressen([]);
         Form.Show();
         Pump(300);
+    }
+
+    /// <summary>
+    /// Mono's WindowsFormsSynchronizationContext posts every await continuation to one control made on the first
+    /// thread that used it; xunit runs test classes on other threads, which would never see them. The control is
+    /// made anew on this test's thread, which pumps.
+    /// </summary>
+    public static void UseThisThreadForUiContinuations()
+    {
+        var field = typeof(WindowsFormsSynchronizationContext).GetField("invoke_control", BindingFlags.NonPublic | BindingFlags.Static);
+        if (field == null) return;
+        var control = new Control();
+        control.CreateControl();
+        field.SetValue(null, control);
     }
 
     public string DbPath(string name = "Test.adb") => Path.Combine(Dir, name);
