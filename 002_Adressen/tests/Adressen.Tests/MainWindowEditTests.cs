@@ -53,7 +53,7 @@ public class MainWindowEditTests
     }
 
     [Fact]
-    public void OpenDatabase_ShowsItsAddresses_AndF12SwitchesBack()
+    public void OpenDatabase_ShowsItsAddresses_AndF12OrTheRecentMenuSwitches()
     {
         using var w = new MainWindow();
         string four = BuildDatabase(w);
@@ -69,6 +69,12 @@ public class MainWindowEditTests
         MainWindow.Pump(300);
         Assert.Equal(4, Shown(w).Count);
         Assert.Contains("Vier.adb", w.Form.Text);
+
+        w.Call("RecentToolStripMenuItem_DropDownOpening", null, EventArgs.Empty);
+        var recent = w.Get<ToolStripMenuItem>("recentToolStripMenuItem").DropDownItems.Cast<ToolStripItem>();
+        recent.Single(i => i.Text == w.DbPath()).PerformClick();
+        MainWindow.Pump(400);
+        Assert.Equal(["Mustermann"], Shown(w));
     }
 
     [Fact]
@@ -144,12 +150,14 @@ public class MainWindowEditTests
         Assert.StartsWith($"{expected}/4 Adressen (", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
         Assert.True(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
         Assert.Equal(Shown(w)[0], w.Get<TextBox>("tbNachname").Text);
+        var current = w.Addresses.Current;
 
         w.Click("FilterRemoveToolStripMenuItem_Click");
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
         Assert.Equal("4 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
-        Assert.Equal(((Adresse)w.Addresses.Current).Nachname, w.Get<TextBox>("tbNachname").Text);
+        Assert.Same(current, w.Addresses.Current);
+        Assert.Equal(((Adresse)current).Nachname, w.Get<TextBox>("tbNachname").Text);
     }
 
     [Fact]
@@ -174,5 +182,75 @@ public class MainWindowEditTests
         Assert.Equal(2, rows.Select(a => a.Id).Distinct().Count());
         Assert.All(rows, a => Assert.Equal(new byte[] { 1, 2, 3 }, a.Foto!.Fotodaten));
         Assert.All(rows, a => Assert.Equal("Köln", a.Ort));
+    }
+
+    [Fact]
+    public void OpenAFileThatIsNoDatabase_KeepsTheOpenOne_AndCleansTheRecentList()
+    {
+        using var w = new MainWindow();
+        string four = BuildDatabase(w), broken = w.DbPath("Kaputt.adb");
+        Open(w, four);
+        File.WriteAllText(broken, "keine Datenbank");
+        var settings = w.Get<AppSettings>("_settings");
+        settings.RecentFiles.Add(broken);
+
+        w.Answer("Ja");
+        Open(w, broken);
+        Assert.Contains(w.DialogTexts, t => t.Contains("keine gültige Datenbankdatei"));
+        Assert.DoesNotContain(broken, settings.RecentFiles);
+        Assert.Contains(four, settings.RecentFiles);
+        Assert.Equal(4, Shown(w).Count);
+        Assert.Contains("Vier.adb", w.Form.Text);
+    }
+
+    [Fact]
+    public void DeleteFromASearchResult_IsRejectedLikeAnyDelete()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        Search(w, "bernd");
+        Assert.Equal(["Beta"], Shown(w));
+
+        w.Answer("Ja");
+        w.Click("DeleteTSButton_Click");
+        Search(w, "");
+        Assert.Equal(["Alpha", "Delta", "Gamma"], Shown(w).OrderBy(n => n));
+
+        w.Answer("Änderungen verwerfen");
+        w.Click("RejectChangesToolStripMenuItem_Click");
+        Assert.Equal(4, Shown(w).Count);
+    }
+
+    [Fact]
+    public void DeletingANewUnsavedAddress_LeavesNothingToSave()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        w.Click("NewTSButton_Click");
+        w.Type("tbNachname", "Epsilon");
+        Assert.EndsWith("*", w.Form.Text);
+
+        w.Answer("Ja");
+        w.Click("DeleteTSButton_Click");
+        Assert.Equal(4, Shown(w).Count);
+        Assert.False(w.Form.Text.EndsWith("*"));
+        Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
+    }
+
+    [Fact]
+    public void DuplicateInAFilteredList_RemovesTheFilter_AndShowsTheCopy()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        w.Click("MailPlusFilterToolStripMenuItem_Click");
+        w.Addresses.Position = w.Addresses.IndexOf(w.Addresses.Cast<Adresse>().Single(a => a.Nachname == "Gamma"));
+        MainWindow.Pump(300);
+
+        w.Click("CopyTSButton_Click");
+        Assert.Equal(5, Shown(w).Count);
+        Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
+        var copy = (Adresse)w.Addresses.Current;
+        Assert.Equal(("Gamma", 0), (copy.Nachname, copy.Id));
+        Assert.Equal(EntityState.Added, w.Context.Entry(copy).State);
     }
 }
