@@ -421,7 +421,7 @@ namespace Adressen
             {
                 try
                 {
-                    // Gilt für Adresse: load foto async
+                    // Gilt für Adresse: Foto nachladen
                     if (item is Adresse ad && _context != null)
                     {
                         var entry = _context.Entry(ad);
@@ -430,7 +430,7 @@ namespace Adressen
                         // whatever Foto already holds.
                         if (entry.State != EntityState.Added && entry.State != EntityState.Detached
                             && !entry.Reference(a => a.Foto!).IsLoaded)
-                            await entry.Reference(a => a.Foto!).LoadAsync();
+                            entry.Reference(a => a.Foto!).Load(); // EF Core's async queries fail under Mono
                     }
 
                     Image? photoImage = await entity.GetPhotoAsync();

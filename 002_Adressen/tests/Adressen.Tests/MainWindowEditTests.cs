@@ -20,7 +20,7 @@ public class MainWindowEditTests
                 {
                     Nachname = "Alpha", Vorname = "Anna", Firma = "Alpha GmbH", Strasse = "Weg 1", PLZ = "50667", Ort = "Köln",
                     Mail1 = "anna@alpha.de", Telefon1 = "0221 1", Mobil = "0170 1", Fax = "0221 2", Internet = "alpha.de",
-                    Geburtstag = new DateOnly(1980, 1, 2), Foto = new Foto { Fotodaten = [1, 2, 3] },
+                    Geburtstag = new DateOnly(1980, 1, 2), Foto = new Foto { Fotodaten = Png() },
                     Dokumente = [new Dokument { Dateipfad = "/tmp/brief.odt" }]
                 },
                 new Adresse { Nachname = "Beta", Vorname = "Bernd" },
@@ -34,6 +34,14 @@ public class MainWindowEditTests
         return path;
     }
 
+    private static byte[] Png()
+    {
+        using var bitmap = new Bitmap(2, 2);
+        using var stream = new MemoryStream();
+        bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
+        return stream.ToArray();
+    }
+
     private static List<string> Shown(MainWindow w)
         => w.AddressGrid.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow).Select(r => ((Adresse)r.DataBoundItem).Nachname!).ToList();
 
@@ -43,13 +51,21 @@ public class MainWindowEditTests
         MainWindow.Pump(300);
     }
 
-    private static void Search(MainWindow w, string text)
+    /// <summary>Async handlers finish later on a busy machine: pumps until <paramref name="done"/> (at most 10 s).</summary>
+    private static void Until(Func<bool> done)
+    {
+        var until = DateTime.Now.AddSeconds(10);
+        while (!done() && DateTime.Now < until) MainWindow.Pump(20);
+        MainWindow.Pump(100);
+    }
+
+    private static void Search(MainWindow w, string text, int expected)
     {
         var box = w.Get<ToolStripTextBox>("searchTSTextBox");
         box.Focus();
         MainWindow.Pump();
         box.Text = text;
-        MainWindow.Pump(500);
+        Until(() => Shown(w).Count == expected);
     }
 
     [Fact]
@@ -60,6 +76,7 @@ public class MainWindowEditTests
         Open(w, four);
         Assert.Equal(["Alpha", "Beta", "Delta", "Gamma"], Shown(w).OrderBy(n => n));
         Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
+        Assert.True(w.Get<ToolStripButton>("delPictboxToolStripButton").Enabled); // its photo is shown
         Assert.Contains("Vier.adb", w.Form.Text);
         Assert.Equal("4 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
 
@@ -87,12 +104,14 @@ public class MainWindowEditTests
 
         w.Answer("Ja");
         w.Click("DeleteTSButton_Click");
+        Until(() => Shown(w).Count == 3);
         Assert.DoesNotContain("Beta", Shown(w));
         Assert.Equal(3, Shown(w).Count);
         Assert.EndsWith("*", w.Form.Text);
 
         w.Answer("Änderungen verwerfen");
         w.Click("RejectChangesToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
         Assert.Contains("Beta", Shown(w));
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Form.Text.EndsWith("*"));
@@ -105,14 +124,14 @@ public class MainWindowEditTests
         using var w = new MainWindow();
         Open(w, BuildDatabase(w));
 
-        Search(w, "köln");
+        Search(w, "köln", 1);
         Assert.Equal(["Alpha"], Shown(w));
         Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
 
-        Search(w, "de m");
+        Search(w, "de m", 2);
         Assert.Equal(["Alpha", "Gamma"], Shown(w).OrderBy(n => n));
 
-        Search(w, "");
+        Search(w, "", 4);
         Assert.Equal(4, Shown(w).Count);
     }
 
@@ -146,6 +165,7 @@ public class MainWindowEditTests
         Open(w, BuildDatabase(w));
 
         w.Click(handler);
+        Until(() => Shown(w).Count == expected);
         Assert.Equal(expected, Shown(w).Count);
         Assert.StartsWith($"{expected}/4 Adressen (", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
         Assert.True(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
@@ -153,6 +173,7 @@ public class MainWindowEditTests
         var current = w.Addresses.Current;
 
         w.Click("FilterRemoveToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
         Assert.Equal("4 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
@@ -170,17 +191,20 @@ public class MainWindowEditTests
         MainWindow.Pump(300);
 
         w.Click("CopyTSButton_Click");
+        Until(() => Shown(w).Count == 5);
         Assert.Equal(2, Shown(w).Count(n => n == "Alpha"));
         var copy = (Adresse)w.Addresses.Current;
         Assert.Equal(0, copy.Id);
         Assert.EndsWith("*", w.Form.Text);
 
         w.Click("SaveTSButton_Click");
+        Until(() => !w.Form.Text.EndsWith("*"));
         Assert.False(w.Form.Text.EndsWith("*"), string.Join(";", w.DialogTexts));
         using var context = new AdressenDbContext(path);
         var rows = context.Adressen.Include(a => a.Foto).Where(a => a.Nachname == "Alpha").ToList();
         Assert.Equal(2, rows.Select(a => a.Id).Distinct().Count());
-        Assert.All(rows, a => Assert.Equal(new byte[] { 1, 2, 3 }, a.Foto!.Fotodaten));
+        Assert.Equal(rows[0].Foto!.Fotodaten, rows[1].Foto!.Fotodaten);
+        Assert.NotEmpty(rows[1].Foto!.Fotodaten);
         Assert.All(rows, a => Assert.Equal("Köln", a.Ort));
     }
 
@@ -208,16 +232,18 @@ public class MainWindowEditTests
     {
         using var w = new MainWindow();
         Open(w, BuildDatabase(w));
-        Search(w, "bernd");
+        Search(w, "bernd", 1);
         Assert.Equal(["Beta"], Shown(w));
 
         w.Answer("Ja");
         w.Click("DeleteTSButton_Click");
-        Search(w, "");
+        Until(() => Shown(w).Count == 0);
+        Search(w, "", 3);
         Assert.Equal(["Alpha", "Delta", "Gamma"], Shown(w).OrderBy(n => n));
 
         w.Answer("Änderungen verwerfen");
         w.Click("RejectChangesToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
         Assert.Equal(4, Shown(w).Count);
     }
 
@@ -227,11 +253,13 @@ public class MainWindowEditTests
         using var w = new MainWindow();
         Open(w, BuildDatabase(w));
         w.Click("NewTSButton_Click");
+        Until(() => Shown(w).Count == 5);
         w.Type("tbNachname", "Epsilon");
         Assert.EndsWith("*", w.Form.Text);
 
         w.Answer("Ja");
         w.Click("DeleteTSButton_Click");
+        Until(() => Shown(w).Count == 4);
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Form.Text.EndsWith("*"));
         Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
@@ -247,6 +275,7 @@ public class MainWindowEditTests
         MainWindow.Pump(300);
 
         w.Click("CopyTSButton_Click");
+        Until(() => Shown(w).Count == 5);
         Assert.Equal(5, Shown(w).Count);
         Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
         var copy = (Adresse)w.Addresses.Current;
