@@ -22,10 +22,10 @@ public sealed class MainWindowLettersTests : IDisposable
         try { Directory.Delete(_folder, true); } catch { }
     }
 
-    private static MainWindow Open(bool? word, string extra = "")
+    private static MainWindow Open(bool? word)
     {
         string choice = word == null ? "" : $",\"WordProcessorProgram\":{word.Value.ToString().ToLowerInvariant()}";
-        var w = new MainWindow(settingsJson: "{\"UpdateIndex\":3" + choice + extra + "}");
+        var w = new MainWindow(settingsJson: "{\"UpdateIndex\":3" + choice + "}");
         w.OpenNewDatabase();
         return w;
     }
@@ -39,7 +39,7 @@ public sealed class MainWindowLettersTests : IDisposable
     // The address block of the new database's sample record, lines separated by Word's line break.
     private const string Anschrift = "Herrn Dr. Max Mustermann\vLanger Weg 144\v01234 Entenhausen";
 
-    private JObject WordDocument(int index = 0) => (JObject)JObject.Parse(File.ReadAllText(_wordFile))["Documents"]![index]!;
+    private JObject WordDocument() => (JObject)JObject.Parse(File.ReadAllText(_wordFile))["Documents"]![0]!;
 
     [Fact]
     public void CtrlW_WithWord_FillsTheBookmarksOfTheActiveDocument()
@@ -60,7 +60,7 @@ public sealed class MainWindowLettersTests : IDisposable
     {
         File.WriteAllText(_wordFile, """{"Documents":[]}""");
         using var w = Open(word: true);
-        w.Answer("Cancel", "Weiter");
+        w.Answer("Cancel", "Weiter"); // no main document chosen: a new one
 
         w.Click("SerienbriefToolStripMenuItem_Click");
         WaitFor(() => File.ReadAllText(_wordFile).Contains("MailMergeDataSource\": \""));
@@ -73,13 +73,72 @@ public sealed class MainWindowLettersTests : IDisposable
     }
 
     [Fact]
-    public void WordHelp_F11_NamesTheBookmarks()
+    public void Serienbrief_WithLibreOffice_WritesTheBaseFileBesideTheCsv()
+    {
+        using var office = new LibreOfficeInstallPath(_folder);
+        using var w = Open(word: null);
+        w.Answer("LibreOffice", "Schließen");
+        DateTime start = DateTime.UtcNow.AddSeconds(-2);
+
+        w.Click("SerienbriefToolStripMenuItem_Click");
+        WaitFor(() => w.DialogTexts.Count == 2);
+
+        string odb = Path.Combine(Path.GetTempPath(), "Adressen_Serienbrief", "Serienbrief.odb");
+        Assert.Contains(w.DialogTexts, t => t.Contains("1 Adressen wurden in der Datenbankdatei gespeichert:\n" + odb));
+        Assert.Contains("\"Mustermann\"", File.ReadAllText(Path.Combine(Path.GetDirectoryName(odb)!, "Adressen.csv")));
+        Assert.True(File.GetLastWriteTimeUtc(odb) > start);
+    }
+
+    [Fact]
+    public void CtrlW_WithLibreOffice_RunsLibreHelperOnTheOpenWriterDocument()
+    {
+        string writerFile = Path.Combine(_folder, "writer.json");
+        File.WriteAllText(writerFile, """{"Title":"Brief.odt","WindowHandle":4242,"Bookmarks":{"ANSCHRIFT":"","Nachname":""}}""");
+        Environment.SetEnvironmentVariable("ADRESSEN_UNO_STANDIN", writerFile);
+        using var office = new LibreOfficeInstallPath(_folder);
+        using var w = Open(word: false);
+        // The program as built, with LibreHelper\LibreOffice.exe beside it (the test host runs elsewhere).
+        FieldInfo appPath = typeof(FrmAdressen).GetField("appPath", BindingFlags.Static | BindingFlags.NonPublic)!;
+        object hostPath = appPath.GetValue(null)!;
+        appPath.SetValue(null, Path.Combine(AppContext.BaseDirectory.Replace(Path.Combine("tests", "Adressen.Tests") + "/", ""), "Adressen.exe"));
+        try
+        {
+            w.Click("WordTSButton_Click");
+            WaitFor(() => File.ReadAllText(writerFile).Contains("Mustermann"), 30000);
+        }
+        finally
+        {
+            appPath.SetValue(null, hostPath);
+            Environment.SetEnvironmentVariable("ADRESSEN_UNO_STANDIN", null);
+        }
+
+        Assert.Empty(w.DialogTexts);
+        Assert.Equal(Anschrift.Replace('\v', '\n'), (string?)JObject.Parse(File.ReadAllText(writerFile))["Bookmarks"]!["ANSCHRIFT"]);
+    }
+
+    [Fact]
+    public void CtrlW_WithLibreOfficeNotInstalled_SaysSo()
+    {
+        using var w = Open(word: false);
+
+        w.Click("WordTSButton_Click");
+
+        Assert.Equal(["LibreOffice fehlt | LibreOffice Writer wurde nicht gefunden. Bitte installiere es."], w.DialogTexts);
+    }
+
+    [Fact]
+    public void WordHelp_F11_NamesTheBookmarksAndOpensTheSettings()
     {
         using var w = Open(word: null);
+        w.Answer("Einstellungen", "Abbrechen");
 
         w.Click("WordHelpToolStripMenuItem_Click");
+        WaitFor(() => w.DialogTexts.Count == 2);
 
-        Assert.Contains(w.DialogTexts, t => t.Contains("ANSCHRIFT") && t.Contains("Grussformel"));
+        Assert.Contains("ANSCHRIFT", w.DialogTexts[0]);
+        Assert.Contains("Grussformel", w.DialogTexts[0]);
+        Assert.Contains("Farbschema", w.DialogTexts[1]);
+        Assert.Empty(Application.OpenForms.OfType<Adressen.frm.FrmProgSettings>());
     }
 
     [Fact]
@@ -106,4 +165,22 @@ public sealed class MainWindowLettersTests : IDisposable
         Assert.Equal(Anschrift.Replace("\v", Environment.NewLine), recipient);
         Assert.Empty(Application.OpenForms.OfType<Adressen.frm.FrmPrintSetting>());
     }
+}
+
+/// <summary>
+/// LibreOffice's install path in the registry, as its setup writes it. Mono keeps the registry in files that
+/// every process of the machine shares; this test run gets its own (set before the registry's first use).
+/// </summary>
+internal sealed class LibreOfficeInstallPath : IDisposable
+{
+    [System.Runtime.CompilerServices.ModuleInitializer]
+    internal static void UseOwnRegistry() => Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(AppContext.BaseDirectory, "registry"));
+
+    public LibreOfficeInstallPath(string folder)
+    {
+        using var key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\LibreOffice\UNO\InstallPath");
+        key.SetValue(null, folder);
+    }
+
+    public void Dispose() => Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\LibreOffice");
 }
