@@ -142,6 +142,9 @@ namespace Adressen
                 var filtered = sourceList.Where(predicate).ToList();
                 // The filtered result is a new detached list; edits to membership of the source
                 // list do not show up here until the filter is run again or removed.
+                // Mono keeps the old position when the list is replaced, and a position past the end
+                // of the shorter list makes Current throw; the first row is selected below anyway.
+                if (bs.Count > 0) bs.Position = 0;
                 bs.DataSource = new BindingList<T>(filtered);
 
                 // Status-Update
