@@ -332,14 +332,15 @@ namespace Adressen
                 // Filterausführung
                 if (tabControl.SelectedTab == addressTabPage && _context != null)
                 {
-                    // A refinement filters only what is visible now; otherwise the full list is
-                    // filtered again and earlier filters are dropped.
-                    var source = isRefinement ? addressBSource.Cast<Adresse>() : _context.Adressen.Local;
+                    // A refinement filters only what is visible now (a copy: the filter replaces the
+                    // shown list before it counts the source); otherwise the full list is filtered
+                    // again and earlier filters are dropped.
+                    IEnumerable<Adresse> source = isRefinement ? addressBSource.Cast<Adresse>().ToList() : _context.Adressen.Local;
                     ExecuteFilter(source, addressBSource, addressDGV, options.AddressPassesFilter, statTxt, "Adressen");
                 }
                 else if (tabControl.SelectedTab == contactTabPage && _allGoogleContacts != null)
                 {
-                    var source = isRefinement ? contactBSource.Cast<Contact>() : _allGoogleContacts;
+                    IEnumerable<Contact> source = isRefinement ? contactBSource.Cast<Contact>().ToList() : _allGoogleContacts;
                     ExecuteFilter(source, contactBSource, contactDGV, options.ContactPassesFilter, statTxt, "Google Kontakte");
                 }
             }

@@ -49,6 +49,15 @@ public class MainWindowDataTests
         w.Click("TagButton_Click");
     }
 
+    private static void GroupFilter(MainWindow w, string? include, string? exclude, bool refine = false) =>
+        WithDialog<FrmGroupFilter>(w, f =>
+        {
+            if (include != null) f.includeListBox.SetItemChecked(f.includeListBox.Items.IndexOf(include), true);
+            if (exclude != null) f.excludeListBox.SetItemChecked(f.excludeListBox.Items.IndexOf(exclude), true);
+            Controls(f).OfType<CheckBox>().Single().Checked = refine;
+            Controls(f).OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+        }, () => w.Click("GroupFilterToolStripMenuItem_Click"));
+
     private static string[] Chips(MainWindow w) => w.Get<FlowLayoutPanel>("flowLayoutPanel").Controls.OfType<TagControl>().Select(t => t.Text).ToArray();
 
     private static void Save(MainWindow w)
@@ -57,11 +66,11 @@ public class MainWindowDataTests
         Assert.False(w.Form.Text.EndsWith("*"), string.Join(";", w.DialogTexts));
     }
 
-    /// <summary>A second address "Zimmermann" beside the sample record, saved.</summary>
-    private static void AddSecondAddress(MainWindow w)
+    /// <summary>A new address beside the sample record, made as the user makes one.</summary>
+    private static void AddAddress(MainWindow w, string name = "Zimmermann")
     {
         w.Click("NewTSButton_Click");
-        w.Type("tbNachname", "Zimmermann");
+        w.Type("tbNachname", name);
         w.Get<Control>("tbVorname").Focus();
         MainWindow.Pump();
     }
@@ -105,18 +114,54 @@ public class MainWindowDataTests
         using var w = new MainWindow();
         w.OpenNewDatabase();
         AddGroup(w, "Familie");
-        AddSecondAddress(w);
+        AddAddress(w);
         Assert.Equal(2, w.Addresses.Count);
 
-        WithDialog<FrmGroupFilter>(w, f =>
-        {
-            f.includeListBox.SetItemChecked(f.includeListBox.Items.IndexOf("Familie"), true);
-            Controls(f).OfType<Button>().Single(b => b.Text == "OK").PerformClick();
-        }, () => w.Click("GroupFilterToolStripMenuItem_Click"));
+        GroupFilter(w, "Familie", null);
 
         Assert.Equal(["Mustermann"], w.Addresses.Cast<Adresse>().Select(a => a.Nachname));
         Assert.Equal("1/2 Adressen (mit Gruppenfilter)", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
         Assert.True(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
+    }
+
+    [Fact]
+    public void GroupTag_ReusesAGroupIgnoringCase_AndStoresAnAsteriskAsStar()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        AddGroup(w, "Familie");
+        AddAddress(w);
+        AddGroup(w, "familie");
+        AddGroup(w, "FAMILIE");
+        AddGroup(w, "*");
+        Assert.Equal(["Familie", "★"], Chips(w));
+        Save(w);
+
+        using var saved = new AdressenDbContext(w.DbPath());
+        Assert.Equal(["Familie", "★"], saved.Gruppen.Local.Select(g => g.Name).OrderBy(n => n, StringComparer.Ordinal));
+        Assert.Equal(["Familie", "★"], saved.Adressen.Local.Single(a => a.Nachname == "Zimmermann").Gruppen.Select(g => g.Name).OrderBy(n => n, StringComparer.Ordinal));
+    }
+
+    [Fact]
+    public void GroupFilter_Refinement_FiltersOnlyTheShownAddresses()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        AddGroup(w, "Familie");
+        AddGroup(w, "Verein");
+        AddAddress(w);
+        AddGroup(w, "Familie");
+        AddAddress(w, "Adler");
+        GroupFilter(w, "Familie", null);
+        Assert.Equal(2, w.Addresses.Count);
+
+        GroupFilter(w, null, "Verein", refine: true);
+        Assert.Equal(["Zimmermann"], w.Addresses.Cast<Adresse>().Select(a => a.Nachname));
+        Assert.Equal("1/2 Adressen (mit kombiniertem Gruppenfilter)", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
+
+        GroupFilter(w, null, null);
+        Assert.Equal(3, w.Addresses.Count);
+        Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
     }
 
     [Fact]
@@ -164,6 +209,10 @@ public class MainWindowDataTests
             // What DokuPlusTSButton_Click does once the file dialog returned the file.
             w.Call("Add2dokuListView", new FileInfo(letter), false);
             w.Call("SyncDocumentsToEntity");
+            // The same file again, in other case, is not linked twice.
+            w.Call("Add2dokuListView", new FileInfo(letter.Replace("Brief", "BRIEF")), false);
+            w.Call("SyncDocumentsToEntity");
+            Assert.Single(Current(w).Dokumente);
             Assert.EndsWith("*", w.Form.Text);
             Save(w);
         }
@@ -192,6 +241,7 @@ public class MainWindowDataTests
         using var w = new MainWindow();
         w.OpenNewDatabase();
         AddGroup(w, "Familie");
+        AddGroup(w, "Verein");
         Current(w).Notizen = "Er sagt \"Hallo\"; dann\ngeht er.";
         string csv = w.DbPath("Export.csv"), target = w.DbPath("Import.adb");
         w.Call("WriteAddressCsvAsync", csv, w.Addresses.OfType<Adresse>().ToList(), null);
@@ -209,7 +259,7 @@ public class MainWindowDataTests
         var imported = w.Context.Adressen.Local.Single();
         Assert.Equal(("Mustermann", "Max", new DateOnly(1995, 3, 6), "Er sagt \"Hallo\"; dann\ngeht er."),
             (imported.Nachname, imported.Vorname, imported.Geburtstag!.Value, imported.Notizen));
-        Assert.Equal(["Familie"], imported.Gruppen.Select(g => g.Name));
+        Assert.Equal(["Familie", "Verein"], imported.Gruppen.Select(g => g.Name).OrderBy(n => n, StringComparer.Ordinal));
     }
 
     [Fact]
@@ -222,18 +272,14 @@ public class MainWindowDataTests
             w.OpenNewDatabase();
             AddGroup(w, "Familie");
             Current(w).Foto = new Foto { Fotodaten = photo };
-            AddSecondAddress(w);
+            AddAddress(w);
             AddGroup(w, "Verein");
             Save(w);
         }
         using (var w = new MainWindow(dir))
         {
             w.Call("ConnectSQLDatabaseAsync", w.DbPath());
-            WithDialog<FrmGroupFilter>(w, f =>
-            {
-                f.includeListBox.SetItemChecked(f.includeListBox.Items.IndexOf("Familie"), true);
-                Controls(f).OfType<Button>().Single(b => b.Text == "OK").PerformClick();
-            }, () => w.Click("GroupFilterToolStripMenuItem_Click"));
+            GroupFilter(w, "Familie", null);
             Assert.Equal(1, w.Addresses.Count);
 
             // The handler's work after its save dialog: photos of the shown addresses loaded, then the copy.
