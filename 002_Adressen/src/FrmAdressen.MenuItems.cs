@@ -142,6 +142,9 @@ namespace Adressen
                 var filtered = sourceList.Where(predicate).ToList();
                 // The filtered result is a new detached list; edits to membership of the source
                 // list do not show up here until the filter is run again or removed.
+                // Mono keeps the old position when the list is replaced, and a position past the end
+                // of the shorter list makes Current throw; the first row is selected below anyway.
+                if (bs.Count > 0) bs.Position = 0;
                 bs.DataSource = new BindingList<T>(filtered);
 
                 // Status-Update
@@ -332,14 +335,15 @@ namespace Adressen
                 // Filterausführung
                 if (tabControl.SelectedTab == addressTabPage && _context != null)
                 {
-                    // A refinement filters only what is visible now; otherwise the full list is
-                    // filtered again and earlier filters are dropped.
-                    var source = isRefinement ? addressBSource.Cast<Adresse>() : _context.Adressen.Local;
+                    // A refinement filters only what is visible now (a copy: the filter replaces the
+                    // shown list before it counts the source); otherwise the full list is filtered
+                    // again and earlier filters are dropped.
+                    IEnumerable<Adresse> source = isRefinement ? addressBSource.Cast<Adresse>().ToList() : _context.Adressen.Local;
                     ExecuteFilter(source, addressBSource, addressDGV, options.AddressPassesFilter, statTxt, "Adressen");
                 }
                 else if (tabControl.SelectedTab == contactTabPage && _allGoogleContacts != null)
                 {
-                    var source = isRefinement ? contactBSource.Cast<Contact>() : _allGoogleContacts;
+                    IEnumerable<Contact> source = isRefinement ? contactBSource.Cast<Contact>().ToList() : _allGoogleContacts;
                     ExecuteFilter(source, contactBSource, contactDGV, options.ContactPassesFilter, statTxt, "Google Kontakte");
                 }
             }
