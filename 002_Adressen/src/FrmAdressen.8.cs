@@ -237,62 +237,17 @@ public partial class FrmAdressen : Form
             return;
         }
 
+        // The text is built before the save dialog opens; null means the photo question was cancelled.
+        string? vCardText = CreateVcardText(currentItem, isLocal, out string fileName);
+        if (vCardText == null) return;
+
         using (var sfd = new SaveFileDialog {
             Filter = "vCard-Datei (*.vcf)|*.vcf|Alle Dateien (*.*)|*.*",
             Title = "Als vCard exportieren",
             DefaultExt = "vcf"
         })
         {
-            string vCardText = string.Empty;
-            if (isLocal && currentItem is Adresse adresse)
-            {
-                // Trim('_') removes the separator when the first or last name is empty. For
-                // example, "_Meier.vcf" becomes "Meier.vcf".
-                sfd.FileName = Utils.SanitizeFileName($"{adresse.Vorname}_{adresse.Nachname}.vcf".Trim('_'));
-
-                bool includePhoto = false;
-                if (adresse.Foto?.Fotodaten is { Length: > 0 })
-                {
-                    var result = Utils.YesNo_TaskDialog(
-                        this, 
-                        "Als vCard exportieren", 
-                        "Fotodaten einbetten?", 
-                        "Dies vergrößert die Datei erheblich.",
-                        "Ja, mit Foto",
-                        "Nein, ohne Foto");
-
-                    // Cancel in the photo question aborts the whole export before the save dialog
-                    // opens.
-                    if (result.Cancel) return;
-                    includePhoto = result.Answer;
-                }
-
-                vCardText = VCardService.ExportAdresse(adresse, includePhoto);
-            }
-            else if (!isLocal && currentItem is Contact contact)
-            {
-                sfd.FileName = Utils.SanitizeFileName($"{contact.Vorname}_{contact.Nachname}.vcf".Trim('_'));
-
-                bool includePhotoUrl = false;
-                if (!string.IsNullOrWhiteSpace(contact.PhotoUrl))
-                {
-                    var result = Utils.YesNo_TaskDialog(
-                        this, 
-                        "Als vCard exportieren",
-                        "Foto-URL einbetten?",
-                        "Google-Foto-URLs sind in anderen Programmen" +
-                        "\nund für andere Benutzer nicht sichtbar." +
-                        "\nWenn du stattdessen echte Bilddaten exportieren" +
-                        "\nmöchtest, musst du den Kontakt zu den lokalen" +
-                        "\nAdressen kopieren und ihn dann exportieren.",
-                        "Ja, mit URL",
-                        "Nein, ohne Foto");
-
-                    if (result.Cancel) return;
-                    includePhotoUrl = result.Answer;
-                }
-                vCardText = VCardService.ExportContact(contact, includePhotoUrl);
-            }
+            sfd.FileName = fileName;
 
             if (sfd.ShowDialog(this) == DialogResult.OK)
             {
@@ -307,6 +262,66 @@ public partial class FrmAdressen : Form
                 }
             }
         }
+    }
+
+    /// <summary>
+    /// The vCard text of the shown record and its proposed file name; null when the photo question
+    /// is cancelled.
+    /// </summary>
+    private string? CreateVcardText(object currentItem, bool isLocal, out string fileName)
+    {
+        fileName = string.Empty;
+        string vCardText = string.Empty;
+        if (isLocal && currentItem is Adresse adresse)
+        {
+            // Trim('_') removes the separator when the first or last name is empty. For
+            // example, "_Meier.vcf" becomes "Meier.vcf".
+            fileName = Utils.SanitizeFileName($"{adresse.Vorname}_{adresse.Nachname}.vcf".Trim('_'));
+
+            bool includePhoto = false;
+            if (adresse.Foto?.Fotodaten is { Length: > 0 })
+            {
+                var result = Utils.YesNo_TaskDialog(
+                    this, 
+                    "Als vCard exportieren", 
+                    "Fotodaten einbetten?", 
+                    "Dies vergrößert die Datei erheblich.",
+                    "Ja, mit Foto",
+                    "Nein, ohne Foto");
+
+                // Cancel in the photo question aborts the whole export before the save dialog
+                // opens.
+                if (result.Cancel) return null;
+                includePhoto = result.Answer;
+            }
+
+            vCardText = VCardService.ExportAdresse(adresse, includePhoto);
+        }
+        else if (!isLocal && currentItem is Contact contact)
+        {
+            fileName = Utils.SanitizeFileName($"{contact.Vorname}_{contact.Nachname}.vcf".Trim('_'));
+
+            bool includePhotoUrl = false;
+            if (!string.IsNullOrWhiteSpace(contact.PhotoUrl))
+            {
+                var result = Utils.YesNo_TaskDialog(
+                    this, 
+                    "Als vCard exportieren",
+                    "Foto-URL einbetten?",
+                    "Google-Foto-URLs sind in anderen Programmen" +
+                    "\nund für andere Benutzer nicht sichtbar." +
+                    "\nWenn du stattdessen echte Bilddaten exportieren" +
+                    "\nmöchtest, musst du den Kontakt zu den lokalen" +
+                    "\nAdressen kopieren und ihn dann exportieren.",
+                    "Ja, mit URL",
+                    "Nein, ohne Foto");
+
+                if (result.Cancel) return null;
+                includePhotoUrl = result.Answer;
+            }
+            vCardText = VCardService.ExportContact(contact, includePhotoUrl);
+        }
+        return vCardText;
     }
 
     private async void VcardImportToolStripMenuItem_Click(object sender, EventArgs e)
@@ -342,193 +357,202 @@ public partial class FrmAdressen : Form
         {
             if (ofd.ShowDialog(this) == DialogResult.OK)
             {
+                await ImportVcardFileAsync(ofd.FileName, isLocal);
+            }
+        }
+    }
+
+    /// <summary>
+    /// The import after the file dialog: the record of the vCard file joins the list shown, local
+    /// addresses with their groups and photo.
+    /// </summary>
+    private async Task ImportVcardFileAsync(string fileName, bool isLocal)
+    {
+        try
+        {
+            // Alle aktiven Filter/Suchen aufheben, damit der neue Kontakt sichtbar ist
+            if (!string.IsNullOrEmpty(searchTSTextBox.Text) ||
+                filterRemoveToolStripMenuItem.Visible)
+            {
+                // An active search or filter could hide the imported record. It is cleared
+                // first, so the record can be found and selected at its insert index.
+                await Clear_Search_Remove_Filter();
+            }
+
+            var importResult = VCardService.Import(fileName, !isLocal);
+
+            if (isLocal && importResult.Adresse != null)
+            {
+                var adresse = importResult.Adresse;
+
+                // 1. Gruppen verarbeiten und direkt in der Datenbank speichern
+                if (_context != null)
+                {
+                    // Group names are matched case-insensitively, first against entities
+                    // already tracked in memory and then against the database. This avoids
+                    // creating a second group that was added earlier in the same session
+                    // but not yet saved.
+                    foreach (var gName in importResult.GruppenNamen)
+                    {
+                        if (string.IsNullOrWhiteSpace(gName)) continue;
+
+                        // Erst im Local-Cache schauen, dann in der DB
+                        var dbGroup = _context.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase)) ??
+                                       _context.Gruppen.AsEnumerable().FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase));
+
+                        if (dbGroup == null)
+                        {
+                            dbGroup = new Gruppe { Name = gName };
+                            _context.Gruppen.Add(dbGroup);
+                            // Synchronisiere auch den lokalen Gruppen-Cache der App
+                            allAddressMemberships.Add(gName);
+                        }
+
+                        // Contains prevents duplicate membership entries when the vCard
+                        // lists the same group name twice.
+                        if (!adresse.Gruppen.Contains(dbGroup))
+                        {
+                            adresse.Gruppen.Add(dbGroup);
+                        }
+                    }
+                }
+
+                if (importResult.FotoBytes != null && importResult.FotoBytes.Length > 0)
+                {
+                    adresse.Foto = new Foto { Fotodaten = importResult.FotoBytes };
+                }
+
+                // isSelectionChanging suppresses the selection-change handlers while the
+                // row is inserted and positioned. The finally block resets it even if
+                // binding or focusing throws.
+                isSelectionChanging = true;
                 try
                 {
-                    // Alle aktiven Filter/Suchen aufheben, damit der neue Kontakt sichtbar ist
-                    if (!string.IsNullOrEmpty(searchTSTextBox.Text) ||
-                        filterRemoveToolStripMenuItem.Visible)
+                    // Clearing _lastProcessedEntry makes the next selection handling treat
+                    // the new record as unseen instead of skipping it as already
+                    // processed.
+                    _lastProcessedEntry = null;
+
+                    // Neuen Datensatz in der DataGridView an den korrekten, alphabetischen Index einfügen
+                    int insertIndex = Utils.GetAddressInsertIndex(addressBSource, adresse);
+                    addressBSource.Insert(insertIndex, adresse);
+                    addressBSource.Position = insertIndex;
+
+                    // UI-Vorschaufoto für die neue Adresse binden
+                    ShowPhotoInPictureBox(adresse);
+
+                    // Den neuen Datensatz scharf schalten und sichtbar machen
+                    if (addressDGV.RowCount > 0 && insertIndex < addressDGV.RowCount)
                     {
-                        // An active search or filter could hide the imported record. It is cleared
-                        // first, so the record can be found and selected at its insert index.
-                        await Clear_Search_Remove_Filter();
+                        // Scrolls so the new row appears with up to two rows above it for
+                        // context. Math.Max keeps the index at zero or above for rows near
+                        // the top.
+                        addressDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, insertIndex - 2);
+                        addressDGV.Rows[insertIndex].Selected = true;
+
+                        var idColumn = addressDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+                        if (idColumn != null)
+                        {
+                            // Setting CurrentCell needs a visible column, because
+                            // assigning a cell in a hidden column throws. The first
+                            // visible column is used for that reason.
+                            addressDGV.CurrentCell = addressDGV.Rows[insertIndex].Cells[idColumn.Index];
+                        }
                     }
 
-                    var importResult = VCardService.Import(ofd.FileName, !isLocal);
-
-                    if (isLocal && importResult.Adresse != null)
-                    {
-                        var adresse = importResult.Adresse;
-
-                        // 1. Gruppen verarbeiten und direkt in der Datenbank speichern
-                        if (_context != null)
-                        {
-                            // Group names are matched case-insensitively, first against entities
-                            // already tracked in memory and then against the database. This avoids
-                            // creating a second group that was added earlier in the same session
-                            // but not yet saved.
-                            foreach (var gName in importResult.GruppenNamen)
-                            {
-                                if (string.IsNullOrWhiteSpace(gName)) continue;
-
-                                // Erst im Local-Cache schauen, dann in der DB
-                                var dbGroup = _context.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase)) ??
-                                               _context.Gruppen.AsEnumerable().FirstOrDefault(g => g.Name.Equals(gName, StringComparison.OrdinalIgnoreCase));
-
-                                if (dbGroup == null)
-                                {
-                                    dbGroup = new Gruppe { Name = gName };
-                                    _context.Gruppen.Add(dbGroup);
-                                    // Synchronisiere auch den lokalen Gruppen-Cache der App
-                                    allAddressMemberships.Add(gName);
-                                }
-
-                                // Contains prevents duplicate membership entries when the vCard
-                                // lists the same group name twice.
-                                if (!adresse.Gruppen.Contains(dbGroup))
-                                {
-                                    adresse.Gruppen.Add(dbGroup);
-                                }
-                            }
-                        }
-
-                        if (importResult.FotoBytes != null && importResult.FotoBytes.Length > 0)
-                        {
-                            adresse.Foto = new Foto { Fotodaten = importResult.FotoBytes };
-                        }
-
-                        // isSelectionChanging suppresses the selection-change handlers while the
-                        // row is inserted and positioned. The finally block resets it even if
-                        // binding or focusing throws.
-                        isSelectionChanging = true;
-                        try
-                        {
-                            // Clearing _lastProcessedEntry makes the next selection handling treat
-                            // the new record as unseen instead of skipping it as already
-                            // processed.
-                            _lastProcessedEntry = null;
-
-                            // Neuen Datensatz in der DataGridView an den korrekten, alphabetischen Index einfügen
-                            int insertIndex = Utils.GetAddressInsertIndex(addressBSource, adresse);
-                            addressBSource.Insert(insertIndex, adresse);
-                            addressBSource.Position = insertIndex;
-
-                            // UI-Vorschaufoto für die neue Adresse binden
-                            ShowPhotoInPictureBox(adresse);
-
-                            // Den neuen Datensatz scharf schalten und sichtbar machen
-                            if (addressDGV.RowCount > 0 && insertIndex < addressDGV.RowCount)
-                            {
-                                // Scrolls so the new row appears with up to two rows above it for
-                                // context. Math.Max keeps the index at zero or above for rows near
-                                // the top.
-                                addressDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, insertIndex - 2);
-                                addressDGV.Rows[insertIndex].Selected = true;
-
-                                var idColumn = addressDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
-                                if (idColumn != null)
-                                {
-                                    // Setting CurrentCell needs a visible column, because
-                                    // assigning a cell in a hidden column throws. The first
-                                    // visible column is used for that reason.
-                                    addressDGV.CurrentCell = addressDGV.Rows[insertIndex].Cells[idColumn.Index];
-                                }
-                            }
-
-                            saveTSButton.Enabled = true;
-                            cbAnrede.Focus();
-                        }
-                        finally
-                        {
-                            isSelectionChanging = false;
-                        }
-                    }
-                    else if (!isLocal && importResult.Contact != null)
-                    {
-                        var contact = importResult.Contact;
-
-                        // Google-Gruppen-Membership-Namen zur Vereinheitlichung sofort sammeln
-                        foreach (var gName in importResult.GruppenNamen)
-                        {
-                            if (!string.IsNullOrWhiteSpace(gName))
-                                allContactMemberships.Add(gName);
-                        }
-
-                        // Foto zentral über den Photo-Manager anzeigen
-                        if (importResult.FotoBytes != null && importResult.FotoBytes.Length > 0)
-                        {
-                            // A photo that cannot be decoded is ignored, so a broken image does
-                            // not abort the import of the contact data.
-                            try
-                            {
-                                using (var ms = new MemoryStream(importResult.FotoBytes))
-                                using (var img = Image.FromStream(ms))
-                                {
-                                    ProcessGoogleContactPhoto(img, System.Drawing.Imaging.ImageFormat.Jpeg, contact);
-                                }
-                            }
-                            catch (Exception) { }
-                        }
-
-                        isSelectionChanging = true;
-                        try
-                        {
-                            _lastProcessedEntry = null;
-
-                            // Neuen Datensatz an den korrekten alphabetischen Index in die Liste einfügen
-                            if (_allGoogleContacts == null)
-                            {
-                                _allGoogleContacts = new BindingList<Contact>();
-                            }
-                            _allGoogleContacts.Add(contact);
-
-                            // Liste sortieren, damit der neue Eintrag korrekt positioniert ist
-                            Utils.SortContacts(_allGoogleContacts);
-
-                            // Binding-Quelle vollständig aktualisieren
-                            contactBSource.ResetBindings(false);
-
-                            // The index is read after sorting, because SortContacts moves the new
-                            // contact into its alphabetical position. -1 means it is not in the
-                            // list, and positioning is skipped.
-                            int idx = _allGoogleContacts.IndexOf(contact);
-                            if (idx >= 0)
-                            {
-                                contactBSource.Position = idx;
-
-                                if (contactDGV.RowCount > 0 && idx < contactDGV.RowCount)
-                                {
-                                    contactDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, idx - 2);
-                                    contactDGV.Rows[idx].Selected = true;
-
-                                    var idColumn = contactDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
-                                    if (idColumn != null)
-                                    {
-                                        contactDGV.CurrentCell = contactDGV.Rows[idx].Cells[idColumn.Index];
-                                    }
-                                }
-                            }
-
-                            // Speicher-Tracking sofort aktualisieren (kein unnötiger "Änderungen speichern?" Dialog)
-                            _lastActiveContact = contact;
-                            // Resets the change-tracking baseline for the imported contact. With
-                            // _lastActiveContact pointing at it, switching away does not trigger
-                            // the unsaved-changes prompt.
-                            _originalContactSnapshot = new Contact();
-
-                            saveTSButton.Enabled = true; // "Auf den Wolken" muss klickbar sein
-                            cbAnrede.Focus();
-                        }
-                        finally
-                        {
-                            isSelectionChanging = false;
-                        }
-                    }
+                    saveTSButton.Enabled = true;
+                    cbAnrede.Focus();
                 }
-                catch (Exception ex)
+                finally
                 {
-                    Utils.ErrTaskDlg(Handle, ex);
+                    isSelectionChanging = false;
                 }
             }
+            else if (!isLocal && importResult.Contact != null)
+            {
+                var contact = importResult.Contact;
+
+                // Google-Gruppen-Membership-Namen zur Vereinheitlichung sofort sammeln
+                foreach (var gName in importResult.GruppenNamen)
+                {
+                    if (!string.IsNullOrWhiteSpace(gName))
+                        allContactMemberships.Add(gName);
+                }
+
+                // Foto zentral über den Photo-Manager anzeigen
+                if (importResult.FotoBytes != null && importResult.FotoBytes.Length > 0)
+                {
+                    // A photo that cannot be decoded is ignored, so a broken image does
+                    // not abort the import of the contact data.
+                    try
+                    {
+                        using (var ms = new MemoryStream(importResult.FotoBytes))
+                        using (var img = Image.FromStream(ms))
+                        {
+                            ProcessGoogleContactPhoto(img, System.Drawing.Imaging.ImageFormat.Jpeg, contact);
+                        }
+                    }
+                    catch (Exception) { }
+                }
+
+                isSelectionChanging = true;
+                try
+                {
+                    _lastProcessedEntry = null;
+
+                    // Neuen Datensatz an den korrekten alphabetischen Index in die Liste einfügen
+                    if (_allGoogleContacts == null)
+                    {
+                        _allGoogleContacts = new BindingList<Contact>();
+                    }
+                    _allGoogleContacts.Add(contact);
+
+                    // Liste sortieren, damit der neue Eintrag korrekt positioniert ist
+                    Utils.SortContacts(_allGoogleContacts);
+
+                    // Binding-Quelle vollständig aktualisieren
+                    contactBSource.ResetBindings(false);
+
+                    // The index is read after sorting, because SortContacts moves the new
+                    // contact into its alphabetical position. -1 means it is not in the
+                    // list, and positioning is skipped.
+                    int idx = _allGoogleContacts.IndexOf(contact);
+                    if (idx >= 0)
+                    {
+                        contactBSource.Position = idx;
+
+                        if (contactDGV.RowCount > 0 && idx < contactDGV.RowCount)
+                        {
+                            contactDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, idx - 2);
+                            contactDGV.Rows[idx].Selected = true;
+
+                            var idColumn = contactDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+                            if (idColumn != null)
+                            {
+                                contactDGV.CurrentCell = contactDGV.Rows[idx].Cells[idColumn.Index];
+                            }
+                        }
+                    }
+
+                    // Speicher-Tracking sofort aktualisieren (kein unnötiger "Änderungen speichern?" Dialog)
+                    _lastActiveContact = contact;
+                    // Resets the change-tracking baseline for the imported contact. With
+                    // _lastActiveContact pointing at it, switching away does not trigger
+                    // the unsaved-changes prompt.
+                    _originalContactSnapshot = new Contact();
+
+                    saveTSButton.Enabled = true; // "Auf den Wolken" muss klickbar sein
+                    cbAnrede.Focus();
+                }
+                finally
+                {
+                    isSelectionChanging = false;
+                }
+            }
+        }
+        catch (Exception ex)
+        {
+            Utils.ErrTaskDlg(Handle, ex);
         }
     }
 

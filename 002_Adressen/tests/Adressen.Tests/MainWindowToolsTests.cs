@@ -1,0 +1,192 @@
+using System.Drawing.Imaging;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using Adressen.frm;
+using ReleaseServer;
+
+namespace Adressen.Tests;
+
+/// <summary>The main window's tools: vCard, birthdays, copy scheme, tray, text-box menu, update check.</summary>
+public class MainWindowToolsTests
+{
+    private static Adresse Shown(MainWindow w) => (Adresse)w.Addresses.Current;
+
+    private static void BirthdayInTwoDays(MainWindow w) =>
+        Shown(w).Geburtstag = DateOnly.FromDateTime(DateTime.Today.AddDays(2)).AddYears(-40);
+
+    /// <summary>Stops the harness's answering while <paramref name="act"/> runs; <paramref name="answer"/>
+    /// handles each open dialog and says whether it is done with it.</summary>
+    private static void AnswerOwn(MainWindow w, Func<Form, bool> answer, Action act)
+    {
+        var harnessTimer = (System.Windows.Forms.Timer)typeof(MainWindow)
+            .GetField("_answerTimer", BindingFlags.Instance | BindingFlags.NonPublic)!.GetValue(w)!;
+        harnessTimer.Stop();
+        using var timer = new System.Windows.Forms.Timer { Interval = 50 };
+        var until = DateTime.Now.AddSeconds(20);
+        timer.Tick += (_, _) =>
+        {
+            foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != w.Form && f.Visible && f.Modal).ToList())
+                if (!answer(f) && DateTime.Now > until) f.Close();
+        };
+        timer.Start();
+        try { act(); }
+        finally { timer.Stop(); harnessTimer.Start(); }
+    }
+
+    private static IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+
+    [Fact]
+    public void VcardExportThenImport_AddsTheRecordWithItsGroupAndPhoto()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        var original = Shown(w);
+        var group = new Gruppe { Name = "Familie" };
+        w.Context.Gruppen.Add(group);
+        original.Gruppen.Add(group);
+        using (var bitmap = new Bitmap(8, 8))
+        using (var png = new MemoryStream())
+        {
+            bitmap.Save(png, ImageFormat.Png);
+            original.Foto = new Foto { Fotodaten = png.ToArray() };
+        }
+
+        w.Answer("Ja");
+        object?[] args = [original, true, null];
+        string text = (string)w.Call("CreateVcardText", args)!;
+        Assert.Equal("Max_Mustermann.vcf", args[2]);
+        string file = Path.Combine(w.Dir, (string)args[2]!);
+        File.WriteAllText(file, text);
+        w.Call("ImportVcardFileAsync", file, true);
+
+        var imported = Shown(w);
+        Assert.NotSame(original, imported);
+        Assert.Equal(2, w.AddressGrid.Rows.Count);
+        Assert.Equal(("Max", "Mustermann"), (imported.Vorname, imported.Nachname));
+        Assert.Same(group, Assert.Single(imported.Gruppen));
+        Assert.Single(w.Context.Gruppen.Local);
+        Assert.True(imported.Foto?.Fotodaten?.Length > 0);
+        Assert.Equal("Mustermann", w.Get<TextBox>("tbNachname").Text);
+    }
+
+    [Fact]
+    public void Birthdays_JumpsToTheChosenRecord()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        BirthdayInTwoDays(w);
+        w.Click("NewTSButton_Click");
+        w.Type("tbNachname", "Zimmermann");
+        Assert.Equal("Zimmermann", Shown(w).Nachname);
+
+        w.Answer("Anzeigen");
+        w.Click("BirthdaysToolStripMenuItem_Click");
+
+        Assert.Equal("Mustermann", Shown(w).Nachname);
+    }
+
+    [Fact]
+    public void BirthdayReminderDaily_ShowsOncePerDay()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        BirthdayInTwoDays(w);
+        int before = w.DialogTexts.Count;
+
+        w.Call("CheckBirthdayReminderDaily");
+        w.Call("CheckBirthdayReminderDaily");
+
+        Assert.Equal(before + 1, w.DialogTexts.Count);
+    }
+
+    [Fact]
+    public void CopyScheme_PutsTheShownRecordOnTheClipboard()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        Clipboard.Clear();
+
+        w.Answer("Kopieren");
+        w.Click("ClipboardTSMenuItem_Click");
+
+        Assert.Contains("Max Mustermann", Clipboard.GetText());
+    }
+
+    [Fact]
+    public void Tray_HidesTheWindow_AndRestoresItBehindTheSplash()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+
+        w.Click("Min2TrayTSButton_Click");
+        Assert.False(w.Form.Visible);
+        Assert.True(w.Get<NotifyIcon>("notifyIcon").Visible);
+
+        typeof(FrmAdressen).GetMethod("NotifyIcon_MouseClick", BindingFlags.Instance | BindingFlags.NonPublic)!
+            .Invoke(w.Form, [null, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)]);
+        Assert.Contains(Application.OpenForms.Cast<Form>(), f => f is FrmSplashScreen { Visible: true });
+        MainWindow.Pump(400);
+
+        Assert.True(w.Form.Visible);
+        Assert.Equal(1d, w.Form.Opacity);
+        Assert.False(w.Get<NotifyIcon>("notifyIcon").Visible);
+        Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f is FrmSplashScreen);
+    }
+
+    [Fact]
+    public void TextBoxMenu_InsertsSpecialCharacter_AndUndoTakesItBack()
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        var box = w.Get<TextBox>("tbNachname");
+        var menu = w.Get<ContextMenuStrip>("contextTextBox");
+        box.Focus();
+        // As Mono opens a box's menu on a right click: the box becomes the menu's source, then it shows.
+        typeof(ContextMenuStrip).GetMethod("SetSourceControl", BindingFlags.Instance | BindingFlags.NonPublic)!.Invoke(menu, [box]);
+        menu.Show(box, Point.Empty);
+        MainWindow.Pump();
+        Assert.Same(box, menu.SourceControl);
+
+        var male = w.Get<ToolStripMenuItem>("specialCharactersToolStripMenuItem").DropDownItems
+            .Cast<ToolStripItem>().Single(i => i.Text == "Männlich");
+        box.Select(box.TextLength, 0);
+        male.PerformClick();
+        Assert.Equal("Mustermann♂", box.Text);
+        Assert.Equal("Mustermann♂", Shown(w).Nachname);
+
+        var undo = w.Get<ToolStripMenuItem>("undoTextBoxMenuItem");
+        w.Call("ContextTextBox_Opening", menu, new System.ComponentModel.CancelEventArgs());
+        Assert.True(undo.Enabled);
+        w.Call("UndoTextBoxMenuItem_Click", undo, EventArgs.Empty);
+        menu.Close();
+
+        Assert.Equal("Mustermann", box.Text);
+    }
+
+    [Fact]
+    public void UpdateCheck_ShowsTheUpdateButtonForANewerRelease()
+    {
+        using var w = new MainWindow();
+        var newer = typeof(FrmAdressen).Assembly.GetName().Version!.Major + 1 + ".0.0";
+        var probe = new TcpListener(IPAddress.Loopback, 0);
+        probe.Start();
+        int port = ((IPEndPoint)probe.LocalEndpoint).Port;
+        probe.Stop();
+        using var server = new LatestReleaseServer(newer, new DateTime(2026, 3, 14, 12, 0, 0, DateTimeKind.Utc), port);
+        Environment.SetEnvironmentVariable(Utils.ReleaseBaseVariable, server.BaseAddress);
+        string footnote = "";
+
+        AnswerOwn(w, f =>
+        {
+            var ok = All(f).OfType<Button>().FirstOrDefault(b => b.Visible && b.Text.Replace("&", "") == "OK");
+            if (ok == null) return false;
+            footnote = string.Join(" | ", All(f).OfType<Label>().Select(l => l.Text));
+            ok.PerformClick();
+            return true;
+        }, () => w.Click("UpdateCheckToolStripMenuItem_Click"));
+
+        Assert.Contains("Update verfügbar: v" + newer, footnote);
+        Assert.True(w.Get<ToolStripButton>("btnUpdateAvailable").Visible);
+    }
+}
