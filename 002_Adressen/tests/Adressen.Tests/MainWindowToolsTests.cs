@@ -34,6 +34,13 @@ public class MainWindowToolsTests
         finally { timer.Stop(); harnessTimer.Start(); }
     }
 
+    /// <summary>Pumps until the condition holds (at most 10 s: the machine may be busy).</summary>
+    private static void PumpUntil(Func<bool> condition)
+    {
+        var until = DateTime.Now.AddSeconds(10);
+        while (!condition() && DateTime.Now < until) MainWindow.Pump();
+    }
+
     private static IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
 
     [Fact]
@@ -58,16 +65,43 @@ public class MainWindowToolsTests
         Assert.Equal("Max_Mustermann.vcf", args[2]);
         string file = Path.Combine(w.Dir, (string)args[2]!);
         File.WriteAllText(file, text);
+        var search = w.Get<ToolStripTextBox>("searchTSTextBox");
+        search.Focus();
+        search.Text = "zzz";
+        MainWindow.Pump(500);
+        Assert.Equal(0, w.AddressGrid.Rows.Count);
         w.Call("ImportVcardFileAsync", file, true);
 
         var imported = Shown(w);
         Assert.NotSame(original, imported);
         Assert.Equal(2, w.AddressGrid.Rows.Count);
+        Assert.Equal("", search.Text);
         Assert.Equal(("Max", "Mustermann"), (imported.Vorname, imported.Nachname));
         Assert.Same(group, Assert.Single(imported.Gruppen));
         Assert.Single(w.Context.Gruppen.Local);
         Assert.True(imported.Foto?.Fotodaten?.Length > 0);
         Assert.Equal("Mustermann", w.Get<TextBox>("tbNachname").Text);
+    }
+
+    [Theory]
+    [InlineData("Ja", true)]
+    [InlineData("Nein", false)]
+    [InlineData(null, null)]
+    public void VcardExport_PhotoQuestion_EmbedsOmitsOrCancels(string? answer, bool? withPhoto)
+    {
+        using var w = new MainWindow();
+        w.OpenNewDatabase();
+        using (var bitmap = new Bitmap(8, 8))
+        using (var png = new MemoryStream())
+        {
+            bitmap.Save(png, ImageFormat.Png);
+            Shown(w).Foto = new Foto { Fotodaten = png.ToArray() };
+        }
+        if (answer != null) w.Answer(answer);
+
+        var text = (string?)w.Call("CreateVcardText", Shown(w), true, null);
+
+        Assert.Equal(withPhoto, text?.Contains("PHOTO"));
     }
 
     [Fact]
@@ -86,10 +120,12 @@ public class MainWindowToolsTests
         Assert.Equal("Mustermann", Shown(w).Nachname);
     }
 
-    [Fact]
-    public void BirthdayReminderDaily_ShowsOncePerDay()
+    [Theory]
+    [InlineData(true, 1)]
+    [InlineData(false, 0)]
+    public void BirthdayReminderDaily_ShowsOncePerDay_WhenSwitchedOn(bool daily, int shown)
     {
-        using var w = new MainWindow();
+        using var w = new MainWindow(settingsJson: "{\"UpdateIndex\":3,\"BirthdayRemindDaily\":" + (daily ? "true" : "false") + "}");
         w.OpenNewDatabase();
         BirthdayInTwoDays(w);
         int before = w.DialogTexts.Count;
@@ -97,7 +133,7 @@ public class MainWindowToolsTests
         w.Call("CheckBirthdayReminderDaily");
         w.Call("CheckBirthdayReminderDaily");
 
-        Assert.Equal(before + 1, w.DialogTexts.Count);
+        Assert.Equal(before + shown, w.DialogTexts.Count);
     }
 
     [Fact]
@@ -126,7 +162,7 @@ public class MainWindowToolsTests
         typeof(FrmAdressen).GetMethod("NotifyIcon_MouseClick", BindingFlags.Instance | BindingFlags.NonPublic)!
             .Invoke(w.Form, [null, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)]);
         Assert.Contains(Application.OpenForms.Cast<Form>(), f => f is FrmSplashScreen { Visible: true });
-        MainWindow.Pump(400);
+        PumpUntil(() => !Application.OpenForms.Cast<Form>().Any(f => f is FrmSplashScreen));
 
         Assert.True(w.Form.Visible);
         Assert.Equal(1d, w.Form.Opacity);
@@ -164,29 +200,33 @@ public class MainWindowToolsTests
         Assert.Equal("Mustermann", box.Text);
     }
 
-    [Fact]
-    public void UpdateCheck_ShowsTheUpdateButtonForANewerRelease()
+    [Theory]
+    [InlineData(1, "Update verfügbar: v", true)]
+    [InlineData(0, "Status: Aktuell", false)]
+    public void UpdateCheck_ShowsTheUpdateButtonForANewerRelease_AndSavesTheInterval(int majorAhead, string status, bool button)
     {
         using var w = new MainWindow();
-        var newer = typeof(FrmAdressen).Assembly.GetName().Version!.Major + 1 + ".0.0";
+        var release = typeof(FrmAdressen).Assembly.GetName().Version!.Major + majorAhead + ".0.0";
         var probe = new TcpListener(IPAddress.Loopback, 0);
         probe.Start();
         int port = ((IPEndPoint)probe.LocalEndpoint).Port;
         probe.Stop();
-        using var server = new LatestReleaseServer(newer, new DateTime(2026, 3, 14, 12, 0, 0, DateTimeKind.Utc), port);
+        using var server = new LatestReleaseServer(release, new DateTime(2026, 3, 14, 12, 0, 0, DateTimeKind.Utc), port);
         Environment.SetEnvironmentVariable(Utils.ReleaseBaseVariable, server.BaseAddress);
-        string footnote = "";
+        string texts = "";
 
         AnswerOwn(w, f =>
         {
             var ok = All(f).OfType<Button>().FirstOrDefault(b => b.Visible && b.Text.Replace("&", "") == "OK");
             if (ok == null) return false;
-            footnote = string.Join(" | ", All(f).OfType<Label>().Select(l => l.Text));
+            texts = string.Join(" | ", All(f).OfType<Label>().Select(l => l.Text));
+            All(f).OfType<RadioButton>().Single(r => r.Text == "Jede Woche").Checked = true;
             ok.PerformClick();
             return true;
         }, () => w.Click("UpdateCheckToolStripMenuItem_Click"));
 
-        Assert.Contains("Update verfügbar: v" + newer, footnote);
-        Assert.True(w.Get<ToolStripButton>("btnUpdateAvailable").Visible);
+        Assert.Contains(status, texts);
+        Assert.Equal(button, w.Get<ToolStripButton>("btnUpdateAvailable").Visible);
+        Assert.Equal(1, SettingsManager.Load(SettingsManager.DefaultPath).UpdateIndex);
     }
 }
