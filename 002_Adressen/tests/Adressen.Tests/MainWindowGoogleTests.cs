@@ -15,6 +15,8 @@ public sealed class MainWindowGoogleTests : IDisposable
     private readonly string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
     private readonly string tokenFile;
     private readonly string erika;
+    private readonly SynchronizationContext? testContext = SynchronizationContext.Current;
+    private Control? marshal;
 
     public MainWindowGoogleTests()
     {
@@ -51,13 +53,37 @@ public sealed class MainWindowGoogleTests : IDisposable
         foreach (var name in new[] { GoogleEndpoints.BaseVariable, GoogleEndpoints.TokenVariable, GoogleEndpoints.AuthorizationVariable })
             Environment.SetEnvironmentVariable(name, null);
         try { Directory.Delete(dir, true); } catch (IOException) { }
+        WindowsFormsSynchronizationContext.AutoInstall = true;
+        SynchronizationContext.SetSynchronizationContext(testContext);
+        marshal?.Dispose();
+    }
+
+    /// <summary>
+    /// The window, with awaits in its handlers resuming on this thread, which the test pumps. (Mono's own
+    /// WindowsFormsSynchronizationContext posts to the thread that first used Windows Forms, maybe another test's.)
+    /// </summary>
+    private MainWindow Window(string settings = """{"UpdateIndex":3}""")
+    {
+        WindowsFormsSynchronizationContext.AutoInstall = false;
+        marshal = new Control();
+        marshal.CreateControl();
+        SynchronizationContext.SetSynchronizationContext(new ThisThread(marshal));
+        return new MainWindow(dir, settings);
+    }
+
+    private sealed class ThisThread(Control marshal) : SynchronizationContext
+    {
+        public override void Post(SendOrPostCallback d, object? state) => marshal.BeginInvoke(d, new[] { state });
+        public override void Send(SendOrPostCallback d, object? state) => marshal.Invoke(d, new[] { state });
+        public override SynchronizationContext CreateCopy() => this;
     }
 
     private MainWindow Loaded(string settings = """{"UpdateIndex":3}""")
     {
-        var w = new MainWindow(dir, settings);
+        var w = Window(settings);
         if (!settings.Contains("ContactsAutoload")) w.Click("GoogleTSButton_Click");
-        Until(() => Contacts(w).Count > 0 && !w.Get<ToolStripProgressBar>("toolStripProgressBar").Visible);
+        Until(() => Contacts(w).Count > 0 && !w.Get<ToolStripProgressBar>("toolStripProgressBar").Visible,
+            () => w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text + " | " + string.Join(" / ", w.DialogTexts));
         return w;
     }
 
@@ -71,12 +97,12 @@ public sealed class MainWindowGoogleTests : IDisposable
         return (Contact)contacts.Current;
     }
 
-    private static void Until(Func<bool> condition, int seconds = 15)
+    private static void Until(Func<bool> condition, Func<string>? state = null)
     {
-        var until = DateTime.Now.AddSeconds(seconds);
+        var until = DateTime.Now.AddSeconds(15);
         while (!condition())
         {
-            Assert.True(DateTime.Now < until, "timed out");
+            Assert.True(DateTime.Now < until, "timed out " + state?.Invoke());
             MainWindow.Pump(20);
         }
     }
@@ -230,7 +256,7 @@ public sealed class MainWindowGoogleTests : IDisposable
     [Fact]
     public void RemoveAuthentication_DeletesTheTokenFile()
     {
-        using var w = new MainWindow(dir);
+        using var w = Window();
         w.Answer("Ja");
         w.Click("AuthentMenuItem_Click");
 
@@ -243,7 +269,7 @@ public sealed class MainWindowGoogleTests : IDisposable
         // The window connects to the fixed call-monitor port 1012 (FritzBoxHost points at this machine).
         var box = new TcpListener(IPAddress.Loopback, 1012);
         box.Start();
-        using var w = new MainWindow(dir, """{"UpdateIndex":3,"FritzMonitorEnabled":true,"FritzBoxHost":"127.0.0.1","FritzMonitorPlaySound":false}""");
+        using var w = Window("""{"UpdateIndex":3,"FritzMonitorEnabled":true,"FritzBoxHost":"127.0.0.1","FritzMonitorPlaySound":false}""");
         try
         {
             w.Call("CreateNewDatabase", w.DbPath(), true);
