@@ -15,8 +15,10 @@ public sealed class MainWindowGoogleTests : IDisposable
     private readonly string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
     private readonly string tokenFile;
     private readonly string erika;
+    private static readonly System.Reflection.FieldInfo InvokeControl = typeof(WindowsFormsSynchronizationContext)
+        .GetField("invoke_control", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic)!;
+    private readonly object? sharedInvokeControl = InvokeControl.GetValue(null);
     private readonly SynchronizationContext? testContext = SynchronizationContext.Current;
-    private Control? marshal;
 
     public MainWindowGoogleTests()
     {
@@ -53,29 +55,22 @@ public sealed class MainWindowGoogleTests : IDisposable
         foreach (var name in new[] { GoogleEndpoints.BaseVariable, GoogleEndpoints.TokenVariable, GoogleEndpoints.AuthorizationVariable })
             Environment.SetEnvironmentVariable(name, null);
         try { Directory.Delete(dir, true); } catch (IOException) { }
-        WindowsFormsSynchronizationContext.AutoInstall = true;
+        InvokeControl.SetValue(null, sharedInvokeControl);
         SynchronizationContext.SetSynchronizationContext(testContext);
-        marshal?.Dispose();
     }
 
     /// <summary>
-    /// The window, with awaits in its handlers resuming on this thread, which the test pumps. (Mono's own
-    /// WindowsFormsSynchronizationContext posts to the thread that first used Windows Forms, maybe another test's.)
+    /// The window, with awaits in its handlers (and in task dialogs) resuming on this thread, which the test pumps:
+    /// Mono's WindowsFormsSynchronizationContext posts to one static control, made on the thread that first used
+    /// Windows Forms (maybe another test's); for this test it is a control of this thread.
     /// </summary>
     private MainWindow Window(string settings = """{"UpdateIndex":3}""")
     {
-        WindowsFormsSynchronizationContext.AutoInstall = false;
-        marshal = new Control();
+        var marshal = new Control();
         marshal.CreateControl();
-        SynchronizationContext.SetSynchronizationContext(new ThisThread(marshal));
+        InvokeControl.SetValue(null, marshal);
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
         return new MainWindow(dir, settings);
-    }
-
-    private sealed class ThisThread(Control marshal) : SynchronizationContext
-    {
-        public override void Post(SendOrPostCallback d, object? state) => marshal.BeginInvoke(d, new[] { state });
-        public override void Send(SendOrPostCallback d, object? state) => marshal.Invoke(d, new[] { state });
-        public override SynchronizationContext CreateCopy() => this;
     }
 
     private MainWindow Loaded(string settings = """{"UpdateIndex":3}""")
