@@ -15,10 +15,6 @@ public sealed class MainWindowGoogleTests : IDisposable
     private readonly string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
     private readonly string tokenFile;
     private readonly string erika;
-    private static readonly System.Reflection.FieldInfo InvokeControl = typeof(WindowsFormsSynchronizationContext)
-        .GetField("invoke_control", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic)!;
-    private readonly object? sharedInvokeControl = InvokeControl.GetValue(null);
-    private readonly SynchronizationContext? testContext = SynchronizationContext.Current;
 
     public MainWindowGoogleTests()
     {
@@ -55,23 +51,9 @@ public sealed class MainWindowGoogleTests : IDisposable
         foreach (var name in new[] { GoogleEndpoints.BaseVariable, GoogleEndpoints.TokenVariable, GoogleEndpoints.AuthorizationVariable })
             Environment.SetEnvironmentVariable(name, null);
         try { Directory.Delete(dir, true); } catch (IOException) { }
-        InvokeControl.SetValue(null, sharedInvokeControl);
-        SynchronizationContext.SetSynchronizationContext(testContext);
     }
 
-    /// <summary>
-    /// The window, with awaits in its handlers (and in task dialogs) resuming on this thread, which the test pumps:
-    /// Mono's WindowsFormsSynchronizationContext posts to one static control, made on the thread that first used
-    /// Windows Forms (maybe another test's); for this test it is a control of this thread.
-    /// </summary>
-    private MainWindow Window(string settings = """{"UpdateIndex":3}""")
-    {
-        var marshal = new Control();
-        marshal.CreateControl();
-        InvokeControl.SetValue(null, marshal);
-        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
-        return new MainWindow(dir, settings);
-    }
+    private MainWindow Window(string settings = """{"UpdateIndex":3}""") => new(dir, settings);
 
     private MainWindow Loaded(string settings = """{"UpdateIndex":3}""")
     {
