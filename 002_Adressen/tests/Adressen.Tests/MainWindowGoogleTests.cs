@@ -15,8 +15,6 @@ public sealed class MainWindowGoogleTests : IDisposable
     private readonly string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
     private readonly string tokenFile;
     private readonly string erika;
-    private readonly SynchronizationContext? testContext = SynchronizationContext.Current;
-    private Control? marshal;
 
     public MainWindowGoogleTests()
     {
@@ -53,30 +51,9 @@ public sealed class MainWindowGoogleTests : IDisposable
         foreach (var name in new[] { GoogleEndpoints.BaseVariable, GoogleEndpoints.TokenVariable, GoogleEndpoints.AuthorizationVariable })
             Environment.SetEnvironmentVariable(name, null);
         try { Directory.Delete(dir, true); } catch (IOException) { }
-        WindowsFormsSynchronizationContext.AutoInstall = true;
-        SynchronizationContext.SetSynchronizationContext(testContext);
-        marshal?.Dispose();
     }
 
-    /// <summary>
-    /// The window, with awaits in its handlers resuming on this thread, which the test pumps. (Mono's own
-    /// WindowsFormsSynchronizationContext posts to the thread that first used Windows Forms, maybe another test's.)
-    /// </summary>
-    private MainWindow Window(string settings = """{"UpdateIndex":3}""")
-    {
-        WindowsFormsSynchronizationContext.AutoInstall = false;
-        marshal = new Control();
-        marshal.CreateControl();
-        SynchronizationContext.SetSynchronizationContext(new ThisThread(marshal));
-        return new MainWindow(dir, settings);
-    }
-
-    private sealed class ThisThread(Control marshal) : SynchronizationContext
-    {
-        public override void Post(SendOrPostCallback d, object? state) => marshal.BeginInvoke(d, new[] { state });
-        public override void Send(SendOrPostCallback d, object? state) => marshal.Invoke(d, new[] { state });
-        public override SynchronizationContext CreateCopy() => this;
-    }
+    private MainWindow Window(string settings = """{"UpdateIndex":3}""") => new(dir, settings);
 
     private MainWindow Loaded(string settings = """{"UpdateIndex":3}""")
     {
