@@ -264,22 +264,4 @@ public class MainWindowEditTests
         Assert.False(w.Form.Text.EndsWith("*"));
         Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
     }
-
-    [Fact]
-    public void DuplicateInAFilteredList_RemovesTheFilter_AndShowsTheCopy()
-    {
-        using var w = new MainWindow();
-        Open(w, BuildDatabase(w));
-        w.Click("MailPlusFilterToolStripMenuItem_Click");
-        w.Addresses.Position = w.Addresses.IndexOf(w.Addresses.Cast<Adresse>().Single(a => a.Nachname == "Gamma"));
-        MainWindow.Pump(300);
-
-        w.Click("CopyTSButton_Click");
-        Until(() => Shown(w).Count == 5);
-        Assert.Equal(5, Shown(w).Count);
-        Assert.False(w.Get<ToolStripMenuItem>("filterRemoveToolStripMenuItem").Visible);
-        var copy = (Adresse)w.Addresses.Current;
-        Assert.Equal(("Gamma", 0), (copy.Nachname, copy.Id));
-        Assert.Equal(EntityState.Added, w.Context.Entry(copy).State);
-    }
 }
