@@ -940,11 +940,12 @@ auch später wieder geändert werden.";
             // Fotos der angezeigten Adressen mitladen
             var selectedIds = sourceAddresses.Select(a => a.Id).ToList();
             // Photos are loaded into the context first so the copy made on the background thread
-            // has them available without loading them from there.
-            await _context.Adressen
+            // has them available without loading them from there (synchronously: EF Core's
+            // asynchronous queries fail under Mono).
+            _context.Adressen
                 .Where(a => selectedIds.Contains(a.Id))
                 .Include(a => a.Foto)
-                .LoadAsync();
+                .Load();
         }
 
         // Zielpfad und Dateifilter festlegen
