@@ -224,6 +224,9 @@ namespace Adressen
                     }
                 }
 
+                // The local birthday reminder, as the Google load shows the contacts' one.
+                if (_context != null && !_startMinToTray) ShowBirthdayReminder();
+
                 // Google-Kontakte sollen autmatisch geladen werden
                 if (_settings.ContactsAutoload)
                 {
