@@ -8,14 +8,19 @@
  *     visibility and owner process of any other handle are empty / FALSE / 0; GetActiveWindow gives NULL;
  *     SendMessage answers 0; SetWindowPos and ShowWindow find no such window (FALSE / "was hidden").
  *   - RegisterHotKey / UnregisterHotKey keep a real table: a key combination can be held by one (window, id)
- *     at a time, a second registration of it fails, unregistering an unknown (window, id) fails.
+ *     at a time, a second registration of it fails, unregistering an unknown (window, id) fails. On $DISPLAY
+ *     the key is grabbed on the root window (refused when another client holds it), and each press is posted
+ *     to the window as WM_HOTKEY (see "hot keys" below).
  *   - SetCursorPos moves the X pointer of $DISPLAY (libX11 loaded at run time); FALSE without a display.
  *   - SetDefaultPrinter (winspool.drv) sets the process's PRINTER variable, which CUPS takes as the default
  *     printer of this process.
  * Built by stubs/native/native.targets with gcc into the output folder as libuser32stub.so; the program's
  * App.config maps user32.dll and winspool.drv to it (<dllmap>).
  */
+#include <X11/Xlib.h>
+#include <X11/keysym.h>
 #include <dlfcn.h>
+#include <poll.h>
 #include <pthread.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -187,9 +192,14 @@ EXPORT unsigned int GetWindowThreadProcessId(HWND hWnd, unsigned int *lpdwProces
     return 0;
 }
 
-/* ---- hot keys: a real table, so a key combination is held once ---- */
+/* ---- hot keys: a real table, so a key combination is held once ----
+ * With an X display (libX11 loaded at run time), a registration grabs its key on the root window through a
+ * connection of the stand-in's own, and a reader thread posts each press to the registered window as Mono's
+ * X11 driver takes a posted message: a ClientMessage of type _SWF_PostMessageAtom with data.l[] = hwnd, msg,
+ * wParam, lParam (the hwnd a Mono control gives out is its X window). */
 
 #define MAX_HOTKEYS 64
+#define WM_HOTKEY 0x0312
 
 struct hotkey
 {
@@ -197,6 +207,8 @@ struct hotkey
     int id;
     unsigned int modifiers;
     unsigned int vk;
+    KeyCode keycode;
+    unsigned int mask;
 };
 
 static struct hotkey hotkeys[MAX_HOTKEYS];
@@ -205,6 +217,102 @@ static pthread_mutex_t hotkeyLock = PTHREAD_MUTEX_INITIALIZER;
 
 /* MOD_NOREPEAT (0x4000) does not change which key combination is meant. */
 #define MODIFIER_MASK 0x000F
+
+#define X11_FUNCTIONS(F) F(XOpenDisplay) F(XDefaultRootWindow) F(XKeysymToKeycode) F(XGrabKey) F(XUngrabKey) \
+    F(XSync) F(XSetErrorHandler) F(XPending) F(XNextEvent) F(XInternAtom) F(XSendEvent) F(XFlush) F(XConnectionNumber)
+#define X11_POINTER(name) static __typeof__(name) *x##name;
+X11_FUNCTIONS(X11_POINTER)
+
+static Display *hotkeyDisplay;
+static Atom postMessageAtom;
+static XErrorHandler previousErrorHandler;
+static int grabRefused;
+
+/* The grab variants: with NumLock (Mod2) and CapsLock on, the same keys arrive with these added. */
+static const unsigned int lockMasks[] = { 0, LockMask, Mod2Mask, LockMask | Mod2Mask };
+
+static int grab_error(Display *display, XErrorEvent *error)
+{
+    if (display != hotkeyDisplay) return previousErrorHandler(display, error);
+    if (error->error_code == BadAccess) grabRefused = 1;
+    return 0;
+}
+
+static void *hotkey_reader(void *unused)
+{
+    (void)unused;
+    struct pollfd connection = { xXConnectionNumber(hotkeyDisplay), POLLIN, 0 };
+    for (;;)
+    {
+        pthread_mutex_lock(&hotkeyLock);
+        while (xXPending(hotkeyDisplay))
+        {
+            XEvent event;
+            xXNextEvent(hotkeyDisplay, &event);
+            unsigned int mask = event.xkey.state & (ShiftMask | ControlMask | Mod1Mask | Mod4Mask);
+            for (int i = 0; event.type == KeyPress && i < hotkeyCount; i++)
+            {
+                if (hotkeys[i].keycode != event.xkey.keycode || hotkeys[i].mask != mask) continue;
+                XEvent message = { .xclient = { .type = ClientMessage, .window = (Window)hotkeys[i].hWnd,
+                                                .message_type = postMessageAtom, .format = 32 } };
+                message.xclient.data.l[0] = (long)hotkeys[i].hWnd;
+                message.xclient.data.l[1] = WM_HOTKEY;
+                message.xclient.data.l[2] = hotkeys[i].id;
+                message.xclient.data.l[3] = (long)(hotkeys[i].modifiers | hotkeys[i].vk << 16);
+                xXSendEvent(hotkeyDisplay, (Window)hotkeys[i].hWnd, False, 0, &message);
+            }
+            xXFlush(hotkeyDisplay);
+        }
+        pthread_mutex_unlock(&hotkeyLock);
+        /* A grab or ungrab may have read a press into the queue: look again at least every 100 ms. */
+        poll(&connection, 1, 100);
+    }
+    return NULL;
+}
+
+/* Opens the stand-in's connection and starts the reader once; FALSE without libX11 or a display. */
+static BOOL hotkey_display(void)
+{
+    if (hotkeyDisplay != NULL) return 1;
+    void *x11 = dlopen("libX11.so.6", RTLD_LAZY);
+    if (x11 == NULL) return 0;
+#define X11_LOAD(name) if ((x##name = (__typeof__(name) *)dlsym(x11, #name)) == NULL) return 0;
+    X11_FUNCTIONS(X11_LOAD)
+    hotkeyDisplay = xXOpenDisplay(NULL);
+    if (hotkeyDisplay == NULL) return 0;
+    postMessageAtom = xXInternAtom(hotkeyDisplay, "_SWF_PostMessageAtom", False);
+    pthread_t reader;
+    pthread_create(&reader, NULL, hotkey_reader, NULL);
+    pthread_detach(reader);
+    return 1;
+}
+
+/* The X key of a Windows virtual key: letters, digits, F1-F12; 0 when there is none. */
+static KeyCode hotkey_keycode(unsigned int vk)
+{
+    KeySym keysym = vk >= 'A' && vk <= 'Z' ? XK_a + (vk - 'A')
+                  : vk >= '0' && vk <= '9' ? XK_0 + (vk - '0')
+                  : vk >= 0x70 && vk <= 0x7B ? XK_F1 + (vk - 0x70) : NoSymbol;
+    return keysym == NoSymbol ? 0 : xXKeysymToKeycode(hotkeyDisplay, keysym);
+}
+
+/* Grabs (or releases) the key with all lock variants; a grab another client holds is refused (FALSE). */
+static BOOL hotkey_grab(struct hotkey *key, BOOL grab)
+{
+    Window root = xXDefaultRootWindow(hotkeyDisplay);
+    grabRefused = 0;
+    previousErrorHandler = xXSetErrorHandler(grab_error);
+    for (int i = 0; i < 4; i++)
+    {
+        if (grab) xXGrabKey(hotkeyDisplay, key->keycode, key->mask | lockMasks[i], root, False, GrabModeAsync, GrabModeAsync);
+        else xXUngrabKey(hotkeyDisplay, key->keycode, key->mask | lockMasks[i], root);
+    }
+    xXSync(hotkeyDisplay, False);
+    xXSetErrorHandler(previousErrorHandler);
+    if (!grabRefused) return 1;
+    if (grab) hotkey_grab(key, 0);
+    return 0;
+}
 
 EXPORT BOOL RegisterHotKey(HWND hWnd, int id, unsigned int fsModifiers, unsigned int vk)
 {
@@ -223,7 +331,14 @@ EXPORT BOOL RegisterHotKey(HWND hWnd, int id, unsigned int fsModifiers, unsigned
         hotkeys[hotkeyCount].id = id;
         hotkeys[hotkeyCount].modifiers = fsModifiers & MODIFIER_MASK;
         hotkeys[hotkeyCount].vk = vk;
-        hotkeyCount++;
+        /* MOD_ALT, MOD_CONTROL, MOD_SHIFT, MOD_WIN */
+        hotkeys[hotkeyCount].mask = (fsModifiers & 1 ? Mod1Mask : 0) | (fsModifiers & 2 ? ControlMask : 0)
+                                  | (fsModifiers & 4 ? ShiftMask : 0) | (fsModifiers & 8 ? Mod4Mask : 0);
+        hotkeys[hotkeyCount].keycode = hotkey_display() ? hotkey_keycode(vk) : 0;
+        if (hotkeys[hotkeyCount].keycode == 0 || hotkey_grab(&hotkeys[hotkeyCount], 1))
+            hotkeyCount++;
+        else
+            result = 0;
     }
     pthread_mutex_unlock(&hotkeyLock);
     return result;
@@ -237,6 +352,8 @@ EXPORT BOOL UnregisterHotKey(HWND hWnd, int id)
     {
         if (hotkeys[i].hWnd == hWnd && hotkeys[i].id == id)
         {
+            if (hotkeys[i].keycode != 0)
+                hotkey_grab(&hotkeys[i], 0);
             hotkeys[i] = hotkeys[--hotkeyCount];
             result = 1;
             break;

@@ -1,13 +1,15 @@
+using System.Diagnostics;
 using System.Drawing.Imaging;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using Adressen.frm;
 using ReleaseServer;
 
 namespace Adressen.Tests;
 
-/// <summary>The main window's tools: vCard, birthdays, copy scheme, tray, text-box menu, update check.</summary>
+/// <summary>The main window's tools: vCard, birthdays, copy scheme, tray, global hot key, text-box menu, update check.</summary>
 public class MainWindowToolsTests
 {
     private static Adresse Shown(MainWindow w) => (Adresse)w.Addresses.Current;
@@ -168,6 +170,35 @@ public class MainWindowToolsTests
         Assert.Equal(1d, w.Form.Opacity);
         Assert.False(w.Get<NotifyIcon>("notifyIcon").Visible);
         Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f is FrmSplashScreen);
+    }
+
+    [DllImport("libX11.so.6")] private static extern IntPtr XOpenDisplay(string? name);
+    [DllImport("libX11.so.6")] private static extern IntPtr XDefaultRootWindow(IntPtr display);
+    [DllImport("libX11.so.6")] private static extern byte XKeysymToKeycode(IntPtr display, IntPtr keysym);
+    [DllImport("libX11.so.6")] private static extern int XGrabKey(IntPtr display, int keycode, uint modifiers, IntPtr window, bool ownerEvents, int pointerMode, int keyboardMode);
+    [DllImport("libX11.so.6")] private static extern int XSync(IntPtr display, bool discard);
+    [DllImport("libX11.so.6")] private static extern int XCloseDisplay(IntPtr display);
+
+    /// <summary>Strg+Alt+key, pressed through the X server (xdotool's XTest) while the window has the focus, hides it
+    /// to the tray; a combination another X client has grabbed is refused with the program's warning.</summary>
+    [Fact]
+    public void GlobalHotkey_HidesToTray_AndACombinationTakenElsewhereIsRefused()
+    {
+        using var w = new MainWindow(null, "{\"UpdateIndex\":3,\"GlobalHotkeyEnabled\":true,\"GlobalHotkeyKey\":\"K\",\"ShowBalloonTipMin2Tray\":false}");
+        // Tray mode, as with a watched folder or the call monitor on.
+        w.Get<ToolStripButton>("min2TrayTSButton").Visible = true;
+        Process.Start("xdotool", $"windowfocus --sync {w.Form.Handle} key ctrl+alt+k")!.WaitForExit();
+        PumpUntil(() => w.Get<NotifyIcon>("notifyIcon").Visible);
+        Assert.True(w.Get<NotifyIcon>("notifyIcon").Visible);
+
+        IntPtr other = XOpenDisplay(null);
+        XGrabKey(other, XKeysymToKeycode(other, (IntPtr)'j'), 0x0C, XDefaultRootWindow(other), false, 1, 1); // ControlMask | Mod1Mask
+        XSync(other, false);
+        w.Get<AppSettings>("_settings").GlobalHotkeyKey = "J";
+        w.Call("RegisterGlobalHotkey");
+        PumpUntil(() => w.DialogTexts.Count > 0);
+        XCloseDisplay(other);
+        Assert.Contains("'Strg + Alt + J' konnte nicht reserviert werden", string.Join(";", w.DialogTexts));
     }
 
     [Fact]
