@@ -625,7 +625,7 @@ public partial class FrmAdressen : Form
         {
             // Uri.EscapeDataString kodiert Sonderzeichen für das Windows-Betriebssystem korrekt
             string uri = $"mailto:{Uri.EscapeDataString(selectedMail)}";
-            Process.Start(new ProcessStartInfo(uri) { UseShellExecute = true });
+            Utils.ShellOpen(uri);
         }
         catch (Exception ex)
         {

@@ -829,7 +829,7 @@ namespace Adressen
         {
             try
             {
-                Process.Start(new ProcessStartInfo { FileName = "https://contacts.google.com/", UseShellExecute = true });
+                Utils.ShellOpen("https://contacts.google.com/");
             }
             catch (Exception ex) when (ex is Win32Exception || ex is InvalidOperationException)
             {
@@ -853,11 +853,7 @@ namespace Adressen
                 {
                     try
                     {
-                        Process.Start(new ProcessStartInfo
-                        {
-                            FileName = $"https://contacts.google.com/person/{resourceId}",
-                            UseShellExecute = true
-                        });
+                        Utils.ShellOpen($"https://contacts.google.com/person/{resourceId}");
                     }
                     catch (Exception ex)
                     {

@@ -271,7 +271,7 @@ partial class FrmAdressen
             Buttons = { writerButton, folderButton, closeButton }
         };
         writerButton.Click += (s, e) => { StartLibreOfficeWriter(); };
-        folderButton.Click += (s, e) => { System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo { FileName = folder, UseShellExecute = true }); };
+        folderButton.Click += (s, e) => { cls.Utils.ShellOpen(folder); };
         page.Created += (s, e) => // TaskDialog wird oben angezeigt
         {
             nint hwnd = NativeMethods.GetActiveWindow();

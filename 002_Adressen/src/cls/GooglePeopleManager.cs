@@ -218,7 +218,7 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
         {
             ClientSecrets = GoogleClientSecrets.FromFile(clientSecretPath).Secrets
         };
-        var credential = await GoogleWebAuthorizationBroker.AuthorizeAsync(initializer, [PeopleServiceService.Scope.Contacts], UserKey, token, dataStore).ConfigureAwait(false);
+        var credential = await GoogleWebAuthorizationBroker.AuthorizeAsync(initializer, [PeopleServiceService.Scope.Contacts], UserKey, token, dataStore, new CodeReceiver()).ConfigureAwait(false);
 
         var service = new PeopleServiceService(new BaseClientService.Initializer
         {
@@ -237,6 +237,16 @@ public class GooglePeopleManager(string clientSecretPath, string tokenDirectory)
     /// <summary>The Google sign-in flow with the sign-in page and token endpoint of <see cref="GoogleEndpoints"/>.</summary>
     private sealed class FlowInitializer(string authorizationUrl, string tokenServerUrl)
         : GoogleAuthorizationCodeFlow.Initializer(authorizationUrl, tokenServerUrl, GoogleAuthConsts.RevokeTokenUrl);
+
+    /// <summary>The broker's local code receiver, opening the sign-in page as the program opens every address (<see cref="Utils.ShellOpen"/>).</summary>
+    private sealed class CodeReceiver : LocalServerCodeReceiver
+    {
+        protected override bool OpenBrowser(string url)
+        {
+            Utils.ShellOpen(url);
+            return true;
+        }
+    }
     #endregion
 
     #region Gruppen und Fotos

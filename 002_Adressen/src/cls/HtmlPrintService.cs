@@ -1,4 +1,3 @@
-using System.Diagnostics;
 using System.Globalization;
 using System.Text;
 
@@ -27,7 +26,7 @@ namespace Adressen.cls
             try
             {
                 File.WriteAllText(path, BuildHtml(dgv, name, compact), new UTF8Encoding(false));
-                Process.Start(new ProcessStartInfo(path) { UseShellExecute = true });
+                Utils.ShellOpen(path);
             }
             catch (Exception ex)
             {

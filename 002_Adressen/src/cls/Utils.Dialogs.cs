@@ -272,12 +272,23 @@ namespace Adressen.cls
         {
             try
             {
-                using Process? _ = Process.Start(new ProcessStartInfo(target) { UseShellExecute = true });
+                ShellOpen(target);
             }
             catch (Exception ex)
             {
                 ErrTaskDlg(hwnd, ex, prefixMsg: errorText);
             }
+        }
+
+        /// <summary>
+        /// Öffnet eine Datei, einen Ordner oder eine Adresse mit ihrem Programm: unter Windows über die Shell, sonst über
+        /// xdg-open (Monos Shell-Start öffnet dort weder Dokumente noch Adressen).
+        /// </summary>
+        public static void ShellOpen(string target)
+        {
+            using Process? _ = Process.Start(Environment.OSVersion.Platform == PlatformID.Win32NT
+                ? new ProcessStartInfo(target) { UseShellExecute = true }
+                : new ProcessStartInfo("xdg-open", "'" + target.Replace("'", "'\\''") + "'") { UseShellExecute = false });
         }
 
         /// <summary>
