@@ -144,6 +144,23 @@ public sealed class GoogleTests : IDisposable
         Assert.Equal(["★"], result.Contacts.Single(c => c.Vorname == "Erika").GroupNames);
     }
 
+    [Fact]
+    public async Task SignInWithoutToken_OpensTheSignInPageThroughXdgOpen_AndStoresTheToken()
+    {
+        foreach (var file in Directory.GetFiles(tokenDirectory)) File.Delete(file);
+        MainWindow.LogXdgOpen();
+
+        var load = manager.LoadContactsAsync(CancellationToken.None);
+        string? url = MainWindow.XdgOpened(line => line.StartsWith(server.AuthorizationEndpoint + "?"));
+        Assert.True(url != null, load.Exception?.ToString());
+        // The browser: the stand-in's sign-in page sends it straight back to the program's receiver with a code.
+        await HttpService.Client.GetStringAsync(url);
+
+        Assert.Equal(3, (await load).Contacts.Count);
+        Assert.True(manager.LastAuthorizationWasInteractive);
+        Assert.Single(Directory.GetFiles(tokenDirectory));
+    }
+
     [Theory]
     [InlineData(false)]
     [InlineData(true)]

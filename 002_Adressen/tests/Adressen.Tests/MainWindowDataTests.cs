@@ -223,6 +223,9 @@ public class MainWindowDataTests
             var list = w.Get<ListView>("dokuListView");
             Assert.Equal([letter], list.Items.Cast<ListViewItem>().Select(i => i.Text));
             list.Items[0].Selected = true;
+            MainWindow.LogXdgOpen();
+            w.Click("DokuShowTSButton_Click");
+            Assert.NotNull(MainWindow.XdgOpened(line => line == letter));
             w.Click("DokuMinusTSButton_Click");
             Assert.Empty(list.Items);
             Save(w);

@@ -120,6 +120,30 @@ internal sealed class MainWindow : IDisposable
         Pump(300);
     }
 
+    private static readonly Lazy<string> XdgOpenLog = new(() =>
+    {
+        string bin = Path.Combine(Path.GetTempPath(), "adr-xdg-" + Guid.NewGuid().ToString("N")), log = Path.Combine(bin, "log");
+        Directory.CreateDirectory(bin);
+        File.WriteAllText(Path.Combine(bin, "xdg-open"), $"#!/bin/sh\nprintf '%s\\n' \"$1\" >> '{log}'\n");
+        System.Diagnostics.Process.Start("chmod", $"+x '{bin}/xdg-open'")!.WaitForExit();
+        Environment.SetEnvironmentVariable("PATH", bin + ":" + Environment.GetEnvironmentVariable("PATH"));
+        return log;
+    });
+
+    /// <summary>Puts a logging xdg-open first in this process's PATH, which Mono's Process.Start searches.</summary>
+    public static void LogXdgOpen() => _ = XdgOpenLog.Value;
+
+    /// <summary>
+    /// The first line that matches among the targets handed to the logging xdg-open within 10 s, else null.
+    /// </summary>
+    public static string? XdgOpened(Func<string, bool> match)
+    {
+        string log = XdgOpenLog.Value;
+        for (var until = DateTime.Now.AddSeconds(10); DateTime.Now < until; Thread.Sleep(50))
+            if (File.Exists(log) && File.ReadAllLines(log).FirstOrDefault(match) is { } line) return line;
+        return null;
+    }
+
     public void Dispose()
     {
         _answerTimer.Stop();
