@@ -166,13 +166,22 @@ namespace Adressen
 
 		#region EventHandlerImageTransfer
 
+		private const string PhotoPngFormat = "Adressen.FotoPng";
+
 		private void CopyToolStripMenuItem_Click(object? sender, EventArgs e)
 		{
 			if (this.topAlignZoomPictureBox.Image != null && this.delPictboxToolStripButton.Enabled)
 			{
 				try
 				{
-					Clipboard.SetImage(this.topAlignZoomPictureBox.Image);
+					// The PNG bytes go along under a format of their own: Mono's Clipboard.GetImage()
+					// returns null, the paste falls back to them.
+					DataObject data = new();
+					data.SetImage(this.topAlignZoomPictureBox.Image);
+					using MemoryStream ms = new();
+					this.topAlignZoomPictureBox.Image.Save(ms, ImageFormat.Png);
+					data.SetData(PhotoPngFormat, ms.ToArray());
+					Clipboard.SetDataObject(data, true);
 				}
 				catch (Exception ex)
 				{
@@ -196,7 +205,7 @@ namespace Adressen
 			}
 
 			// 2. Bild SELBST aus dem Clipboard holen
-			Image? clipboardImage = Clipboard.GetImage();
+			Image? clipboardImage = Clipboard.GetImage() ?? (Clipboard.GetData(PhotoPngFormat) is byte[] png ? Image.FromStream(new MemoryStream(png)) : null);
 			if (clipboardImage == null) return;
 
 			// --- LOGIK FÜR TABPAGE ADRESSEN ---

@@ -209,6 +209,24 @@ public class MainWindowEditTests
     }
 
     [Fact]
+    public void PhotoCopiedAndPastedIntoAnotherAddress_IsSavedWithIt()
+    {
+        using var w = new MainWindow();
+        string path = BuildDatabase(w);
+        Open(w, path);
+        w.Click("CopyToolStripMenuItem_Click");
+        w.Addresses.Position = w.Addresses.IndexOf(w.Addresses.Cast<Adresse>().Single(a => a.Nachname == "Beta"));
+        MainWindow.Pump(300);
+
+        w.Click("PasteToolStripMenuItem_Click");
+        Assert.EndsWith("*", w.Form.Text);
+        w.Click("SaveTSButton_Click");
+        Until(() => !w.Form.Text.EndsWith("*"));
+        using var context = new AdressenDbContext(path);
+        Assert.NotEmpty(context.Adressen.Include(a => a.Foto).Single(a => a.Nachname == "Beta").Foto!.Fotodaten);
+    }
+
+    [Fact]
     public void OpenAFileThatIsNoDatabase_KeepsTheOpenOne_AndCleansTheRecentList()
     {
         using var w = new MainWindow();
