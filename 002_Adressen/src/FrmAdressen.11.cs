@@ -215,6 +215,8 @@ namespace Adressen {
                         // without a photo.
                         byte[] photoBytes = await HttpService.Client.GetByteArrayAsync(googleKontakt.PhotoUrl);
                         address.Foto = new Foto { Fotodaten = photoBytes };
+                        // The local list tracks the address alone; its photo is added here.
+                        this._context?.Add(address.Foto);
                     }
                     catch {
                     }

@@ -2,6 +2,7 @@ using System.Drawing.Imaging;
 using System.Net;
 using System.Net.Sockets;
 using GoogleServer;
+using Microsoft.EntityFrameworkCore;
 
 namespace Adressen.Tests;
 
@@ -203,6 +204,23 @@ public sealed class MainWindowGoogleTests : IDisposable
         var copied = (Adresse)w.Addresses.Current;
         Assert.Equal(("Beispiel", "0221 998877"), (copied.Nachname, copied.Telefon1));
         Assert.Same(w.Get<TabPage>("addressTabPage"), w.Get<TabControl>("tabControl").SelectedTab);
+    }
+
+    [Fact]
+    public void CopyGoogleToLocal_StoresTheContactsPhoto()
+    {
+        using (var photo = new Bitmap(40, 30))
+            MainWindow.Wait(Manager().UpdateContactPhotoAsync(erika, photo, ImageFormat.Png, CancellationToken.None));
+        using var w = Window();
+        w.OpenNewDatabase();
+        w.Click("GoogleTSButton_Click");
+        Until(() => Contacts(w).Count > 0);
+        Select(w, "Erika");
+        w.Click("CopyToOtherDGVMenuItem_Click");
+        w.Click("SaveTSButton_Click");
+
+        using var db = new AdressenDbContext(w.DbPath());
+        Assert.NotEmpty(Assert.Single(db.Adressen.Include(a => a.Foto).Where(a => a.Foto != null)).Foto!.Fotodaten);
     }
 
     [Fact]
