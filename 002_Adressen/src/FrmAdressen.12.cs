@@ -51,6 +51,7 @@ public partial class FrmAdressen
             "Sehr geehrte Damen und Herren"
         ];
         bookmarkTextDictionary = [];
+        FillWordProcessingDictionary(); // all bookmark names from the start (F11 lists its keys)
         allAddressMemberships = new SortedSet<string>(StringComparer.OrdinalIgnoreCase);
         curAddressMemberships = new SortedSet<string>(StringComparer.OrdinalIgnoreCase);
         allContactMemberships = new SortedSet<string>(StringComparer.OrdinalIgnoreCase);

@@ -132,7 +132,7 @@ public sealed class MainWindowLettersTests : IDisposable
         using var w = Open(word: null);
         w.Answer("Einstellungen", "Abbrechen");
 
-        w.Click("WordHelpToolStripMenuItem_Click");
+        w.Call("ProcessCmdKey", new Message(), Keys.F11);
         WaitFor(() => w.DialogTexts.Count == 2);
 
         Assert.Contains("ANSCHRIFT", w.DialogTexts[0]);
