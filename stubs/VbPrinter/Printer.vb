@@ -118,9 +118,18 @@ Namespace Microsoft.VisualBasic.PowerPacks.Printing.Compatibility.VB6
                 AddHandler document.PrintPage,
                     Sub(sender, e)
                         e.Graphics.PageUnit = GraphicsUnit.Millimeter
+                        ' Mono's printing Graphics draws each unit as a point whatever PageUnit says, but sizes fonts as
+                        ' on a 96-dpi screen: scaled by 72/96, its unit is 1/96 inch and the letters have their size.
+                        ' Mono keeps the Graphics from page to page, so the scale is set anew.
+                        Dim unitsPerMm As Single = 1
+                        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                            e.Graphics.ResetTransform()
+                            e.Graphics.ScaleTransform(72 / 96.0F, 72 / 96.0F)
+                            unitsPerMm = 96 / 25.4F
+                        End If
                         For Each item In _pages(page)
                             Using font = CreateFont(item.FontName, item.FontSize, item.FontBold)
-                                e.Graphics.DrawString(item.Text, font, Brushes.Black, item.X, item.Y)
+                                e.Graphics.DrawString(item.Text, font, Brushes.Black, item.X * unitsPerMm, item.Y * unitsPerMm)
                             End Using
                         Next
                         page += 1

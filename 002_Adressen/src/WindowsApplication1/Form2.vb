@@ -112,18 +112,18 @@ Public Class Form2
                     ' The date field must hold the day in characters 1-2 and the month in 4-5,
                     ' e.g. "24.12.1980" gives "24" and "12".
                     If Mid(adr.geb, 1, 2) = tagadr And Mid(adr.geb, 4, 2) = monatadr Then
-                        ' The current year is used, so the weekday shown is the one in this year.
-                        dat = CDate(Mid(adr.geb, 1, 2) & "." & Mid(adr.geb, 4, 2) & "." & Format(Now, "yyyy"))
+                        ' The current year is used, so the weekday shown is the one in this year (29.02 may become 01.03).
+                        dat = DateSerial(Year(Now), Mid(adr.geb, 4, 2), Mid(adr.geb, 1, 2))
                         ListBox1.Items.Add(Format(dat, "dd.MM.yyyy ddd") & "   " & adr.geb & "   " & Trim(adr.na) & " " & Trim(adr.vona) & "  Geburtstag ")
                     End If
 
                     If Mid(adr.ter1, 1, 2) = tagadr And Mid(adr.ter1, 4, 2) = monatadr Then
-                        dat = CDate(Mid(adr.ter1, 1, 2) & "." & Mid(adr.ter1, 4, 2) & "." & Format(Now, "yyyy"))
+                        dat = DateSerial(Year(Now), Mid(adr.ter1, 4, 2), Mid(adr.ter1, 1, 2))
                         ListBox1.Items.Add(Format(dat, "dd.MM.yyyy ddd") & "   " & adr.ter1 & "   " & Trim(adr.na) & " " & Trim(adr.vona) & "  " & adr.grund1)
                     End If
 
                     If Mid(adr.ter2, 1, 2) = tagadr And Mid(adr.ter2, 4, 2) = monatadr Then
-                        dat = CDate(Mid(adr.ter2, 1, 2) & "." & Mid(adr.ter2, 4, 2) & "." & Format(Now, "yyyy"))
+                        dat = DateSerial(Year(Now), Mid(adr.ter2, 4, 2), Mid(adr.ter2, 1, 2))
                         ListBox1.Items.Add(Format(dat, "dd.MM.yyyy ddd") & "   " & adr.ter2 & "   " & Trim(adr.na) & " " & Trim(adr.vona) & "  " & adr.grund2)
                     End If
 

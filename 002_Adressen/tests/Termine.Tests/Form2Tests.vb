@@ -16,6 +16,7 @@ Public Class Form2Tests
         Environment.CurrentDirectory = _folder
         WriteAddresses(Record("Müller", "Anna", "24.12.1980", "03.12.2020", "Zahnarzt", "", ""),
                        Record("Schmidt", "Bernd", "01.12.1975", "", "", "15.03.2021", "Versicherung"),
+                       Record("Schalt", "Sepp", "29.02.1980", "", "", "29.02.2024", "Schalttag"),
                        Record("Ohne", "Termin", "", "", "", "", ""))
     End Sub
 
@@ -53,22 +54,26 @@ Public Class Form2Tests
     End Sub
 
     Private Shared Function Line(day As Integer, month As Integer, text As String) As String
-        Return Format(New Date(Now.Year, month, day), "dd.MM.yyyy ddd") & "   " & text
+        Return Format(DateSerial(Now.Year, month, day), "dd.MM.yyyy ddd") & "   " & text
     End Function
 
     <Fact>
     Public Sub Load_ListsBirthdaysAndRemindersUnderTheirMonth_InDayOrder()
+        ' A 29.02 is listed (as 01.03 outside a leap year) and the months after it follow.
         Using form As New Form2()
             form.Show()
             Dim items = form.ListBox1.Items.Cast(Of String)().Select(Function(s) s.TrimEnd()).ToList()
 
             Dim entries = items.Where(Function(s) s.Length > 0 AndAlso Not s.EndsWith("-")).ToList()
-            Assert.Equal({Line(15, 3, "15.03.2021   Schmidt Bernd  Versicherung"),
+            Assert.Equal({Line(29, 2, "29.02.1980   Schalt Sepp  Geburtstag"),
+                          Line(29, 2, "29.02.2024   Schalt Sepp  Schalttag"),
+                          Line(15, 3, "15.03.2021   Schmidt Bernd  Versicherung"),
                           Line(1, 12, "01.12.1975   Schmidt Bernd  Geburtstag"),
                           Line(3, 12, "03.12.2020   Müller Anna  Zahnarzt"),
                           Line(24, 12, "24.12.1980   Müller Anna  Geburtstag")}, entries)
-            Assert.Equal(items.IndexOf("März----------------------") + 2, items.IndexOf(entries(0)))
-            Assert.Equal(items.IndexOf("Dezember-----------------") + 2, items.IndexOf(entries(1)))
+            Assert.Equal(items.IndexOf("Februar-------------------") + 2, items.IndexOf(entries(0)))
+            Assert.Equal(items.IndexOf("März----------------------") + 2, items.IndexOf(entries(2)))
+            Assert.Equal(items.IndexOf("Dezember-----------------") + 2, items.IndexOf(entries(3)))
         End Using
     End Sub
 
