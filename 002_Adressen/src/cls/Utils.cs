@@ -179,6 +179,21 @@ namespace Adressen.cls
             }
         }
 
+        /// <summary>
+        /// Bereitet die Graphics einer Druckseite vor und gibt ihre Einheiten je 1/100 Zoll zurück. Windows druckt in
+        /// 1/100 Zoll (PageUnit Display). Monos Druck-Graphics zeichnet jede Einheit als Punkt, welche PageUnit auch
+        /// gilt, misst Schriften aber wie auf einem 96-dpi-Bildschirm: um 72/96 skaliert ist ihre Einheit 1/96 Zoll, und
+        /// die Buchstaben haben ihre Punktgröße. PageUnit Point braucht Mono nur, damit DrawString im Rechteck an dessen
+        /// Rand abschneidet (bei Display schon bei 72/96 davon); Font.GetHeight gibt dann Punkte statt 1/96 Zoll.
+        /// </summary>
+        public static float PreparePrintGraphics(Graphics g)
+        {
+            if (Type.GetType("Mono.Runtime") == null) return 1F;
+            g.ScaleTransform(72F / 96, 72F / 96);
+            g.PageUnit = GraphicsUnit.Point;
+            return 0.96F;
+        }
+
         /// <summary>Umriss eines Rechtecks mit abgerundeten Ecken (Radius in Pixel).</summary>
         public static GraphicsPath GetRoundedRectanglePath(Rectangle rect, int radius)
         {

@@ -54,18 +54,18 @@ namespace Adressen.frm
         private static int Hundredths(int millimetres) => (int)Math.Round(millimetres / 25.4 * 100);
 
         /// <summary>
-        /// Draws sender and recipient; the page unit is 1/100 inch, as in printing.
+        /// Draws sender and recipient in 1/100 inch times the given scale (the printing Graphics' units per 1/100 inch).
         /// </summary>
-        private void DrawEnvelope(Graphics g)
+        private void DrawEnvelope(Graphics g, float scale = 1F)
         {
             using var senderFont = new Font(_recipientFont.FontFamily, 8F);
             string senderLine = string.Join(" · ", senderTextBox.Lines.Select(l => l.Trim()).Where(l => l.Length > 0));
-            g.DrawString(senderLine, senderFont, Brushes.Black, Hundredths(10), Hundredths(10));
+            g.DrawString(senderLine, senderFont, Brushes.Black, Hundredths(10) * scale, Hundredths(10) * scale);
             g.DrawString(recipientTextBox.Text, _recipientFont, Brushes.Black,
-                Hundredths((int)leftNumericUpDown.Value), Hundredths((int)topNumericUpDown.Value));
+                Hundredths((int)leftNumericUpDown.Value) * scale, Hundredths((int)topNumericUpDown.Value) * scale);
         }
 
-        private void PrintDocument_PrintPage(object sender, PrintPageEventArgs e) => DrawEnvelope(e.Graphics!);
+        private void PrintDocument_PrintPage(object sender, PrintPageEventArgs e) => DrawEnvelope(e.Graphics!, Utils.PreparePrintGraphics(e.Graphics!));
 
         /// <summary>
         /// The preview is drawn into a bitmap of 100 dpi, so it needs no printer.

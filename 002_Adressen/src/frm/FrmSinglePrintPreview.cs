@@ -96,7 +96,12 @@ namespace Adressen.frm
             }
         }
 
-        private void PrintDocument_PrintPage(object sender, PrintPageEventArgs e) => DrawCard(e.Graphics!, e.MarginBounds);
+        private void PrintDocument_PrintPage(object sender, PrintPageEventArgs e)
+        {
+            float scale = Utils.PreparePrintGraphics(e.Graphics!);
+            var m = e.MarginBounds;
+            DrawCard(e.Graphics!, Rectangle.Round(new RectangleF(m.X * scale, m.Y * scale, m.Width * scale, m.Height * scale)));
+        }
 
         private void PrintButton_Click(object sender, EventArgs e)
         {

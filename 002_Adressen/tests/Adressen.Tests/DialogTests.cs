@@ -1,3 +1,4 @@
+using System.Reflection;
 using System.Text;
 using Adressen.frm;
 using Microsoft.Data.Sqlite;
@@ -137,6 +138,32 @@ public class DialogTests
         string text = FrmCopyScheme.Expand("{ANSCHRIFT}\r\nTelefon: {Telefon1}\r\nE-Mail: {Mail1}\r\nGruß {Unbekannt}", bookmarks);
 
         Assert.Equal(string.Join(Environment.NewLine, "Max Muster", "Weg 1", "01234 Ort", "E-Mail: m@x.de", "Gruß {Unbekannt}"), text);
+    }
+
+    [Fact]
+    public void Print_CardAndEnvelope_DrawTheirTextAtThePlaceInPoints()
+    {
+        // No printer here. Mono draws text on a bitmap as on its printing Graphics: one unit a device unit, whatever
+        // PageUnit says; a printed page's device unit is the point. Title 1 inch from the corner, recipient 110 mm.
+        static int FirstInkRightOf(Form form, Size page, Rectangle margins, int fromX)
+        {
+            using var bitmap = new Bitmap(page.Width, page.Height);
+            using (var g = Graphics.FromImage(bitmap))
+            {
+                g.Clear(Color.White);
+                form.GetType().GetMethod("PrintDocument_PrintPage", BindingFlags.Instance | BindingFlags.NonPublic)!
+                    .Invoke(form, [null, new System.Drawing.Printing.PrintPageEventArgs(g, margins, new Rectangle(Point.Empty, page), null!)]);
+            }
+            for (int x = fromX; x < page.Width; x++)
+                for (int y = 0; y < page.Height; y++)
+                    if (bitmap.GetPixel(x, y).GetBrightness() < 0.5F) return x;
+            return -1;
+        }
+
+        using var card = new FrmSinglePrintPreview(600) { AddressData = new() { Title = "T" } };
+        Assert.InRange(FirstInkRightOf(card, new Size(595, 842), new Rectangle(100, 100, 627, 969), 0), 72, 74);
+        using var envelope = new FrmPrintSetting(new AppSettings(), new() { ["ANSCHRIFT"] = "Herrn Max Muster\vWeg 1" });
+        Assert.InRange(FirstInkRightOf(envelope, new Size(624, 312), Rectangle.Empty, 200), 312, 314);
     }
 
     [Theory]
