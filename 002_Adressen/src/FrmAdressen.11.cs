@@ -60,6 +60,8 @@ namespace Adressen {
                 // even when a disposal step throws.
                 this._isClosing = true;
                 this.Cursor = Cursors.Default;
+                this.Enabled = true; // Mono ignores Close() of a disabled form
+                this.notifyIcon.Visible = false; // else Mono's NotifyIcon finalizer fails on the closed X connection
                 Close();
             }
         }

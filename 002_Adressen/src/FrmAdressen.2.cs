@@ -954,7 +954,7 @@ auch später wieder geändert werden.";
         saveFileDialog.DefaultExt = "adb";
         saveFileDialog.Filter = "Adressen-Datenbank (*.adb)|*.adb|Alle Dateien (*.*)|*.*";
         saveFileDialog.InitialDirectory =
-            Directory.Exists(_settings.DatabaseFolder) ? _settings.DatabaseFolder : Path.GetDirectoryName(_databaseFilePath);
+            Directory.Exists(_settings.DatabaseFolder) ? _settings.DatabaseFolder : Path.GetDirectoryName(_databaseFilePath is "" ? null : _databaseFilePath); // net48 throws on ""
 
         if (saveFileDialog.ShowDialog() != DialogResult.OK)
         {

@@ -191,7 +191,7 @@ public partial class FrmAdressen
                 await _context.SaveChangesAsync();
 
                 // danach WAL-Modus auf zugriffsfähige Datei weiterführen
-                await _context.Database.ExecuteSqlRawAsync("PRAGMA wal_checkpoint(TRUNCATE);");
+                _context.Database.ExecuteSqlRaw("PRAGMA wal_checkpoint(TRUNCATE);"); // synchronously: EF Core's asynchronous calls fail under Mono
 
                 if (!isFormClosing)
                 {
@@ -232,7 +232,7 @@ public partial class FrmAdressen
                 // Änderungen mit den Werten aus der Datenbank überschreiben
                 foreach (var entry in ex.Entries)
                 {
-                    await entry.ReloadAsync();
+                    entry.Reload(); // synchronously, as above
                 }
 
                 Invoke(() =>

@@ -44,7 +44,7 @@ namespace Adressen
             // open database.
             saveFileDialog.InitialDirectory = Directory.Exists(_settings.DatabaseFolder)
                 ? _settings.DatabaseFolder
-                : Path.GetDirectoryName(_databaseFilePath);
+                : Path.GetDirectoryName(_databaseFilePath is "" ? null : _databaseFilePath); // net48 throws on ""
 
             if (saveFileDialog.ShowDialog() == DialogResult.OK)
             {

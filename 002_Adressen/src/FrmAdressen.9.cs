@@ -487,8 +487,6 @@ public partial class FrmAdressen : Form
             this.WindowState = FormWindowState.Normal;
         }
 
-        this.ShowInTaskbar = false;
-
         // The balloon tip appears at most once per run and not when the program was started
         // minimized.
         if (_firstTimeNotify && _settings.ShowBalloonTipMin2Tray && !_startMinToTray)
@@ -515,7 +513,6 @@ public partial class FrmAdressen : Form
         Show();
 
         WindowState = _settings.WindowMaximized ? FormWindowState.Maximized : FormWindowState.Normal;
-        ShowInTaskbar = true;
 
         // The short delay gives the message loop time to paint the restored layout before opacity
         // returns to 1.
