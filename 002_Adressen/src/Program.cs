@@ -1,4 +1,5 @@
 using System.Threading;
+using Adressen.cls;
 
 namespace Adressen;
 
@@ -10,10 +11,15 @@ internal static class Program
     [STAThread]
     private static void Main(string[] args)
     {
-        // A second start leaves the window of the running one alone: this platform has no way to
-        // post the hand-over message (0x8001) to another process's window.
+        // A second start hands over to the running window (UWM_RESTORE, see FrmAdressen.WndProc) and ends.
+        // Mono's named mutexes are per process: there every start is the first and opens a window of its own.
         using var mutex = new Mutex(true, "Adressen.SingleInstance", out bool isFirst);
-        if (!isFirst) return;
+        if (!isFirst)
+        {
+            nint running = NativeMethods.GetFirstHandleByTitleStart("Adressen - ");
+            if (running != 0) NativeMethods.PostMessage(running, 0x8001, 0, 0);
+            return;
+        }
         Application.EnableVisualStyles();
         Application.SetCompatibleTextRenderingDefault(false);
         Application.Run(new FrmAdressen(args));

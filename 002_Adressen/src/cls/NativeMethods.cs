@@ -5,7 +5,7 @@ using System.Text;
 namespace Adressen.cls
 {
     /// <summary>
-    /// Aufrufe in user32 (Fenster, Tastenkürzel, Nachrichten) und drei Helfer, die Fenster über
+    /// Aufrufe in user32 (Fenster, Tastenkürzel, Nachrichten) und vier Helfer, die Fenster über
     /// EnumWindows suchen. Die Einsprungpunkte sind in ExactSpelling angegeben, damit ein Ersatz
     /// für user32 genau diese Namen exportieren kann.
     /// </summary>
@@ -30,6 +30,10 @@ namespace Adressen.cls
 
         [DllImport(User32, EntryPoint = "SendMessageW", ExactSpelling = true)]
         public static extern nint SendMessage(nint hWnd, uint msg, nint wParam, nint lParam);
+
+        [DllImport(User32, EntryPoint = "PostMessageW", ExactSpelling = true)]
+        [return: MarshalAs(UnmanagedType.Bool)]
+        public static extern bool PostMessage(nint hWnd, uint msg, nint wParam, nint lParam);
 
         [DllImport(User32, ExactSpelling = true)]
         [return: MarshalAs(UnmanagedType.Bool)]
@@ -94,6 +98,21 @@ namespace Adressen.cls
                     found = hWnd;
                 }
                 return true;
+            }, 0);
+            return found;
+        }
+
+        /// <summary>
+        /// Liefert das erste Fenster, sichtbar oder nicht (im Tray verborgen), dessen Titel mit
+        /// <paramref name="titleStart"/> beginnt. Kein Treffer: nint.Zero.
+        /// </summary>
+        public static nint GetFirstHandleByTitleStart(string titleStart)
+        {
+            nint found = 0;
+            EnumWindows((hWnd, _) =>
+            {
+                if (GetWindowTitle(hWnd).StartsWith(titleStart, StringComparison.Ordinal)) found = hWnd;
+                return found == 0;
             }, 0);
             return found;
         }
