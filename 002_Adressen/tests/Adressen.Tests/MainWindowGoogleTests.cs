@@ -218,6 +218,20 @@ public sealed class MainWindowGoogleTests : IDisposable
         Assert.Equal(2, backup.Adressen.Count());
     }
 
+    /// <summary>With no local database the path is "", which net48's Path.GetDirectoryName rejects: the save dialog must open.</summary>
+    [Fact]
+    public void BackupAndSaveSelection_WithoutALocalDatabase_OpenTheirSaveDialog()
+    {
+        using var w = Loaded();
+        foreach (string handler in new[] { "GooglebackupToolStripMenuItem_Click", "SaveSelectionToolStripMenuItem_Click" })
+        {
+            w.DialogTexts.Clear();
+            w.Answer("Cancel");
+            w.Click(handler);
+            Assert.Contains(w.DialogTexts, t => t.Contains("File name"));
+        }
+    }
+
     [Fact]
     public void Delete_RemovesTheContactAtGoogle()
     {
