@@ -229,12 +229,17 @@ public partial class FrmAdressen
     }
 
     /// <summary>
-    /// Title: program name and database file; isLocal tells whether the local list is shown.
+    /// Title: program name and database file; isLocal tells whether the local list is shown. A call for
+    /// the local list also resets its editing state: no row for adding (the open path allows it for a new
+    /// file afterwards), "Neu" while a database is open.
     /// </summary>
     private void UpdateFileName(string file, bool isLocal)
     {
         string name = string.IsNullOrEmpty(file) ? "(keine Datenbank)" : Path.GetFileName(file);
         Text = isLocal ? $"{appName} - {name}" : $"{appName} - {name} ({appCont})";
+        if (!isLocal) return;
+        addressDGV.AllowUserToAddRows = false;
+        newTSButton.Enabled = !string.IsNullOrEmpty(file);
     }
 
     private void ApplyColumnSettings(DataGridView dgv)
@@ -256,9 +261,13 @@ public partial class FrmAdressen
             if (dgv.Columns[name] is { } col) col.Visible = false;
     }
 
+    /// <summary>
+    /// Fits the columns of the list shown, unless the open file's view state keeps widths for it.
+    /// </summary>
     private void AutoFitColumnsForCurrentTab()
     {
         var dgv = tabControl.SelectedTab == contactTabPage ? contactDGV : addressDGV;
+        if (_context?.Ansicht[dgv == contactDGV ? "Contact" : "Address"]?.Dgv?.ColumnWidths is { Length: > 0 }) return;
         dgv.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells);
     }
 

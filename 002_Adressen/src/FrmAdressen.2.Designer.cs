@@ -605,7 +605,7 @@ namespace Adressen {
             addressDGV.ColumnHeaderMouseClick += AddressDGV_ColumnHeaderMouseClick;
 			addressDGV.DataBindingComplete += AddressDGV_DataBindingComplete;
 			addressDGV.DataError += AddressDGV_DataError;
-			addressDGV.RowContextMenuStripNeeded += AddressDGV_RowContextMenuStripNeeded;
+			addressDGV.MouseDown += AddressDGV_MouseDown;
 			addressDGV.RowPrePaint += AddressDGV_RowPrePaint;
 			addressDGV.RowsAdded += AddressDGV_RowsAdded;
 			addressDGV.RowsRemoved += AddressDGV_RowsRemoved;

@@ -288,6 +288,8 @@ public partial class FrmAdressen : Form
                 needsMigration = true;
             }
 
+            // The grid is bound anew, so AddressDGV_DataSourceChanged also runs when a file replaces an open one.
+            addressDGV.DataSource = null;
             addressBSource.DataSource = _context.Adressen.Local.ToBindingList();
             addressDGV.DataSource = addressBSource;
             contactBSource.DataSource = _context.Contact.Local.ToBindingList();

@@ -72,13 +72,30 @@ public partial class FrmAdressen
         LoadCurrentAddressDetails();
     }
 
-    private void AddressDGV_KeyDown(object? sender, KeyEventArgs e) => ContactDGV_KeyDown(addressDGV, e);
-
-    private void AddressDGV_RowContextMenuStripNeeded(object? sender, DataGridViewRowContextMenuStripNeededEventArgs e)
+    private void AddressDGV_KeyDown(object? sender, KeyEventArgs e)
     {
-        if (e.RowIndex < 0) return;
-        addressDGV.Rows[e.RowIndex].Selected = true;
-        e.ContextMenuStrip = contextDgvMenu;
+        // Shift+F10 and the menu key open the row menu at the current row (Mono raises no
+        // RowContextMenuStripNeeded).
+        if ((e.KeyData == (Keys.Shift | Keys.F10) || e.KeyCode == Keys.Apps) && addressDGV.CurrentRow != null)
+        {
+            contextDgvMenu.Show(addressDGV, addressDGV.GetRowDisplayRectangle(addressDGV.CurrentRow.Index, false).Location);
+            e.Handled = true;
+            return;
+        }
+        ContactDGV_KeyDown(addressDGV, e);
+    }
+
+    /// <summary>
+    /// A right-click on a cell makes it the current one (so the menu acts on that row and cell) and
+    /// opens the row menu, as the Google list does.
+    /// </summary>
+    private void AddressDGV_MouseDown(object? sender, MouseEventArgs e)
+    {
+        if (e.Button != MouseButtons.Right) return;
+        var hit = addressDGV.HitTest(e.X, e.Y);
+        if (hit.Type != DataGridViewHitTestType.Cell) return;
+        addressDGV.CurrentCell = addressDGV[hit.ColumnIndex, hit.RowIndex];
+        contextDgvMenu.Show(addressDGV, e.Location);
     }
 
     private void AddressDGV_RowPrePaint(object? sender, DataGridViewRowPrePaintEventArgs e)
@@ -112,7 +129,8 @@ public partial class FrmAdressen
     {
         if (_isFiltering || tabControl.SelectedTab != addressTabPage) return;
         UpdateAddressStatusBar();
-        SetCommonButtonState(addressDGV.Rows.Count > 0);
+        // The list, not the grid: Mono's grid is empty for a moment while ResetBindings rebuilds it.
+        SetCommonButtonState(addressBSource.Count > 0);
     }
 
     private void AddressDGV_Scroll(object? sender, ScrollEventArgs e)
@@ -271,7 +289,12 @@ public partial class FrmAdressen
         dialog.ShowDialog(this);
     }
 
-    private void ColumnWidthsResetToolStripMenuItem_Click(object? sender, EventArgs e) => AutoFitColumnsForCurrentTab();
+    private void ColumnWidthsResetToolStripMenuItem_Click(object? sender, EventArgs e)
+    {
+        // The kept widths are dropped, so the fit applies; closing keeps the fitted ones.
+        _context?.Ansicht[tabControl.SelectedTab == contactTabPage ? "Contact" : "Address"]?.Dgv?.ColumnWidths = [];
+        AutoFitColumnsForCurrentTab();
+    }
 
     #endregion
 

@@ -67,6 +67,13 @@ namespace Adressen.cls
             if (_placeholderText.Length > 0) Invalidate();
         }
 
+        protected override void OnContextMenuStripChanged(EventArgs e)
+        {
+            base.OnContextMenuStripChanged(e);
+            // Mono's TextBox brings its own ContextMenu, which would be shown instead of the strip.
+            if (ContextMenuStrip != null) ContextMenu = null;
+        }
+
         protected override void OnHandleCreated(EventArgs e)
         {
             base.OnHandleCreated(e);
