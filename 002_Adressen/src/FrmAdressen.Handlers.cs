@@ -86,15 +86,15 @@ public partial class FrmAdressen
     }
 
     /// <summary>
-    /// A right-click on a cell makes it the current one (so the menu acts on that row and cell) and
-    /// opens the row menu, as the Google list does.
+    /// A right-click on a cell makes its row the current one, so the menu acts on that row, and opens
+    /// the row menu, as the Google list does (Mono's grid then makes the cell under the pointer current).
     /// </summary>
     private void AddressDGV_MouseDown(object? sender, MouseEventArgs e)
     {
         if (e.Button != MouseButtons.Right) return;
         var hit = addressDGV.HitTest(e.X, e.Y);
         if (hit.Type != DataGridViewHitTestType.Cell) return;
-        addressDGV.CurrentCell = addressDGV[hit.ColumnIndex, hit.RowIndex];
+        addressBSource.Position = hit.RowIndex;
         contextDgvMenu.Show(addressDGV, e.Location);
     }
 

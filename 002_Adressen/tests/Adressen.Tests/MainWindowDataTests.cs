@@ -186,6 +186,7 @@ public class MainWindowDataTests
             }, () => w.Click("ManageGroupsToolStripMenuItem_Click"));
 
             Assert.Equal(["Verwandte"], Chips(w));
+            Assert.True(w.Get<ToolStripButton>("deleteTSButton").Enabled);
             Save(w);
         }
         using (var w = new MainWindow(dir))

@@ -116,6 +116,7 @@ public class MainWindowEditTests
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Form.Text.EndsWith("*"));
         Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
+        Assert.True(w.Get<ToolStripButton>("deleteTSButton").Enabled);
     }
 
     [Fact]
@@ -263,5 +264,52 @@ public class MainWindowEditTests
         Assert.Equal(4, Shown(w).Count);
         Assert.False(w.Form.Text.EndsWith("*"));
         Assert.DoesNotContain(w.Context.ChangeTracker.Entries(), e => e.State != EntityState.Unchanged);
+    }
+
+    [Fact]
+    public void OpenAnotherDatabase_ShowsItsBirthday_WithTheRecordButtonsAndNeuOn()
+    {
+        using var w = new MainWindow();
+        string four = BuildDatabase(w), empty = w.DbPath("Leer.adb");
+        w.Call("CreateNewDatabase", empty, false);
+        Open(w, empty);
+        Assert.True(w.AddressGrid.AllowUserToAddRows);
+
+        Open(w, four);
+        Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
+        Assert.Equal("02.01.1980", w.Get<MaskedTextBox>("maskedTextBox").Text);
+        Assert.True(w.Get<ToolStripButton>("copyTSButton").Enabled);
+        Assert.True(w.Get<ToolStripButton>("newTSButton").Enabled);
+        Assert.False(w.AddressGrid.AllowUserToAddRows);
+    }
+
+    [Fact]
+    public void RightClickOnARow_OpensTheRowMenuForIt_AndShiftF10ForTheCurrentRow()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        var grid = w.AddressGrid;
+        var menu = w.Get<ContextMenuStrip>("contextDgvMenu");
+        int row = grid.Rows.Cast<DataGridViewRow>().Single(r => ((Adresse)r.DataBoundItem).Nachname == "Gamma").Index;
+        var cell = grid.GetCellDisplayRectangle(grid.Columns["Ort"]!.Index, row, false);
+
+        Raise(grid, "OnMouseDown", new MouseEventArgs(MouseButtons.Right, 1, cell.X + 2, cell.Y + 2, 0));
+        Assert.True(menu.Visible);
+        Assert.Equal("Gamma", ((Adresse)w.Addresses.Current!).Nachname);
+        Clipboard.Clear();
+        w.Get<ToolStripMenuItem>("copyCellToolStripMenuItem").PerformClick();
+        Assert.Equal("München", Clipboard.GetText());
+        menu.Close();
+
+        Raise(grid, "OnKeyDown", new KeyEventArgs(Keys.Shift | Keys.F10));
+        Assert.True(menu.Visible);
+        menu.Close();
+    }
+
+    /// <summary>Mouse and key input as the grid gets it from the window system.</summary>
+    private static void Raise(Control control, string method, EventArgs e)
+    {
+        typeof(Control).GetMethod(method, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)!.Invoke(control, [e]);
+        MainWindow.Pump(200);
     }
 }

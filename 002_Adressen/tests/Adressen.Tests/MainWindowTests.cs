@@ -37,4 +37,21 @@ public class MainWindowTests
             Assert.NotNull(saved.LastModified);
         }
     }
+
+    [Fact]
+    public void WidenedColumn_KeepsItsWidth_AfterARestart()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
+        using (var w = new MainWindow(dir))
+        {
+            w.OpenNewDatabase();
+            w.AddressGrid.Columns["Vorname"]!.Width = 250;
+            w.Call("SaveConfiguration");
+        }
+        using (var w = new MainWindow(dir))
+        {
+            w.Call("ConnectSQLDatabaseAsync", w.DbPath());
+            Assert.Equal(250, w.AddressGrid.Columns["Vorname"]!.Width);
+        }
+    }
 }

@@ -178,10 +178,13 @@ public class MainWindowToolsTests
         var box = w.Get<TextBox>("tbNachname");
         var menu = w.Get<ContextMenuStrip>("contextTextBox");
         box.Focus();
-        // As Mono opens a box's menu on a right click: the box becomes the menu's source, then it shows.
-        typeof(ContextMenuStrip).GetMethod("SetSourceControl", BindingFlags.Instance | BindingFlags.NonPublic)!.Invoke(menu, [box]);
-        menu.Show(box, Point.Empty);
+        // A right click. Mono's own menu of the box (its field, which the ContextMenu property hides) would win
+        // over the program's and wait for a choice.
+        Assert.True(typeof(Control).GetField("context_menu", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(box) is null);
+        var click = Message.Create(box.Handle, 0x0205 /* WM_RBUTTONUP */, IntPtr.Zero, (IntPtr)((5 << 16) | 5));
+        typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic)!.Invoke(box, [click]);
         MainWindow.Pump();
+        Assert.True(menu.Visible);
         Assert.Same(box, menu.SourceControl);
 
         var male = w.Get<ToolStripMenuItem>("specialCharactersToolStripMenuItem").DropDownItems
