@@ -43,6 +43,23 @@ public class MainWindowTests
         }
     }
 
+    [Fact]
+    public void WidenedColumn_KeepsItsWidth_AfterARestart()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "adr-main-" + Guid.NewGuid().ToString("N"));
+        using (var w = new MainWindow(dir))
+        {
+            w.OpenNewDatabase();
+            w.AddressGrid.Columns["Vorname"]!.Width = 250;
+            w.Call("SaveConfiguration");
+        }
+        using (var w = new MainWindow(dir))
+        {
+            w.Call("ConnectSQLDatabaseAsync", w.DbPath());
+            Assert.Equal(250, w.AddressGrid.Columns["Vorname"]!.Width);
+        }
+    }
+
     /// <summary>
     /// EF Core's asynchronous calls fail in the program under Mono (not in this test host): a save, and its reload after
     /// a conflict, must run every database command synchronously. Two saves leave the day's copy and the ZIP.
