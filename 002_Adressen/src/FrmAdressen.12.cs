@@ -273,23 +273,36 @@ public partial class FrmAdressen
         {
             foreach (var (control, field) in editControlsDictionary)
             {
-                control.DataBindings.Clear();
+                Unbind(control);
                 control.DataBindings.Add("Text", bs, field, true, DataSourceUpdateMode.OnValidation, string.Empty);
             }
 
-            maskedTextBox.DataBindings.Clear();
+            Unbind(maskedTextBox);
             maskedTextBox.Mask = @"00\.00\.0000";
             var birthday = new Binding("Text", bs, "Geburtstag", true, DataSourceUpdateMode.Never);
             birthday.Format += (s, e) => e.Value = e.Value is DateOnly d ? d.ToString("dd.MM.yyyy") : string.Empty;
             birthday.Parse += (s, e) => e.Value = DateOnly.TryParseExact(e.Value as string ?? string.Empty, "dd.MM.yyyy", out DateOnly d) ? d : null;
             maskedTextBox.DataBindings.Add(birthday);
 
-            ckbReminding.DataBindings.Clear();
+            Unbind(ckbReminding);
             ckbReminding.DataBindings.Add("Checked", bs, "Erinnerung", true, DataSourceUpdateMode.Never, false);
         }
         finally
         {
             ignoreTextChange = false;
+        }
+
+        // Mono's DataBindings.Clear leaves a removed binding hooked to its box and its list: it would
+        // still write the box's text into that list's record on validation and show that record
+        // when the list moves. It is switched off before it is removed.
+        static void Unbind(Control control)
+        {
+            foreach (Binding old in control.DataBindings)
+            {
+                old.DataSourceUpdateMode = DataSourceUpdateMode.Never;
+                old.ControlUpdateMode = ControlUpdateMode.Never;
+            }
+            control.DataBindings.Clear();
         }
     }
 

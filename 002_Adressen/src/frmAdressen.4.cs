@@ -197,6 +197,9 @@ public partial class FrmAdressen : Form
             // UI wieder mit fertigen Daten wecken
             if (currencyManager != null)
                 currencyManager.ResumeBinding();
+            // Mono's ResumeBinding pushes nothing, so a focused edit box would keep the old record
+            // and validate it into the new current one; a reset binds the boxes to that one.
+            bindingSource.ResetBindings(false);
         }
 
         // 3. CURSOR AM ANKER VERANKERN
