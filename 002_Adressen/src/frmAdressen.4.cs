@@ -748,6 +748,9 @@ public partial class FrmAdressen : Form
 
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Adresse>().SequenceEqual(filteredList.Cast<Adresse>()))
                 {
+                    // Mono keeps the old position when the list is replaced, and a position past
+                    // the end of the shorter list makes Current throw.
+                    if (activeBs.Count > 0) activeBs.Position = 0;
                     activeBs.DataSource = filteredList;
                 }
 
@@ -770,6 +773,7 @@ public partial class FrmAdressen : Form
 
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Contact>().SequenceEqual(filteredList.Cast<Contact>()))
                 {
+                    if (activeBs.Count > 0) activeBs.Position = 0; // as above (Mono)
                     activeBs.DataSource = filteredList;
                 }
 
