@@ -139,7 +139,9 @@ public partial class FrmAdressen
     {
         if (index < 0 || index >= bs.Count || index >= dgv.Rows.Count) return;
         bs.Position = index;
-        var firstCol = dgv.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+        // Mono's GetFirstColumn always returns null, and without a current cell the grid would
+        // keep marking the old row.
+        var firstCol = dgv.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).OrderBy(c => c.DisplayIndex).FirstOrDefault();
         if (firstCol != null) dgv.CurrentCell = dgv.Rows[index].Cells[firstCol.Index];
         dgv.Rows[index].Selected = true;
         if (!Utils.RowIsVisible(dgv, dgv.Rows[index])) dgv.FirstDisplayedScrollingRowIndex = index;

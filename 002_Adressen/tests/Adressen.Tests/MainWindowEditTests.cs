@@ -108,6 +108,8 @@ public class MainWindowEditTests
         Assert.DoesNotContain("Beta", Shown(w));
         Assert.Equal(3, Shown(w).Count);
         Assert.EndsWith("*", w.Form.Text);
+        var marked = (Adresse)w.AddressGrid.CurrentRow!.DataBoundItem; // the panel shows the row the grid marks
+        Assert.Equal((marked.Nachname, marked.Nachname), (((Adresse)w.Addresses.Current).Nachname, w.Get<TextBox>("tbNachname").Text));
 
         w.Answer("Änderungen verwerfen");
         w.Click("RejectChangesToolStripMenuItem_Click");
