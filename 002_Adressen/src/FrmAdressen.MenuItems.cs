@@ -544,7 +544,7 @@ namespace Adressen
                     deactivatedPage = tabPageDoku;
                     tabulation.TabPages.Remove(tabPageDoku);
                 }
-                if (contactBirthdayFlag && _settings.BirthdayContactShow && !_startMinToTray)
+                if (!contactBirthdayFlag && _settings.BirthdayContactShow && !_startMinToTray)
                 {
                     toolStripProgressBar.Visible = false;
                     _ = InvokeAsync(() => BirthdayReminder(contactDGV, false));
