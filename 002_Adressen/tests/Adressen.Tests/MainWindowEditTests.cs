@@ -125,6 +125,8 @@ public class MainWindowEditTests
     {
         using var w = new MainWindow();
         Open(w, BuildDatabase(w));
+        w.Addresses.Position = 3; // a row past the end of the one-row result
+        MainWindow.Pump(200);
 
         Search(w, "köln", 1);
         Assert.Equal(["Alpha"], Shown(w));
@@ -135,6 +137,23 @@ public class MainWindowEditTests
 
         Search(w, "", 4);
         Assert.Equal(4, Shown(w).Count);
+    }
+
+    [Fact]
+    public void FilterRemoved_WithTheCursorInABox_ChangesNoAddress()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        var before = Shown(w);
+        w.Click("MailMinusFilterToolStripMenuItem_Click"); // Beta and Delta, the first list row is not among them
+        Until(() => Shown(w).Count == 2);
+        w.Get<TextBox>("tbNachname").Focus();
+        MainWindow.Pump();
+
+        w.Click("FilterRemoveToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
+        Assert.Equal(before, Shown(w));
+        Assert.False(w.Form.Text.EndsWith("*"));
     }
 
     [Theory]

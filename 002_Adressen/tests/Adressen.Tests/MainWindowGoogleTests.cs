@@ -125,6 +125,15 @@ public sealed class MainWindowGoogleTests : IDisposable
     }
 
     [Fact]
+    public void BirthdayContactShow_TheFirstLoadShowsTheReminder()
+    {
+        var day = DateTime.Today.AddDays(3);
+        server.AddPerson($$$"""{"names":[{"givenName":"Gerda","familyName":"Geburtstag"}],"birthdays":[{"date":{"year":1970,"month":{{{day.Month}}},"day":{{{day.Day}}}}}]}""");
+        using var w = Loaded("""{"UpdateIndex":3,"BirthdayContactShow":true}""");
+        Until(() => w.DialogTexts.Count > 0);
+    }
+
+    [Fact]
     public void EditAndSave_TheServerHoldsTheChange()
     {
         using var w = Loaded();
@@ -203,6 +212,7 @@ public sealed class MainWindowGoogleTests : IDisposable
         var copied = (Adresse)w.Addresses.Current;
         Assert.Equal(("Beispiel", "0221 998877"), (copied.Nachname, copied.Telefon1));
         Assert.Same(w.Get<TabPage>("addressTabPage"), w.Get<TabControl>("tabControl").SelectedTab);
+        Assert.Contains(w.Addresses.Cast<Adresse>(), a => a.Nachname == "Mustermann" && a.Ort == "Entenhausen"); // the edit boxes of the other tab wrote nothing into it
     }
 
     [Fact]
