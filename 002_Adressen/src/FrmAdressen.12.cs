@@ -140,7 +140,9 @@ public partial class FrmAdressen
     {
         if (index < 0 || index >= bs.Count || index >= dgv.Rows.Count) return;
         bs.Position = index;
-        var firstCol = dgv.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+        // Mono's GetFirstColumn always returns null, and without a current cell the grid would
+        // keep marking the old row.
+        var firstCol = dgv.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).OrderBy(c => c.DisplayIndex).FirstOrDefault();
         if (firstCol != null) dgv.CurrentCell = dgv.Rows[index].Cells[firstCol.Index];
         dgv.Rows[index].Selected = true;
         if (!Utils.RowIsVisible(dgv, dgv.Rows[index])) dgv.FirstDisplayedScrollingRowIndex = index;
@@ -283,23 +285,36 @@ public partial class FrmAdressen
         {
             foreach (var (control, field) in editControlsDictionary)
             {
-                control.DataBindings.Clear();
+                Unbind(control);
                 control.DataBindings.Add("Text", bs, field, true, DataSourceUpdateMode.OnValidation, string.Empty);
             }
 
-            maskedTextBox.DataBindings.Clear();
+            Unbind(maskedTextBox);
             maskedTextBox.Mask = @"00\.00\.0000";
             var birthday = new Binding("Text", bs, "Geburtstag", true, DataSourceUpdateMode.Never);
             birthday.Format += (s, e) => e.Value = e.Value is DateOnly d ? d.ToString("dd.MM.yyyy") : string.Empty;
             birthday.Parse += (s, e) => e.Value = DateOnly.TryParseExact(e.Value as string ?? string.Empty, "dd.MM.yyyy", out DateOnly d) ? d : null;
             maskedTextBox.DataBindings.Add(birthday);
 
-            ckbReminding.DataBindings.Clear();
+            Unbind(ckbReminding);
             ckbReminding.DataBindings.Add("Checked", bs, "Erinnerung", true, DataSourceUpdateMode.Never, false);
         }
         finally
         {
             ignoreTextChange = false;
+        }
+
+        // Mono's DataBindings.Clear leaves a removed binding hooked to its box and its list: it would
+        // still write the box's text into that list's record on validation and show that record
+        // when the list moves. It is switched off before it is removed.
+        static void Unbind(Control control)
+        {
+            foreach (Binding old in control.DataBindings)
+            {
+                old.DataSourceUpdateMode = DataSourceUpdateMode.Never;
+                old.ControlUpdateMode = ControlUpdateMode.Never;
+            }
+            control.DataBindings.Clear();
         }
     }
 

@@ -197,6 +197,9 @@ public partial class FrmAdressen : Form
             // UI wieder mit fertigen Daten wecken
             if (currencyManager != null)
                 currencyManager.ResumeBinding();
+            // Mono's ResumeBinding pushes nothing, so a focused edit box would keep the old record
+            // and validate it into the new current one; a reset binds the boxes to that one.
+            bindingSource.ResetBindings(false);
         }
 
         // 3. CURSOR AM ANKER VERANKERN
@@ -745,6 +748,9 @@ public partial class FrmAdressen : Form
 
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Adresse>().SequenceEqual(filteredList.Cast<Adresse>()))
                 {
+                    // Mono keeps the old position when the list is replaced, and a position past
+                    // the end of the shorter list makes Current throw.
+                    if (activeBs.Count > 0) activeBs.Position = 0;
                     activeBs.DataSource = filteredList;
                 }
 
@@ -767,6 +773,7 @@ public partial class FrmAdressen : Form
 
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Contact>().SequenceEqual(filteredList.Cast<Contact>()))
                 {
+                    if (activeBs.Count > 0) activeBs.Position = 0; // as above (Mono)
                     activeBs.DataSource = filteredList;
                 }
 

@@ -108,6 +108,8 @@ public class MainWindowEditTests
         Assert.DoesNotContain("Beta", Shown(w));
         Assert.Equal(3, Shown(w).Count);
         Assert.EndsWith("*", w.Form.Text);
+        var marked = (Adresse)w.AddressGrid.CurrentRow!.DataBoundItem; // the panel shows the row the grid marks
+        Assert.Equal((marked.Nachname, marked.Nachname), (((Adresse)w.Addresses.Current).Nachname, w.Get<TextBox>("tbNachname").Text));
 
         w.Answer("Änderungen verwerfen");
         w.Click("RejectChangesToolStripMenuItem_Click");
@@ -124,6 +126,8 @@ public class MainWindowEditTests
     {
         using var w = new MainWindow();
         Open(w, BuildDatabase(w));
+        w.Addresses.Position = 3; // a row past the end of the one-row result
+        MainWindow.Pump(200);
 
         Search(w, "köln", 1);
         Assert.Equal(["Alpha"], Shown(w));
@@ -134,6 +138,23 @@ public class MainWindowEditTests
 
         Search(w, "", 4);
         Assert.Equal(4, Shown(w).Count);
+    }
+
+    [Fact]
+    public void FilterRemoved_WithTheCursorInABox_ChangesNoAddress()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        var before = Shown(w);
+        w.Click("MailMinusFilterToolStripMenuItem_Click"); // Beta and Delta, the first list row is not among them
+        Until(() => Shown(w).Count == 2);
+        w.Get<TextBox>("tbNachname").Focus();
+        MainWindow.Pump();
+
+        w.Click("FilterRemoveToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
+        Assert.Equal(before, Shown(w));
+        Assert.False(w.Form.Text.EndsWith("*"));
     }
 
     [Theory]
