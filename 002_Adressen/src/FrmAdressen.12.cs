@@ -232,14 +232,15 @@ public partial class FrmAdressen
     }
 
     /// <summary>
-    /// Title: program name and database file; isLocal tells whether the local list is shown. A call for
-    /// the local list also resets its editing state: no row for adding (the open path allows it for a new
-    /// file afterwards), "Neu" while a database is open.
+    /// Title: program name and database file, and which list is shown (the save path calls this for both
+    /// lists in turn, the contact list last). A call for the local list (isLocal) also resets its editing
+    /// state: no row for adding (the open path allows it for a new file afterwards), "Neu" while a
+    /// database is open.
     /// </summary>
     private void UpdateFileName(string file, bool isLocal)
     {
         string name = string.IsNullOrEmpty(file) ? "(keine Datenbank)" : Path.GetFileName(file);
-        Text = isLocal ? $"{appName} - {name}" : $"{appName} - {name} ({appCont})";
+        Text = tabControl.SelectedTab != contactTabPage ? $"{appName} - {name}" : $"{appName} - {name} ({appCont})";
         if (!isLocal) return;
         addressDGV.AllowUserToAddRows = false;
         newTSButton.Enabled = !string.IsNullOrEmpty(file);

@@ -32,7 +32,7 @@ public class MainWindowTests
             w.Type("cbOrt", "Köln");
             Assert.EndsWith("*", w.Form.Text);
             w.Click("SaveTSButton_Click");
-            Assert.False(w.Form.Text.EndsWith("*"), string.Join(";", w.DialogTexts));
+            Assert.Equal("Adressen - Test.adb", w.Form.Text); // saved, and still named as the local list
         }
         using (var w = new MainWindow(dir))
         {
@@ -83,7 +83,7 @@ public class MainWindowTests
         {
             w.Type("tbNachname", name);
             w.Click("SaveTSButton_Click");
-            Assert.False(w.Form.Text.EndsWith("*"), string.Join(";", w.DialogTexts));
+            Assert.Equal("Adressen - Test.adb", w.Form.Text); // saved, and still named as the local list
         }
         MainWindow.Pump(500);
         string copy = $"Test_{DateTime.Today:yyyy-MM-dd}.adb";
