@@ -654,6 +654,7 @@ public partial class FrmAdressen : Form
                 // which avoids a full grid rebuild and losing the position.
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Adresse>().SequenceEqual(filteredList.Cast<Adresse>()))
                 {
+                    if (activeBs.Count > 0) activeBs.Position = 0; // Mono keeps the old position, see ApplyGlobalSearch
                     activeBs.DataSource = filteredList;
                 }
 
@@ -666,6 +667,7 @@ public partial class FrmAdressen : Form
 
                 if (activeBs.DataSource is not IList currentList || !currentList.Cast<Contact>().SequenceEqual(filteredList.Cast<Contact>()))
                 {
+                    if (activeBs.Count > 0) activeBs.Position = 0; // as above (Mono)
                     activeBs.DataSource = filteredList;
                 }
 

@@ -138,6 +138,12 @@ public class MainWindowEditTests
 
         Search(w, "", 4);
         Assert.Equal(4, Shown(w).Count);
+
+        w.Addresses.Position = 3; // the advanced search, too, from a row past its result
+        MainWindow.Pump(200);
+        w.Call("ApplyAdvancedSearch", new AdvancedSearchCriteria { Conditions = [new("Nachname", "beta")] }, false);
+        Until(() => Shown(w).Count == 1);
+        Assert.Equal("Beta", w.Get<TextBox>("tbNachname").Text);
     }
 
     [Fact]
