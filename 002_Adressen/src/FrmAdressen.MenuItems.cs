@@ -4,7 +4,6 @@ using Adressen.frm;
 using Adressen.Properties;
 using System.Collections;
 using System.ComponentModel;
-using System.Diagnostics;
 using System.Runtime.InteropServices;
 using System.Text.Json;
 using static Adressen.cls.Utils;
