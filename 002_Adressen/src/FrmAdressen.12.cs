@@ -226,7 +226,8 @@ public partial class FrmAdressen
             toolStripStatusLabel.Text = string.Empty;
             return;
         }
-        int allCount = _context.Adressen.Local.Count;
+        // The bound list, not Local: an added row reaches Local only after the list has reported it.
+        int allCount = _context.Adressen.Local.ToBindingList().Count;
         int visCount = addressBSource.Count;
         toolStripStatusLabel.Text = visCount == allCount ? $"{allCount} Adressen" : $"{visCount}/{allCount} Adressen";
     }

@@ -593,6 +593,13 @@ auch später wieder geändert werden.";
 
                 await ConnectSQLDatabaseAsync(_databaseFilePath);
                 
+                // The reopen binds the contact list to the file's contact set; loaded Google contacts stay listed.
+                if (_allGoogleContacts != null)
+                {
+                    contactBSource.DataSource = _allGoogleContacts;
+                    contactDGV.DataSource = contactBSource;
+                    ApplyColumnSettings(contactDGV);
+                }
                 UpdateFileName(_databaseFilePath, true);
                 UpdateFileName(_databaseFilePath, false);
             }
@@ -1078,6 +1085,8 @@ auch später wieder geändert werden.";
     private async void AddressBindingSource_ListChanged(object sender, ListChangedEventArgs e)
     {
         UpdateSaveButton();
+        // Mono's grid raises no RowsAdded for a row added to its bound list.
+        if (e.ListChangedType == ListChangedType.ItemAdded) AddressRowsChanged();
     }
 
     #endregion

@@ -220,6 +220,7 @@ public class MainWindowEditTests
 
         w.Click("CopyTSButton_Click");
         Until(() => Shown(w).Count == 5);
+        Assert.Equal("5 Adressen", w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text);
         Assert.Equal(2, Shown(w).Count(n => n == "Alpha"));
         var copy = (Adresse)w.Addresses.Current;
         Assert.Equal(0, copy.Id);

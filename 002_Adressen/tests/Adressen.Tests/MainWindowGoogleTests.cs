@@ -217,7 +217,7 @@ public sealed class MainWindowGoogleTests : IDisposable
     }
 
     [Fact]
-    public void CopyGoogleToLocal_StoresTheContactsPhoto()
+    public void CopyGoogleToLocal_StoresTheContactsPhoto_AndTheGoogleTabStillListsTheContacts()
     {
         using (var photo = new Bitmap(40, 30))
             MainWindow.Wait(Manager().UpdateContactPhotoAsync(erika, photo, ImageFormat.Png, CancellationToken.None));
@@ -231,6 +231,13 @@ public sealed class MainWindowGoogleTests : IDisposable
 
         using var db = new AdressenDbContext(w.DbPath());
         Assert.NotEmpty(Assert.Single(db.Adressen.Include(a => a.Foto).Where(a => a.Foto != null)).Foto!.Fotodaten);
+
+        // The save reopens the file; the Google list stays bound, with its columns and no filter.
+        w.Get<TabControl>("tabControl").SelectedTab = w.Get<TabPage>("contactTabPage");
+        MainWindow.Pump(200);
+        var grid = w.Get<DataGridView>("contactDGV");
+        Assert.Equal((2, "2 Google Kontakte"), (grid.Rows.Count, w.Get<ToolStripStatusLabel>("toolStripStatusLabel").Text));
+        Assert.Contains(grid.Columns.Cast<DataGridViewColumn>(), c => c.Visible && c.DataPropertyName == "Nachname");
     }
 
     [Fact]
