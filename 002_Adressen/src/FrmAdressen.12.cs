@@ -288,6 +288,7 @@ public partial class FrmAdressen
             foreach (var (control, field) in editControlsDictionary)
             {
                 Unbind(control);
+                control.Text = string.Empty; // Mono's binding keeps the old text while its list has no current record
                 control.DataBindings.Add("Text", bs, field, true, DataSourceUpdateMode.OnValidation, string.Empty);
             }
 

@@ -492,14 +492,13 @@ namespace Adressen
                         contactBSource.DataSource = contacts;
                         contactDGV.DataSource = contactBSource;
 
-                        ApplyColumnSettings(contactDGV);
-
 
                         toolStripProgressBar.Value = 80;
 
                         SwitchDataBinding(contactBSource);
                         // Index 1 is assumed to be the contact tab.
                         tabControl.SelectedIndex = 1;
+                        ApplyColumnSettings(contactDGV); // after the tab is shown: Mono makes the columns again when the grid's window is created
 
                         BuildEmailDomains();
 

@@ -123,6 +123,10 @@ public sealed class MainWindowGoogleTests : IDisposable
         Assert.Same(w.Get<TabPage>("contactTabPage"), w.Get<TabControl>("tabControl").SelectedTab);
         Assert.Contains("Familie", w.Get<SortedSet<string>>("allContactMemberships"));
         Assert.Empty(w.DialogTexts);
+        var columns = w.Get<DataGridView>("contactDGV").Columns;
+        Assert.False(columns["Id"].Visible || columns["Praefix"].Visible);
+        w.Get<TabControl>("tabControl").SelectedTab = w.Get<TabPage>("addressTabPage");
+        Assert.Equal("", w.Get<Control>("tbVorname").Text);
     }
 
     [Fact]
