@@ -187,6 +187,7 @@ public partial class FrmAdressen
             topAlignZoomPictureBox.Image = Resources.Avatar150;
             delPictboxToolStripButton.Enabled = false;
             AgeLabel_MaskedTB_Clear();
+            ClearEditControls();
             labelLastMod.Text = string.Empty;
             flowLayoutPanel.Controls.Clear();
             curAddressMemberships.Clear();
@@ -394,6 +395,18 @@ public partial class FrmAdressen
     {
         ageLabel.Text = string.Empty;
         btnResetDate.Enabled = ckbReminding.Enabled = false;
+    }
+
+    /// <summary>
+    /// Empties the bound edit controls of a list without a current record (Mono's bindings keep the last record's
+    /// text and state there; .NET's empty them).
+    /// </summary>
+    private void ClearEditControls()
+    {
+        ignoreTextChange = true;
+        foreach (var control in editControlsDictionary.Keys.Append(maskedTextBox)) control.Text = string.Empty;
+        ckbReminding.Checked = false;
+        ignoreTextChange = false;
     }
 
     /// <summary>

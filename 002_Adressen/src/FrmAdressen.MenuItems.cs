@@ -677,6 +677,7 @@ namespace Adressen
                 topAlignZoomPictureBox.Image = Resources.Avatar150;
                 delPictboxToolStripButton.Enabled = false;
                 AgeLabel_MaskedTB_Clear();
+                ClearEditControls();
                 labelLastMod.Text = string.Empty;
 
                 // manuell die Gruppentags löschen, wenn kein Kontakt extrahierbar ist

@@ -65,6 +65,9 @@ public partial class FrmAdressen : Form
                             // removal.
                             _ = contactDGV.InvokeAsync(() => SyncGridToPosition(contactDGV, contactBSource, newPos, true));
                         }
+                        // The removal ran with isSelectionChanging set, so the record now current (or none)
+                        // gets its details here.
+                        _ = contactDGV.InvokeAsync(LoadCurrentContactDetails);
                     }
                 }
                 finally
@@ -146,6 +149,7 @@ public partial class FrmAdressen : Form
                         int newPos = addressBSource.Position;
                         _ = addressDGV.InvokeAsync(() => SyncGridToPosition(addressDGV, addressBSource, newPos, true));
                     }
+                    _ = addressDGV.InvokeAsync(LoadCurrentAddressDetails);
                 }
                 catch (Exception ex)
                 {
@@ -223,7 +227,12 @@ public partial class FrmAdressen : Form
         {
             // The first-row fallback only applies when there was no current item at all, not when
             // the anchor was simply missing from the new list.
-            _ = grid.InvokeAsync(SelectFirstAddressRow);
+            // Row 0 may already be current, so no CurrentChanged loads its details.
+            _ = grid.InvokeAsync(() =>
+            {
+                SyncGridToPosition(grid, bindingSource, 0, !searchTSTextBox.Focused);
+                if (grid == addressDGV) LoadCurrentAddressDetails(); else LoadCurrentContactDetails();
+            });
         }
     }
 

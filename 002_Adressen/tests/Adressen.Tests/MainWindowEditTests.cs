@@ -110,6 +110,7 @@ public class MainWindowEditTests
         Assert.EndsWith("*", w.Form.Text);
         var marked = (Adresse)w.AddressGrid.CurrentRow!.DataBoundItem; // the panel shows the row the grid marks
         Assert.Equal((marked.Nachname, marked.Nachname), (((Adresse)w.Addresses.Current).Nachname, w.Get<TextBox>("tbNachname").Text));
+        Assert.Equal(marked.LastModified!.Value.ToLocalTime().ToString("d.M.yyyy HH:mm"), w.Get<Label>("labelLastMod").Text);
 
         w.Answer("Änderungen verwerfen");
         w.Click("RejectChangesToolStripMenuItem_Click");
@@ -132,6 +133,12 @@ public class MainWindowEditTests
         Search(w, "köln", 1);
         Assert.Equal(["Alpha"], Shown(w));
         Assert.Equal("Alpha", w.Get<TextBox>("tbNachname").Text);
+
+        Search(w, "xyzzy", 0); // no record: empty boxes; removing the filter shows the first row's own details
+        Assert.Equal("", w.Get<TextBox>("tbNachname").Text);
+        w.Click("FilterRemoveToolStripMenuItem_Click");
+        Until(() => Shown(w).Count == 4);
+        Assert.NotEqual("", w.Get<Label>("labelLastMod").Text);
 
         Search(w, "de m", 2);
         Assert.Equal(["Alpha", "Gamma"], Shown(w).OrderBy(n => n));
