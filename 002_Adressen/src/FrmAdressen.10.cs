@@ -460,7 +460,8 @@ namespace Adressen
 
         /// <summary>
         /// This method shows or hides the status-bar download button from a version lookup result.
-        /// A null latestVersion means the server could not be reached.
+        /// A null latestVersion means the server could not be reached; then no setting changes, so
+        /// the next due check tries again.
         /// </summary>
         private void RefreshUpdateUI(Version latestVersion, string releaseDate)
         {
@@ -481,13 +482,6 @@ namespace Adressen
                     _settings.LastUpdateCheck = DateTime.Now;
                     SettingsManager.Save(_settings, _settingsPath);
                 }
-            }
-            else
-            {
-                // When the lookup returns no version, UpdateIndex is set to 3, which is the
-                // "Niemals" option, and saved.
-                _settings.UpdateIndex = 3;
-                SettingsManager.Save(_settings, _settingsPath);
             }
         }
 

@@ -273,15 +273,12 @@ public partial class FrmAdressen : Form
                           + "\nSoll das Datenbankschema aktualisiert werden?";
                 var result = MsgTaskDlg(Handle, "Datenbank aktualisieren", msg, null,
                     TaskDialogButtons.Yes | TaskDialogButtons.No, TaskDialogIcon.ShieldWarningYellowBar);
-                // If the user declines the upgrade and nothing is bound yet, the connection is
-                // closed so no half-opened context stays around; with a grid already bound, the
-                // previous state is kept as it is.
+                // If the user declines the upgrade, the connection is closed so no half-opened
+                // context stays around; the previous file's context is already disposed, so grids
+                // still bound to its lists are unbound too.
                 if (result != DialogResult.Yes)
                 {
-                    if (addressDGV.DataSource == null)
-                    {
-                        CloseDatabaseConnection();
-                    }
+                    CloseDatabaseConnection();
 
                     return;
                 }
@@ -308,7 +305,8 @@ public partial class FrmAdressen : Form
 
             // An empty address table, or no migrations known to the model, means a new file: users
             // may add rows directly and the backup, migration and view-state steps are skipped.
-            if (!_context.Database.GetMigrations().Any() || !_context.Adressen.Any())
+            // An outdated file the user agreed to upgrade is migrated even when it holds no address.
+            if (!needsMigration && (!_context.Database.GetMigrations().Any() || !_context.Adressen.Any()))
             {
                 addressDGV.AllowUserToAddRows = true;
                 contactDGV.AllowUserToAddRows = true;
@@ -557,7 +555,7 @@ public partial class FrmAdressen : Form
             page.Text = @"Frage zu Änderungen (einmalig) abschalten?
 Im Optionsmenü kann diese Einstellung
 auch später wieder geändert werden.";
-            if (TaskDialog.ShowDialog(Handle, page) != TaskDialogButton.Yes)
+            if (TaskDialog.ShowDialog(Handle, page) != page.Buttons[0]) // "Änderungen speichern"
             {
                 return DialogResult.No;
             }
@@ -691,7 +689,7 @@ auch später wieder geändert werden.";
         var allFields = dataFields.ToList();
         allFields.Add("Gruppen");
 
-        var importFrm = new FrmImportCsv(allFields, _databaseFilePath);
+        using var importFrm = new FrmImportCsv(allFields, _databaseFilePath);
 
         if (importFrm.ShowDialog(this) == DialogResult.OK)
         {
@@ -711,11 +709,10 @@ auch später wieder geändert werden.";
                 continue;
             }
 
-            // The loop stops at the first other recent file that no longer exists instead of
-            // skipping it, so later entries are never tried.
+            // A recent file that no longer exists is skipped, so later entries are still tried.
             if (!File.Exists(file))
             {
-                break;
+                continue;
             }
 
             // Falls noch Änderungen offen sind, speichern wir sicherheitshalber
@@ -997,8 +994,8 @@ auch später wieder geändert werden.";
             Buttons = { cancelButton }
         };
 
-        // The work starts once the dialog page exists; the finally block always moves to the
-        // result page, even after an error, so the modal dialog always ends.
+        // The work starts once the dialog page exists; it moves to the result page, or after an
+        // error closes the dialog, so the modal dialog always ends.
         progressPage.Created += async (_, _) =>
         {
             try
@@ -1015,14 +1012,12 @@ auch später wieder geändert werden.";
                         AuswahlBlockErzeugen(targetPath, _context!);
                     }
                 });
+                progressPage.Navigate(readyPage);
             }
             catch (Exception ex)
             {
                 ErrTaskDlg(Handle, ex);
-            }
-            finally
-            {
-                progressPage.Navigate(readyPage);
+                progressPage.BoundDialog?.Close();
             }
         };
 

@@ -334,7 +334,8 @@ public partial class FrmAdressen : Form
             // shrink or grow around it.
             ToolStripControlHost pnlHost = new(monthCalendar)
             {
-                Margin = Padding = Padding.Empty,
+                Margin = Padding.Empty,
+                Padding = Padding.Empty,
                 AutoSize = false,
                 Size = monthCalendar.Size
             };

@@ -405,7 +405,7 @@ partial class FrmAdressen {
     openFileDialog.DefaultExt = "adb";
     openFileDialog.FileName = "Adressen.adb";
     openFileDialog.Filter = "Adressen-Datenbank (*.adb)|*.adb|Alle Dateien (*.*)|*.*";
-    openFileDialog.InitialDirectory = "Environment.CurrentDirectory";
+    openFileDialog.InitialDirectory = Environment.CurrentDirectory;
     openFileDialog.Title = "Open SQLite Database File";
     // 
     // saveFileDialog

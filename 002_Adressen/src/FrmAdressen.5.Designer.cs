@@ -60,6 +60,7 @@ public partial class FrmAdressen
                             subMenuItem.Enabled = false;
                             continue;
                         }
+                        subMenuItem.Enabled = true; // disabled earlier in contact mode
                     }
                     // b) Änderungen können verworfen werden
                     rejectChangesToolStripMenuItem.Enabled = true;

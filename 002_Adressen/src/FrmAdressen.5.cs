@@ -482,8 +482,8 @@ namespace Adressen
                 if (changedFields.Count > 0)
                 {
                     // A conflict the user decides to overwrite loads the current online state and
-                    // runs the update again. The loop ends on success, when the user declines, or
-                    // when any other error is rethrown.
+                    // runs the update again. The loop ends on success; a decline throws
+                    // OperationCanceledException, and any other error is rethrown.
                     bool retry;
                     do
                     {
@@ -525,9 +525,9 @@ namespace Adressen
                                 }
                                 else
                                 {
-                                    // User hat abgebrochen
+                                    // User hat abgebrochen: nothing was uploaded, so the save does not count as done
                                     ClearPendingPhoto();
-                                    return;
+                                    throw new OperationCanceledException();
                                 }
                             }
                             else throw;

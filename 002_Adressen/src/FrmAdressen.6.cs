@@ -303,7 +303,9 @@ namespace Adressen
 				var current = this.addressBSource.Current;
 				if (current is Adresse address)
 				{
-					byte[] imageData = await File.ReadAllBytesAsync(this.openFileDialog.FileName);
+					byte[] imageData;
+					try { imageData = await File.ReadAllBytesAsync(this.openFileDialog.FileName); }
+					catch (Exception ex) { Utils.ErrTaskDlg(this.Handle, ex); return; } // e.g. locked by another program
 					// An empty file is rejected before Image.FromStream, which would otherwise
 					// fail with a less clear error.
 					if (imageData.Length == 0)
@@ -357,9 +359,10 @@ namespace Adressen
 							UpdateSaveButton();
 
 							// When no scaling was needed, the picture box now holds orgImage. When
-							// scaling was needed, it holds scldImage, and orgImage stays
-							// undisposed. Clearing the locals keeps the catch block from disposing
-							// an image that is on display.
+							// scaling was needed, it holds scldImage, and orgImage is disposed here.
+							// Clearing the locals keeps the catch block from disposing an image that
+							// is on display.
+							if (scldImage != null) orgImage.Dispose();
 							orgImage = null;
 							scldImage = null;
 							return;
@@ -444,8 +447,9 @@ namespace Adressen
 							}
 
 							address.Foto = null;
-							// Resources.Avatar150 is not disposed here, but the paste and load
-							// paths dispose the box image before replacing it.
+							// The photo on display is disposed before the placeholder replaces it, as
+							// the paste and load paths do.
+							this.topAlignZoomPictureBox.Image?.Dispose();
 							this.topAlignZoomPictureBox.Image = Resources.Avatar150;
 							this.delPictboxToolStripButton.Enabled = false;
 							addressBSource.ResetCurrentItem();

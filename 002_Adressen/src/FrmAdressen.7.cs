@@ -130,10 +130,14 @@ namespace Adressen {
                 dokuListView.Items.Cast<ListViewItem>().Select(i => i.Text),
                 StringComparer.OrdinalIgnoreCase
             );
+            // While the search box filters the list, the documents it hides stay, and the master list
+            // takes the shown items in place of its matching ones (added and removed ones alike).
+            string filter = searchTextBox.Text.Trim();
+            if(filter.Length > 0) allDokuLVItems = [.. allDokuLVItems.Where(i => !i.Text.Contains(filter, StringComparison.OrdinalIgnoreCase)), .. dokuListView.Items.Cast<ListViewItem>()];
 
             // ToList takes a snapshot first, because removing from Dokumente while enumerating it
             // would throw. Paths are compared case-insensitively, as on Windows.
-            foreach(var doku in address.Dokumente.Where(d => !currentUiPaths.Contains(d.Dateipfad)).ToList()) {
+            foreach(var doku in address.Dokumente.Where(d => !currentUiPaths.Contains(d.Dateipfad) && d.Dateipfad.Contains(filter, StringComparison.OrdinalIgnoreCase)).ToList()) {
                 address.Dokumente.Remove(doku);
             }
 

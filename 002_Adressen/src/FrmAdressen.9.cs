@@ -717,7 +717,7 @@ public partial class FrmAdressen : Form
         {
             var sourceControl = contextMenu.SourceControl;
 
-            if (sourceControl is TextBox textBox)
+            if (sourceControl is TextBoxBase textBox)
             {
                 textBox.Cut();
             }
@@ -737,7 +737,7 @@ public partial class FrmAdressen : Form
         {
             var sourceControl = contextMenu.SourceControl;
 
-            if (sourceControl is TextBox textBox)
+            if (sourceControl is TextBoxBase textBox)
             {
                 textBox.Copy();
             }
@@ -761,7 +761,7 @@ public partial class FrmAdressen : Form
 
             if (data is not null && data.GetDataPresent(DataFormats.Text))
             {
-                if (sourceControl is TextBox textBox)
+                if (sourceControl is TextBoxBase textBox)
                 {
                     textBox.Paste();
                 }
@@ -781,7 +781,7 @@ public partial class FrmAdressen : Form
         {
             var sourceControl = contextMenu.SourceControl;
 
-            if (sourceControl is TextBox textBox)
+            if (sourceControl is TextBoxBase textBox)
             {
                 textBox.SelectedText = string.Empty;
             }
@@ -799,7 +799,7 @@ public partial class FrmAdressen : Form
         {
             var sourceControl = contextMenu.SourceControl;
 
-            if (sourceControl is TextBox textBox)
+            if (sourceControl is TextBoxBase textBox)
             {
                 textBox.SelectAll();
             }

@@ -757,7 +757,8 @@ public partial class FrmAdressen : Form
                     filteredList = allData.Where(a => terms.All(t => a.SearchText.Contains(t))).ToList();
                 }
 
-                if (activeBs.DataSource is not IList currentList || !currentList.Cast<Adresse>().SequenceEqual(filteredList.Cast<Adresse>()))
+                // An empty query rebinds the tracked list also when the shown copy holds the same rows.
+                if (activeBs.DataSource is not IList currentList || (isEmptyQuery && currentList != filteredList) || !currentList.Cast<Adresse>().SequenceEqual(filteredList.Cast<Adresse>()))
                 {
                     // Mono keeps the old position when the list is replaced, and a position past
                     // the end of the shorter list makes Current throw.
@@ -782,7 +783,7 @@ public partial class FrmAdressen : Form
                     filteredList = _allGoogleContacts.Where(c => terms.All(t => c.SearchText.Contains(t))).ToList();
                 }
 
-                if (activeBs.DataSource is not IList currentList || !currentList.Cast<Contact>().SequenceEqual(filteredList.Cast<Contact>()))
+                if (activeBs.DataSource is not IList currentList || (isEmptyQuery && currentList != filteredList) || !currentList.Cast<Contact>().SequenceEqual(filteredList.Cast<Contact>()))
                 {
                     if (activeBs.Count > 0) activeBs.Position = 0; // as above (Mono)
                     activeBs.DataSource = filteredList;

@@ -101,6 +101,8 @@ Public Class Form2
             For i = 1 To 31
 
                 FileOpen(1, "adressen.dat", OpenMode.Random, , , Len(adr))
+                ' Finally closes file number 1 also after an error, so later opens can use it again.
+                Try
                 Dim g As Integer
                 g = 1
                 ' Random-mode record numbers start at 1.
@@ -129,7 +131,9 @@ Public Class Form2
 
                     g += 1
                 Loop
-                FileClose(1)
+                Finally
+                    FileClose(1)
+                End Try
 
             Next
         Next
@@ -160,6 +164,8 @@ Public Class Form2
         ' Must happen before New Printer, because the Printer object takes the default printer
         ' when it is created.
         SetDefaultPrinter(sPrinterName)
+        ' Finally puts the user's default printer back also when printing fails.
+        Try
         vPrinter = New Printer
 
         vPrinter.FontName = "Courier new"
@@ -194,7 +200,9 @@ Public Class Form2
         Next i
 
         vPrinter.EndDoc()
-        SetDefaultPrinter(sSaveDefaultPrinter)
+        Finally
+            SetDefaultPrinter(sSaveDefaultPrinter)
+        End Try
     End Sub
 
 End Class

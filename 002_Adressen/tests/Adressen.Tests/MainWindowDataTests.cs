@@ -236,6 +236,16 @@ public class MainWindowDataTests
             w.Call("ConnectSQLDatabaseAsync", w.DbPath());
             Assert.Empty(Current(w).Dokumente);
             Assert.Empty(w.Get<ListView>("dokuListView").Items);
+
+            // Linked while the search box hides the other link: both stay, and clearing the search shows both.
+            w.Get<TabControl>("tabulation").SelectedTab = w.Get<TabPage>("tabPageDoku");
+            w.Call("Add2dokuListView", new FileInfo(letter), false);
+            w.Call("SyncDocumentsToEntity");
+            w.Type("searchTextBox", "Notiz");
+            w.Call("Add2dokuListView", new FileInfo(Path.Combine(dir, "Notiz.txt")), false);
+            w.Call("SyncDocumentsToEntity");
+            w.Type("searchTextBox", "");
+            Assert.Equal((2, 2), (Current(w).Dokumente.Count, w.Get<ListView>("dokuListView").Items.Count));
         }
     }
 

@@ -143,8 +143,11 @@ public class MainWindowEditTests
         Search(w, "de m", 2);
         Assert.Equal(["Alpha", "Gamma"], Shown(w).OrderBy(n => n));
 
+        Search(w, "a", 4); // every row matches: a copy is shown, which the empty search replaces by the tracked list
         Search(w, "", 4);
         Assert.Equal(4, Shown(w).Count);
+        Until(() => w.Addresses.DataSource is System.ComponentModel.IBindingList);
+        Assert.IsAssignableFrom<System.ComponentModel.IBindingList>(w.Addresses.DataSource);
 
         w.Addresses.Position = 3; // the advanced search, too, from a row past its result
         MainWindow.Pump(200);
@@ -282,6 +285,29 @@ public class MainWindowEditTests
     }
 
     [Fact]
+    public void OpenAnOutdatedFile_DeclinedLeavesNoneShown_AcceptedIsUpgradedThoughEmpty()
+    {
+        using var w = new MainWindow();
+        Open(w, BuildDatabase(w));
+        string old = w.DbPath("Alt.adb");
+        w.Call("CreateNewDatabase", old, false);
+        using (var context = new AdressenDbContext(old))
+        {
+            context.Database.ExecuteSqlRaw("DROP TABLE Contact");
+            context.Database.ExecuteSqlRaw("PRAGMA user_version = 4");
+        }
+        Microsoft.Data.Sqlite.SqliteConnection.ClearAllPools();
+
+        w.Answer("Nein");
+        Open(w, old);
+        Assert.Empty(Shown(w)); // the open file's context was already given up
+
+        w.Answer("Ja");
+        Open(w, old);
+        Assert.Contains("Contact", w.Context.Database.GetTableNames());
+    }
+
+    [Fact]
     public void DeleteFromASearchResult_IsRejectedLikeAnyDelete()
     {
         using var w = new MainWindow();
@@ -299,6 +325,20 @@ public class MainWindowEditTests
         w.Click("RejectChangesToolStripMenuItem_Click");
         Until(() => Shown(w).Count == 4);
         Assert.Equal(4, Shown(w).Count);
+    }
+
+    [Fact]
+    public void Closing_WithTheOfferToStopAsking_SavesWhenChosen()
+    {
+        using var w = new MainWindow(settingsJson: """{"UpdateIndex":3,"NeverAskForSave":true}""");
+        string path = BuildDatabase(w);
+        Open(w, path);
+        w.Type("tbNachname", "Omega");
+        w.Answer("Änderungen speichern", "Speichern");
+        w.Form.Close();
+        MainWindow.Pump(1000);
+        using var context = new AdressenDbContext(path);
+        Assert.Contains(context.Adressen, a => a.Nachname == "Omega");
     }
 
     [Fact]

@@ -162,11 +162,14 @@ public sealed class MainWindowGoogleTests : IDisposable
 
         Select(w, "Erika");
         w.Type("cbOrt", "Neustadt");
+        w.Get<Control>("tbVorname").Focus(); // leaving the box turns the save button on
+        MainWindow.Pump();
         using var conflict = ClickWhenShown(answer);
         w.Click("SaveTSButton_Click");
 
         var online = ServerContacts().Single(c => c.Vorname == "Erika");
         Assert.Equal((expectedOrt, "030 123"), (online.Ort, online.Telefon1));
+        Assert.Equal(answer == "Nein", w.Get<ToolStripButton>("saveTSButton").Enabled); // declined: still unsaved
     }
 
     [Fact]

@@ -58,4 +58,12 @@ public class UpdateCheckTests : IDisposable
         Assert.Null(latest);
         Assert.Null(date);
     }
+
+    [Fact]
+    public void NoServer_AtStart_LeavesTheChecksOn()
+    {
+        using var w = new MainWindow(settingsJson: """{"UpdateIndex":1}"""); // its release address has no server
+        MainWindow.Pump(1500);
+        Assert.Equal(1, w.Get<AppSettings>("_settings").UpdateIndex);
+    }
 }
