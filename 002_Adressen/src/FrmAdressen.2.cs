@@ -275,10 +275,12 @@ public partial class FrmAdressen : Form
                     TaskDialogButtons.Yes | TaskDialogButtons.No, TaskDialogIcon.ShieldWarningYellowBar);
                 // If the user declines the upgrade, the connection is closed so no half-opened
                 // context stays around; the previous file's context is already disposed, so grids
-                // still bound to its lists are unbound too.
+                // still bound to its lists are unbound too, and the window shows no database, as at start.
                 if (result != DialogResult.Yes)
                 {
                     CloseDatabaseConnection();
+                    UpdateFileName(string.Empty, true);
+                    UpdateAddressStatusBar();
 
                     return;
                 }
