@@ -47,10 +47,9 @@ internal class Program
     {
         if (xWindow is XSystemDependentWindowPeer systemWindow)
         {
-            // The empty array stands for the process id argument, and 1 selects the Windows system
-            // type; a peer from another system type yields no usable handle here.
-            var anyHandle = systemWindow.getWindowHandle(new byte[] { }, 1);
-            var handleValue = anyHandle.Value;
+            // The empty array stands for the process id argument; a peer from another system type
+            // yields no usable handle here.
+            var handleValue = systemWindow.getWindowHandle(new byte[] { }, SystemDependent.SYSTEM_WIN32).Value;
             IntPtr hWnd = IntPtr.Zero;
             // The handle arrives boxed as either a long or an int; any other type leaves hWnd zero
             // and skips the call.

@@ -55,8 +55,8 @@ namespace uno.util.StandIn
         public Any getByName(string aName) => hasByName(aName)
             ? new Any(new Bookmark(_state, aName)) : throw new ArgumentException("Kein Lesezeichen " + aName);
 
-        /// <summary>Only the Windows system type (1) yields the window handle, as on Windows.</summary>
-        public Any getWindowHandle(byte[] ProcessId, short SystemType) => SystemType == 1 ? new Any(_state.WindowHandle) : new Any();
+        /// <summary>Only the Windows system type yields the window handle, as on Windows.</summary>
+        public Any getWindowHandle(byte[] ProcessId, short SystemType) => SystemType == SystemDependent.SYSTEM_WIN32 ? new Any(_state.WindowHandle) : new Any();
     }
 
     internal sealed class Bookmark : XTextContent, XTextRange

@@ -29,6 +29,7 @@ namespace unoidl.com.sun.star.lang
 {
     public interface XMultiComponentFactory { object createInstanceWithContext(string aServiceSpecifier, uno.XComponentContext Context); }
     public interface XComponent { }
+    public static class SystemDependent { public const short SYSTEM_WIN32 = 1; }
 }
 
 namespace unoidl.com.sun.star.frame
