@@ -222,25 +222,25 @@ namespace Adressen
                     RejectChangesToolStripMenuItem_Click(null, EventArgs.Empty);
                     return true;
                 case Keys.Z | Keys.Control:
-                    Control focusedControl1 = GetFocusedControl();
-                    if (focusedControl1 is TextBoxBase textBox1)
+                    Control undoTarget = GetFocusedControl();
+                    if (undoTarget is TextBoxBase undoTextBox)
                     {
                         // The control is asked directly whether an undo is possible, in addition
                         // to CanUndo. If either says yes, the undo goes ahead. Otherwise a beep
                         // signals that there is nothing to undo.
-                        IntPtr canUndo = NativeMethods.SendMessage(textBox1.Handle, 0xC6, IntPtr.Zero, IntPtr.Zero);
-                        if (textBox1.CanUndo
+                        IntPtr canUndo = NativeMethods.SendMessage(undoTextBox.Handle, NativeMethods.EM_CANUNDO, IntPtr.Zero, IntPtr.Zero);
+                        if (undoTextBox.CanUndo
                             || !canUndo.Equals(IntPtr.Zero))
                         {
                             // A MaskedTextBox is undone by a window message instead of calling
                             // Undo().
-                            if (textBox1 is MaskedTextBox)
+                            if (undoTextBox is MaskedTextBox)
                             {
-                                _ = NativeMethods.SendMessage(textBox1.Handle, 0x304, IntPtr.Zero, IntPtr.Zero);
+                                _ = NativeMethods.SendMessage(undoTextBox.Handle, 0x304, IntPtr.Zero, IntPtr.Zero);
                             }
                             else
                             {
-                                textBox1.Undo();
+                                undoTextBox.Undo();
                             }
                         }
                         else
@@ -248,7 +248,7 @@ namespace Adressen
                             Console.Beep();
                         }
                     }
-                    else if (focusedControl1 is ComboBox comboBox && comboBox.DropDownStyle == ComboBoxStyle.DropDown)
+                    else if (undoTarget is ComboBox comboBox && comboBox.DropDownStyle == ComboBoxStyle.DropDown)
                     {
                         _ = NativeMethods.SendMessage(comboBox.Handle, 0x304, IntPtr.Zero, IntPtr.Zero);
                     }
@@ -452,8 +452,7 @@ namespace Adressen
                 // The radio buttons map to UpdateIndex 0 = daily, 1 = weekly, 2 = monthly and 3 =
                 // never. This mapping must stay in step with the switch above that preselects the
                 // stored value.
-                int updateIndex = everyDayOption.Checked ? 0 : everyWeekOption.Checked ? 1 : oncePerMonthOption.Checked ? 2 : 3;
-                _settings.UpdateIndex = updateIndex;
+                _settings.UpdateIndex = everyDayOption.Checked ? 0 : everyWeekOption.Checked ? 1 : oncePerMonthOption.Checked ? 2 : 3;
                 SettingsManager.Save(_settings, _settingsPath);
             }
         }

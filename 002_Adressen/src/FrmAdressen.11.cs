@@ -76,8 +76,8 @@ namespace Adressen {
                 return;
             this.isSelectionChanging = true;
             try {
-                if(this.tabControl.SelectedTab == this.contactTabPage && this.contactBSource.Current is Contact sourceCk) {
-                    Contact newContact = (Contact)sourceCk.Clone();
+                if(this.tabControl.SelectedTab == this.contactTabPage && this.contactBSource.Current is Contact sourceContact) {
+                    Contact newContact = (Contact)sourceContact.Clone();
                     // Clearing the resource name, ETag and photo URL makes the clone a new,
                     // unsaved contact instead of a second reference to the online entry it came
                     // from.
@@ -104,8 +104,7 @@ namespace Adressen {
                         this.contactBSource.Position = newIndex;
                         if(this.contactDGV.RowCount > 0 && newIndex < this.contactDGV.RowCount) {
                             // Scroll 2 rows above for context
-                            int scrollTarget = Math.Max(0, newIndex - 2);
-                            this.contactDGV.FirstDisplayedScrollingRowIndex = scrollTarget;
+                            this.contactDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, newIndex - 2);
                             // Explicitly select the row so the user knows where they are
                             this.contactDGV.Rows[newIndex].Selected = true;
 
@@ -122,12 +121,12 @@ namespace Adressen {
                     this.saveTSButton.Enabled = true;
                     this.cbAnrede.Focus();
                 }
-                else if(this.tabControl.SelectedTab == this.addressTabPage && this.addressBSource?.Current is Adresse sourceAk && this._context != null) {
+                else if(this.tabControl.SelectedTab == this.addressTabPage && this.addressBSource?.Current is Adresse sourceAddress && this._context != null) {
                     // AsNoTracking returns a detached copy, so resetting its keys below creates a
                     // new row on save and leaves the tracked original untouched.
                     Adresse? dbRow = this._context.Adressen.Include(a => a.Foto) // hinzugfügt um Fotos korrekt durchicken alles alles! befor cloning!
                         .AsNoTracking()
-                        .FirstOrDefault(a => a.Id == sourceAk.Id);
+                        .FirstOrDefault(a => a.Id == sourceAddress.Id);
                     if(dbRow != null) {
                         // Falls ein Suchfilter DB-Addresse findet, ist Adresstabelle noch sichtbar bis zum "Abrequirieren" durch delete Suchfilter
                         // Also: bei aktivem Suchfilter löschen, damit wir wirklich im Kontakttabelle stehen bleiben.
@@ -149,8 +148,7 @@ namespace Adressen {
                         this.addressBSource.Position = newIndex;
                         if(this.addressDGV.RowCount > 0 && newIndex < this.addressDGV.RowCount) {
                             // Scroll 2 rows above for context
-                            int scrollTarget = Math.Max(0, newIndex - 2);
-                            this.addressDGV.FirstDisplayedScrollingRowIndex = scrollTarget;
+                            this.addressDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, newIndex - 2);
                             // Explicitly select the row so the user knows where they are
                             this.addressDGV.Rows[newIndex].Selected = true;
 

@@ -332,10 +332,10 @@ public partial class FrmAdressen : Form
                         File.Copy(file, backupPath, true);
                         // The ".ansicht" file beside the database is copied along so the saved
                         // view state matches the restored data.
-                        var ansichtDb = Path.ChangeExtension(file, ".ansicht");
-                        if (File.Exists(ansichtDb))
+                        var ansichtFile = Path.ChangeExtension(file, Constants.AnsichtExtension);
+                        if (File.Exists(ansichtFile))
                         {
-                            File.Copy(ansichtDb, Path.ChangeExtension(backupPath, ".ansicht"), true);
+                            File.Copy(ansichtFile, Path.ChangeExtension(backupPath, Constants.AnsichtExtension), true);
                         }
                     }
                     catch (Exception ex)
@@ -357,10 +357,10 @@ public partial class FrmAdressen : Form
                         if (File.Exists(backupPath))
                         {
                             File.Copy(backupPath, file, true);
-                            var ansichtBackup = Path.ChangeExtension(backupPath, ".ansicht");
+                            var ansichtBackup = Path.ChangeExtension(backupPath, Constants.AnsichtExtension);
                             if (File.Exists(ansichtBackup))
                             {
-                                File.Copy(ansichtBackup, Path.ChangeExtension(file, ".ansicht"), true);
+                                File.Copy(ansichtBackup, Path.ChangeExtension(file, Constants.AnsichtExtension), true);
                             }
                         }
                         ErrTaskDlg(Handle, ex,
@@ -406,11 +406,11 @@ public partial class FrmAdressen : Form
                     // if the array shows it.
                     foreach (string colName in contactDgvState.HideColumns ?? [])
                     {
-                        var rgCol = contactDGV.Columns.Cast<DataGridViewColumn>()
+                        var column = contactDGV.Columns.Cast<DataGridViewColumn>()
                             .FirstOrDefault(c => string.Equals(c.DataPropertyName, colName, StringComparison.OrdinalIgnoreCase));
-                        if (rgCol != null)
+                        if (column != null)
                         {
-                            rgCol.Visible = false;
+                            column.Visible = false;
                         }
                     }
                 }
@@ -436,11 +436,11 @@ public partial class FrmAdressen : Form
                     }
                     foreach (string colName in addressDgvState.HideColumns ?? [])
                     {
-                        var rgCol = addressDGV.Columns.Cast<DataGridViewColumn>()
+                        var column = addressDGV.Columns.Cast<DataGridViewColumn>()
                             .FirstOrDefault(c => string.Equals(c.DataPropertyName, colName, StringComparison.OrdinalIgnoreCase));
-                        if (rgCol != null)
+                        if (column != null)
                         {
-                            rgCol.Visible = false;
+                            column.Visible = false;
                         }
                     }
                 }
@@ -505,7 +505,7 @@ public partial class FrmAdressen : Form
                 }
 
                 // Setze die Datenbank-Version (user_version) auf die aktuelle Version
-                tempContext.Database.ExecuteSqlRaw("PRAGMA user_version = 5");
+                tempContext.Database.ExecuteSqlRaw($"PRAGMA user_version = {AdressenDbContext.DbVersion}");
             }
         }
         catch (Exception ex)
@@ -862,8 +862,7 @@ auch später wieder geändert werden.";
                     }
                     else
                     {
-                        var val = adresse.GetPropertyValue(columnName);
-                        valueStr = val?.ToString();
+                        valueStr = adresse.GetPropertyValue(columnName)?.ToString();
                     }
 
                     valueStr ??= string.Empty;
