@@ -180,11 +180,11 @@ public partial class FrmAdressen : Form
     void BuildEmailDomains()
     {
         //Ermittle welche Datensatz-Auflistung derzeit eingesehen wird - nach LINQ Extraktion aller Adressen und Mail-Domänen
-        var localFinndenEmailDomainsFrequency = (tabControl.SelectedTab == contactTabPage)
+        var mailAddresses = (tabControl.SelectedTab == contactTabPage)
             ? contactBSource.OfType<cls.Contact>().SelectMany(c => new[] { c.Mail1, c.Mail2 })
             : addressBSource.OfType<cls.Adresse>().SelectMany(a => new[] { a.Mail1, a.Mail2 });
         //Weiter LINQ Filter
-        var finndenEmailDomainsFrequency = localFinndenEmailDomainsFrequency
+        var frequentDomains = mailAddresses
             .Where(m => !string.IsNullOrWhiteSpace(m) && m.Contains('@'))
             .Select(m =>
             {
@@ -198,7 +198,7 @@ public partial class FrmAdressen : Form
             .OrderByDescending(g => g.Count())
             .Select(g => g.Key);
 
-        _eMailDomains = finndenEmailDomainsFrequency
+        _eMailDomains = frequentDomains
             .Concat(_eMailDomainsStandard)
             .Distinct(StringComparer.OrdinalIgnoreCase)
             .ToArray();
@@ -230,12 +230,8 @@ public partial class FrmAdressen : Form
 
         if (maskedTextBox.MaskFull)
         {
-            var _content = maskedTextBox.Text;
-
-            bool styleOp = DateOnly.TryParseExact(_content, formats,
-                culture, DateTimeStyles.None, out DateOnly typed);
-
-            if (styleOp)
+            if (DateOnly.TryParseExact(maskedTextBox.Text, formats,
+                culture, DateTimeStyles.None, out DateOnly typed))
             {
                 DateOnly today = DateOnly.FromDateTime(DateTime.Today);
 
@@ -280,10 +276,8 @@ public partial class FrmAdressen : Form
         // strictly as dd.MM.yyyy; partial input never reaches the entity.
         if (maskedTextBox.MaskFull && tabControl.SelectedTab == addressTabPage)
         {
-            var _text = maskedTextBox.Text;
-
             //Erfüllt die Textbox eine vollständige gültige Maske
-            if (DateOnly.TryParseExact(_text, "dd.MM.yyyy", out _))
+            if (DateOnly.TryParseExact(maskedTextBox.Text, "dd.MM.yyyy", out _))
             {
                 maskedTextBox.DataBindings["Text"]?.WriteValue();
             }
@@ -332,7 +326,7 @@ public partial class FrmAdressen : Form
         {
             // The host is given the calendar's fixed size; autosizing would let the drop-down
             // shrink or grow around it.
-            ToolStripControlHost pnlHost = new(monthCalendar)
+            ToolStripControlHost calendarHost = new(monthCalendar)
             {
                 Margin = Padding.Empty,
                 Padding = Padding.Empty,
@@ -347,7 +341,7 @@ public partial class FrmAdressen : Form
                 Padding = Padding.Empty
             };
 
-            _ = calendarDropdown.Items.Add(pnlHost);
+            _ = calendarDropdown.Items.Add(calendarHost);
 
             // Focus returns to the date field after the drop-down closes, so typing continues
             // there and the binding later commits on LostFocus.
@@ -744,11 +738,11 @@ public partial class FrmAdressen : Form
             }
 
             //Caret an Einfügeposition zurück
-            if (senderControl is TextBoxBase t_)
-            { t_.SelectionStart = Math.Min(caret, t_.TextLength); t_.SelectionLength = 0; }
+            if (senderControl is TextBoxBase textBox)
+            { textBox.SelectionStart = Math.Min(caret, textBox.TextLength); textBox.SelectionLength = 0; }
 
-            else if (senderControl is ComboBox c_)
-            { c_.SelectionStart = Math.Min(caret, c_.Text.Length); c_.SelectionLength = 0; }
+            else if (senderControl is ComboBox comboBox)
+            { comboBox.SelectionStart = Math.Min(caret, comboBox.Text.Length); comboBox.SelectionLength = 0; }
 
             UpdateSaveButton();
         }

@@ -174,7 +174,7 @@ public partial class FrmAdressen : Form
     {
         if (grid == null || bindingSource == null) return;
 
-        // 1. ANKER VORBEREITEN: Die aktuelle Instanz speichern
+        // ANKER VORBEREITEN: Die aktuelle Instanz speichern
         var currentEntity = bindingSource.Current as T;
 
         // Binding is suspended through the form's CurrencyManager so grid events do not fire
@@ -186,7 +186,7 @@ public partial class FrmAdressen : Form
 
         try
         {
-            // 2. UI KOMPLETT ENTKOPPELN
+            // UI KOMPLETT ENTKOPPELN
             if (grid.IsCurrentCellInEditMode) grid.EndEdit();
             // Clearing CurrentCell releases the grid's hold on the old row, because a row that is
             // still current can block or throw when the DataSource changes.
@@ -206,13 +206,12 @@ public partial class FrmAdressen : Form
             bindingSource.ResetBindings(false);
         }
 
-        // 3. CURSOR AM ANKER VERANKERN
+        // CURSOR AM ANKER VERANKERN
         if (currentEntity != null)
         {
-            var entityToFind = currentEntity;
             // The anchor is looked up by reference, so a list rebuilt from new instances will not
             // find it, and the selection then stays where binding put it.
-            int newIndex = bindingSource.IndexOf(entityToFind);
+            int newIndex = bindingSource.IndexOf(currentEntity);
             if (newIndex >= 0)
             {
                 // Die UI kurz Zeit lassen, die neue Datenquelle zu rendern, 
@@ -390,7 +389,7 @@ public partial class FrmAdressen : Form
     /// </summary>
     private void UpdateSaveButton()
     {
-        // 1. CIRCUIT BREAKER: Unterdrücke Flattern während der asynchronen Suche
+        // Unterdrücke Flattern während der asynchronen Suche
         if (_isFiltering || this.IsDisposed)
             return;
 
@@ -403,7 +402,7 @@ public partial class FrmAdressen : Form
             return;
         }
 
-        // 2. Änderungen ohne SQL-Abfrage im Speicher prüfen
+        // Änderungen ohne SQL-Abfrage im Speicher prüfen
         bool hasEFChanges = HasRealEFChanges();
         // The title's trailing '*' marks unsaved address changes; SaveSQLDatabaseAsync reads it.
         if (_context != null && Text.EndsWith('*') != hasEFChanges) Text = hasEFChanges ? Text + "*" : Text.TrimEnd('*');
@@ -414,7 +413,7 @@ public partial class FrmAdressen : Form
         bool enabled;
         string tooltipText;
 
-        // 3. Sinnvolle und eindeutige Kontextzuweisung
+        // Sinnvolle und eindeutige Kontextzuweisung
         TabPage? tab = tabControl.SelectedTab;
         if (tab == addressTabPage)
         {
@@ -429,7 +428,7 @@ public partial class FrmAdressen : Form
             ( enabled, tooltipText) = (false, "Keine Auswahl");
         }
 
-        // 4. GDI-KILLER: Nur setzen, wenn sich der Status wirklich vom aktuellen UI-Stand unterscheidet
+        // Nur setzen, wenn sich der Status wirklich vom aktuellen UI-Stand unterscheidet
         if (saveTSButton.Enabled != enabled)
         {
             saveTSButton.Enabled = enabled;
@@ -495,10 +494,10 @@ public partial class FrmAdressen : Form
     {
         if (tabControl.SelectedTab == addressTabPage && _context != null)
         {
-            // 1. Arbeite direkt auf der Lokalsicht der DB (RAM-Speicher)
+            // Arbeite direkt auf der Lokalsicht der DB (RAM-Speicher)
             var addresses = _context.Adressen.Local;
 
-            // 2. Analysiere Inkonsistenzen in den aktuell geladenen Daten
+            // Analysiere Inkonsistenzen in den aktuell geladenen Daten
             var duplicateMails = FindDuplicateValues(addresses.Select(a => a.Mail1));
 
             // The "|" separator keeps names apart, so "Ann"+"Lee" and "An"+"nLee" give different
@@ -512,7 +511,7 @@ public partial class FrmAdressen : Form
                 return;
             }
 
-            // 3. Übergebe die BindingSource an die Filter-Methode
+            // Übergebe die BindingSource an die Filter-Methode
             this.ExecuteFilter(addresses, addressBSource, addressDGV,
                 a => duplicateMails.Contains(a.Mail1?.Trim() ?? string.Empty) ||
                      duplicateNames.Contains($"{a.Vorname?.Trim()}|{a.Nachname?.Trim()}"),
@@ -583,7 +582,7 @@ public partial class FrmAdressen : Form
         searchTimer.Start(); // Timer für die eigentliche Deep-Search-Verzögerung neu setzen
     }
 
-    // 1. Der Klick auf den "Erweiterte Suche" Button in der MenuBar
+    // Der Klick auf den "Erweiterte Suche" Button in der MenuBar
     async void SearchTSButton_Click(object? sender, EventArgs e)
     {
         // Prüfe auf ungespeicherte Adressen/Google Kontakt, bevor weitergesucht wird
@@ -622,7 +621,7 @@ public partial class FrmAdressen : Form
         }
     }
 
-    // 2. Die generalisierte Deep-Search-Filterung für den aktiven Tab
+    // Die generalisierte Deep-Search-Filterung für den aktiven Tab
     void ApplyAdvancedSearch(cls.AdvancedSearchCriteria criteria, bool refineSearch = false)
     {
         bool isAddressTab = tabControl.SelectedTab == addressTabPage;
