@@ -16,25 +16,25 @@ public partial class FrmAdressen
     /// <param name="e">CancelEventArgs</param>
     private async void EditToolStripMenuItem_DropDownOpening(object? sender, CancelEventArgs e)
     {
-        bool noAddressMode = tabControl.SelectedTab == addressTabPage;
-        bool noContactMode = tabControl.SelectedTab == contactTabPage;
+        bool isAddressMode = tabControl.SelectedTab == addressTabPage;
+        bool isContactMode = tabControl.SelectedTab == contactTabPage;
         bool changes = false;
-        if (noAddressMode)
+        if (isAddressMode)
             changes = HasRealEFChanges();
-        else if (noContactMode)
+        else if (isContactMode)
             changes = HasRealContactChanges(_lastActiveContact, _originalContactSnapshot);
 
-        if (noContactMode)
+        if (isContactMode)
             changes = HasRealContactChanges(_lastActiveContact, _originalContactSnapshot);
 
-        if (sender is not ToolStripDropDown seTriD)
+        if (sender is not ToolStripDropDown dropDown)
             return;
 
-        if (seTriD.OwnerItem is ToolStripMenuItem editSubMenu)
+        if (dropDown.OwnerItem is ToolStripMenuItem editSubMenu)
         {
             if (editSubMenu == this.editToolStripMenuItem)
             {
-                ReadOnlySpan<(string, string)> strChange = noAddressMode ? [("Kontakt", "Adresse"), ("Aktuellen", "Aktuelle")]
+                ReadOnlySpan<(string, string)> strChange = isAddressMode ? [("Kontakt", "Adresse"), ("Aktuellen", "Aktuelle")]
                                                                           : [("Adresse", "Kontakt"), ("Aktuelle", "Aktuellen")];
                 foreach (ToolStripItem subMenuItem in editSubMenu.DropDownItems)
                 {
@@ -47,7 +47,7 @@ public partial class FrmAdressen
                     subMenuItem.Text = strWork;
                 }
 
-                copyToOtherDGVTSMenuItem.Text = noAddressMode
+                copyToOtherDGVTSMenuItem.Text = isAddressMode
                            ? "Zu Google-&Kontakte hinzufügen"
                            : "Nach Lokale Adressen &kopieren";
 
@@ -55,7 +55,7 @@ public partial class FrmAdressen
                 {
                     foreach (ToolStripItem subMenuItem in editSubMenu.DropDownItems)
                     {   // a) Änderung in noch nicht gespeichertem Kontakt
-                        if (noContactMode && subMenuItem != rejectChangesToolStripMenuItem)
+                        if (isContactMode && subMenuItem != rejectChangesToolStripMenuItem)
                         {
                             subMenuItem.Enabled = false;
                             continue;
@@ -72,14 +72,14 @@ public partial class FrmAdressen
 
                     rejectChangesToolStripMenuItem.Enabled = false;
 
-                    copyToOtherDGVTSMenuItem.Enabled = noAddressMode
+                    copyToOtherDGVTSMenuItem.Enabled = isAddressMode
                           ? addressDGV.SelectedRows.Count > 0 && contactDGV.Rows.Count > 0
                           : contactDGV.SelectedRows.Count > 0 && addressDGV.Rows.Count > 0;
                 }
             }
-            else if (noContactMode && _lastActiveContact != null && changes)
+            else if (isContactMode && _lastActiveContact != null && changes)
             {
-                if (seTriD.OwnerItem == filterlToolStripMenuItem)
+                if (dropDown.OwnerItem == filterlToolStripMenuItem)
                     return;
 
                 e.Cancel = true;
@@ -97,14 +97,14 @@ public partial class FrmAdressen
     /// <returns>DialogResult zur Steuerung der Aktionen im aufrufenden Programm</returns>
     private async Task<DialogResult> SaveChangesInDbAsync(bool closeDB, bool askNever, bool isFormClosing)
     {
-        bool ivalid;
+        bool isValid;
 
         addressDGV.CausesValidation = false;
         contactDGV.CausesValidation = false;
         try
         {
             this.ActiveControl = null;
-            ivalid = this.ValidateChildren(ValidationConstraints.Enabled);
+            isValid = this.ValidateChildren(ValidationConstraints.Enabled);
             addressBSource?.EndEdit();
         }
         finally
@@ -153,7 +153,7 @@ public partial class FrmAdressen
 
             var button = TaskDialog.ShowDialog(this, page);
             if (button != buttonCancel && (check = page.Verification) != null)
-            {   // Änderung des AskSaveChange-Flags gewünscht ...
+            {   // Änderung des AskBeforeSaveSQL-Flags gewünscht ...
                 if (_settings.AskBeforeSaveSQL && !check.Checked)
                     _settings.AskBeforeSaveSQL = false;
                 else if (check.Checked)
@@ -179,7 +179,7 @@ public partial class FrmAdressen
                 return DialogResult.No;
             }
         }
-        if (!ivalid)
+        if (!isValid)
         {
             Utils.MsgTaskDlg(this.Handle, "Speichern nicht möglich",
                 "Einige Eingaben sind ungültig oder unvollständig.", TaskDialogIcon.ShieldErrorRedBar);

@@ -506,10 +506,9 @@ namespace Adressen
                                 // is read only after Invoke returns.
                                 this.Invoke(() =>
                                 {
-                                    bool yesNo = Adressen.cls.Utils.YesNo_TaskDialog(this, "Konflikt beim Speichern",
+                                    overwrite = Adressen.cls.Utils.YesNo_TaskDialog(this, "Konflikt beim Speichern",
                                         "Dieser Kontakt wurde in der Zwischenzeit online (z. B. auf einem Smartphone) geändert.",
                                         "Möchtest du das Speichern erzwingen und die Online-Version mit deinen lokalen Eingaben überschreiben?").Item1;
-                                    overwrite = yesNo;
                                 });
                                 if (overwrite)
                                 {
@@ -713,10 +712,8 @@ namespace Adressen
                     var googleAccountManager = new Adressen.cls.GooglePeopleManager(secretPath, tokenDir);
 
                     // Erstellung auf Google Server
-                    var result = await googleAccountManager.CreateContactAsync(newGoogleContact, imageToUpload, imageToUpload?.RawFormat, token);
-
                     // createdContact an outer Variable zuweisen
-                    createdContact = result;
+                    createdContact = await googleAccountManager.CreateContactAsync(newGoogleContact, imageToUpload, imageToUpload?.RawFormat, token);
                 }
                 finally
                 {
@@ -774,10 +771,10 @@ namespace Adressen
             // replaced by code.
             if (isSelectionChanging || !contactDGV.ContainsFocus) return;
 
-            bool shouldAbort = await ContactChanges_Check();
+            bool mayLeave = await ContactChanges_Check();
             // ContactChanges_Check returns true when the row may be left. Otherwise the move is
             // cancelled and the selection stays on the edited contact.
-            if (!shouldAbort) e.Cancel = true;
+            if (!mayLeave) e.Cancel = true;
         }
 
         private void ContactDGV_DataError(object? sender, DataGridViewDataErrorEventArgs e)

@@ -57,14 +57,14 @@ namespace Adressen
 					additionalInfo = "\n\nDas Bild ist höher als breit. Google erwartet eine\nquadratische Größe. Wähle eine der Optionen:";
 				}
 
-				string paragraph1 = !string.IsNullOrEmpty(targetContact.PhotoUrl) ? "Das vorhandene Foto wird überschrieben!\n\n" : string.Empty;
+				string overwriteInfo = !string.IsNullOrEmpty(targetContact.PhotoUrl) ? "Das vorhandene Foto wird überschrieben!\n\n" : string.Empty;
 				bool isNew = string.IsNullOrEmpty(targetContact.ResourceName);
 				// The reduction notice also appears when the width fit but the height exceeds the
 				// limit. For example, 200×400 triggers the height reduction in step 4.
 				string scaledInfo = rawWasScaled || (workingImage.Height > MaxGoogleSize) ? $"\nDas Bild wird auf {MaxGoogleSize} px Kantenlänge verkleinert." : string.Empty;
 				string uploadInfo = isNew ? "\nDas Bild wird erst beim Speichern des Kontakts hochgeladen." : string.Empty;
 
-				string message1 = $"{paragraph1}Information: Abmessung {workingImage.Width}×{workingImage.Height} Pixel.{scaledInfo}{uploadInfo}{additionalInfo}";
+				string message = $"{overwriteInfo}Information: Abmessung {workingImage.Width}×{workingImage.Height} Pixel.{scaledInfo}{uploadInfo}{additionalInfo}";
 
 				// 3. DIALOG ANZEIGEN & CROPPING-OPTIONEN AUSFÜHREN
 				using (Bitmap icon32 = Resources.question32)
@@ -74,7 +74,7 @@ namespace Adressen
 					{
 						Caption = "Google Kontakte",
 						Heading = "Foto übernehmen?",
-						Text = message1,
+						Text = message,
 						Icon = taskIcon,
 						AllowCancel = true,
 						SizeToContent = true,
@@ -292,16 +292,14 @@ namespace Adressen
 			this.openFileDialog.FileName = string.Empty;
 			this.openFileDialog.CheckFileExists = true;
 
-			var result = this.openFileDialog.ShowDialog(this);
-			if (result != DialogResult.OK) return;
+			if (this.openFileDialog.ShowDialog(this) != DialogResult.OK) return;
 
 			// ==========================================
 			// FALL 1: Akte (Adresse)
 			// ==========================================
 			if (this.tabControl.SelectedTab == addressTabPage)
 			{
-				var current = this.addressBSource.Current;
-				if (current is Adresse address)
+				if (this.addressBSource.Current is Adresse address)
 				{
 					byte[] imageData;
 					try { imageData = await File.ReadAllBytesAsync(this.openFileDialog.FileName); }
@@ -688,8 +686,7 @@ namespace Adressen
 			{
 				// The item text is used as the file path, which is why only a single selection
 				// opens a file.
-				string sPath = this.dokuListView.SelectedItems[0].Text;
-				Utils.StartFile(this.Handle, sPath);
+				Utils.StartFile(this.Handle, this.dokuListView.SelectedItems[0].Text);
 			}
 		}
 	}
