@@ -285,7 +285,7 @@ namespace Adressen {
         }
 
         // Datei der ListView Dokumente hinzufügen
-        private void Add2dokuListView(FileInfo info, bool sortAndSave = true) {
+        private void Add2dokuListView(FileInfo info, bool sort = true) {
             // The extension is lowercased so that ".PDF" and ".pdf" share one cached icon key.
             var fileExtension = info.Extension.ToLower();
             ListViewItem fileLVI;
@@ -321,7 +321,7 @@ namespace Adressen {
             }
 
             // Callers that add several files pass false and sort once at the end.
-            if(sortAndSave) {
+            if(sort) {
                 dokuListView.ListViewItemSorter = new ListViewItemComparer();
                 dokuListView.Sort();
             }
@@ -341,12 +341,12 @@ namespace Adressen {
             NativeMethods.SetForegroundWindow(Handle);
 
             // Der verknüpft vorgeschlagene Adressensatz
-            var street = cbOrt.Text;
+            var city = cbOrt.Text;
             var persName = string.Join(" ", new[] { tbVorname.Text, tbNachname.Text, tbFirma.Text }.Where(s => !string.IsNullOrWhiteSpace(s)));
-            var resLbl = string.IsNullOrWhiteSpace(street) ? "" : $" in {street}";
+            var inCity = string.IsNullOrWhiteSpace(city) ? "" : $" in {city}";
 
             // MODERN Schaltflächen
-            TaskDialogButton btnAccept = new TaskDialogCommandLinkButton("Mit Adresse verknüpfen", persName + resLbl);
+            TaskDialogButton btnAccept = new TaskDialogCommandLinkButton("Mit Adresse verknüpfen", persName + inCity);
             TaskDialogButton btnOther = new TaskDialogCommandLinkButton("Eine andere Adresse wählen…", "… und neuen Dialog bestätigen");
             TaskDialogButton btnClip = new TaskDialogCommandLinkButton("In Zwischenablage kopieren", "Briefe lassen sich auch manuell hinzügen.");
 

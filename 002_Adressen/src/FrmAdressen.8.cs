@@ -449,13 +449,13 @@ public partial class FrmAdressen : Form
                         addressDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, insertIndex - 2);
                         addressDGV.Rows[insertIndex].Selected = true;
 
-                        var idColumn = addressDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
-                        if (idColumn != null)
+                        var firstVisibleColumn = addressDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+                        if (firstVisibleColumn != null)
                         {
                             // Setting CurrentCell needs a visible column, because
                             // assigning a cell in a hidden column throws. The first
                             // visible column is used for that reason.
-                            addressDGV.CurrentCell = addressDGV.Rows[insertIndex].Cells[idColumn.Index];
+                            addressDGV.CurrentCell = addressDGV.Rows[insertIndex].Cells[firstVisibleColumn.Index];
                         }
                     }
 
@@ -525,10 +525,10 @@ public partial class FrmAdressen : Form
                             contactDGV.FirstDisplayedScrollingRowIndex = Math.Max(0, idx - 2);
                             contactDGV.Rows[idx].Selected = true;
 
-                            var idColumn = contactDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
-                            if (idColumn != null)
+                            var firstVisibleColumn = contactDGV.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+                            if (firstVisibleColumn != null)
                             {
-                                contactDGV.CurrentCell = contactDGV.Rows[idx].Cells[idColumn.Index];
+                                contactDGV.CurrentCell = contactDGV.Rows[idx].Cells[firstVisibleColumn.Index];
                             }
                         }
                     }

@@ -257,20 +257,20 @@ public partial class FrmAdressen : Form
             {
                 // The null-forgiving operator relies on TryParse above having succeeded, which is
                 // not possible for a null key.
-                string fail = _settings.GlobalHotkeyKey!;
+                string failedKey = _settings.GlobalHotkeyKey!;
 
                 // The warning is shown once per failing key; a repeated registration of the same
                 // key, e.g. after each handle recreation, stays silent.
-                if (_lastFailedHotkey != fail)
+                if (_lastFailedHotkey != failedKey)
                 {
-                    _lastFailedHotkey = fail;
+                    _lastFailedHotkey = failedKey;
 
                     // Meldung asynchron nach der Verarbeitung der WinForms-Nachrichtenschleife anzeigen.
 
                     this.InvokeAsync(() => Utils.MsgTaskDlg(
                                                         Handle,
                                                         "Hotkey-Registrierung fehlgeschlagen",
-                                                        $"Die Tastenkombination 'Strg + Alt + {fail}' konnte nicht reserviert werden.\n\n" +
+                                                        $"Die Tastenkombination 'Strg + Alt + {failedKey}' konnte nicht reserviert werden.\n\n" +
                                                         $"Wahrscheinlich wird sie von einem anderen Programm blockiert.\n" +
                                                         $"Wähle in den Programmeinstellungen einen anderen Buchstaben.",
                                                         TaskDialogIcon.Warning));
@@ -856,7 +856,7 @@ public partial class FrmAdressen : Form
             // "Anpassung der Steuerelemente an verfügbare Werte":
             bool hasSelection = false;
             bool hasText = false;
-            bool isEditable = false;
+            bool canUndo = false;
 
             // Überprüfen der Funktionalität für einfache und mehrzeilige Eingabe
             if (sourceControl is TextBoxBase textBox)
@@ -865,7 +865,7 @@ public partial class FrmAdressen : Form
                 hasText = textBox.TextLength > 0;
 
                 // Nutzung der nativen Windows-API für präzise Undo-Prüfung auf einer textbox.
-                isEditable = textBox.CanUndo || NativeMethods.SendMessage(textBox.Handle, NativeMethods.EM_CANUNDO, 0, 0) != IntPtr.Zero;
+                canUndo = textBox.CanUndo || NativeMethods.SendMessage(textBox.Handle, NativeMethods.EM_CANUNDO, 0, 0) != IntPtr.Zero;
             }
             else if (sourceControl is ComboBox combobox)
             {
@@ -876,12 +876,12 @@ public partial class FrmAdressen : Form
                     hasText = combobox.Text.Length > 0;
 
                     // Abfrage des Undo-Status mit der nativen Windows-API.
-                    isEditable = NativeMethods.SendMessage(combobox.Handle, NativeMethods.EM_CANUNDO, 0, 0) != IntPtr.Zero;
+                    canUndo = NativeMethods.SendMessage(combobox.Handle, NativeMethods.EM_CANUNDO, 0, 0) != IntPtr.Zero;
                 }
             }
 
             // Das Element "Rückgängig" ist nur verfügbar, wenn eine Änderung vorliegt.
-            undoTextBoxMenuItem.Enabled = isEditable;
+            undoTextBoxMenuItem.Enabled = canUndo;
 
             // Die folgenden Elemente sind nur auswählbar, wenn Text markiert bzw. vorhanden ist.
             copyTextBoxMenuItem.Enabled = cutTextBoxMenuItem.Enabled = deleteTextBoxMenuItem.Enabled = hasSelection;
