@@ -64,12 +64,12 @@ namespace Adressen
             saveTSButton.Enabled = false;
         }
 
-        private void RestoreMaskedTextBoxFocus(object? a, ToolStripDropDownClosedEventArgs _)
+        private void RestoreMaskedTextBoxFocus(object? sender, ToolStripDropDownClosedEventArgs e)
         {
-            // Fokus sicher zurück in die Suchbox (MaskedTextBox)
+            // Fokus sicher zurück ins Geburtstagsfeld (MaskedTextBox)
             if (!maskedTextBox.Focused)
             {
-                // Focus is moved only if the search box does not already hold it, which avoids a
+                // Focus is moved only if the birthday box does not already hold it, which avoids a
                 // needless focus change when the drop-down closes.
                 maskedTextBox.Focus();
             }

@@ -337,7 +337,7 @@ namespace Adressen
                 = extraToolStripMenuItem.ForeColor = helpToolStripMenuItem.ForeColor = fore;
         }
         /// <summary>
-        /// Applies the configured font from LocalAppSettings to controls on tabPages that use Segoe UI
+        /// Applies the configured font from AppSettings to controls on tabPages that use Segoe UI
         /// </summary>
         private void ApplyEditControlsFont()
         {   // Segoe UI ist nicht mehr durchgängig!

@@ -58,17 +58,17 @@ namespace Adressen
                     // this session but not yet saved is reused rather than inserted twice. The
                     // database fallback compares with ==, so its case sensitivity depends on the
                     // SQLite collation, unlike the OrdinalIgnoreCase check on Local.
-                    var g = _context?.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(newMembershipName, StringComparison.OrdinalIgnoreCase))
+                    var group = _context?.Gruppen.Local.FirstOrDefault(g => g.Name.Equals(newMembershipName, StringComparison.OrdinalIgnoreCase))
                             ?? _context?.Gruppen.FirstOrDefault(g => g.Name == newMembershipName);
 
-                    if (g == null)
+                    if (group == null)
                     {
-                        g = new Gruppe { Name = newMembershipName };
-                        _context?.Gruppen.Add(g);
+                        group = new Gruppe { Name = newMembershipName };
+                        _context?.Gruppen.Add(group);
                         allAddressMemberships.Add(newMembershipName);
                     }
 
-                    ad.Gruppen.Add(g);
+                    ad.Gruppen.Add(group);
                     curAddressMemberships.Add(newMembershipName);
 
                     UpdateMembershipTags();

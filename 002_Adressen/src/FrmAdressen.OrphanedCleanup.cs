@@ -38,7 +38,7 @@ partial class FrmAdressen
 
         string addressWord = addressCount == 1 ? "einer Adresse" : $"{addressCount} Adressen";
 
-        TaskDialogPage ofrm = new()
+        TaskDialogPage page = new()
         {
             Caption = appName,
             Heading = "Verwaiste Dokumente gefunden",
@@ -49,7 +49,7 @@ partial class FrmAdressen
 
         // Once the task dialog window exists it is raised to topmost without moving, resizing or
         // activating it, so it cannot end up behind the main form.
-        ofrm.Created += (s, e) =>
+        page.Created += (s, e) =>
         {
             // Dialog oben anzeigen
             nint hwnd = cls.NativeMethods.GetActiveWindow();
@@ -60,7 +60,7 @@ partial class FrmAdressen
             }
         };
 
-        TaskDialogButton result = TaskDialog.ShowDialog(ofrm);
+        TaskDialogButton result = TaskDialog.ShowDialog(page);
 
         if (result == btnDelete)
         {
@@ -143,9 +143,9 @@ partial class FrmAdressen
                     {
                         string docWord = chgDoc == 1 ? "Eine Verknüpfung" : $"{chgDoc} Verknüpfungen";
                         string addrWord = affAddr == 1 ? "einer Adresse" : $"{affAddr} Adressen";
-                        string wordAufWurden = chgDoc == 1 ? "wurde" : "wurden";
+                        string wurdeWord = chgDoc == 1 ? "wurde" : "wurden";
 
-                        cls.Utils.MsgTaskDlg(Handle, "Pfade aktualisiert", $"{docWord} bei {addrWord} {wordAufWurden} erfolgreich angepasst.", TaskDialogIcon.ShieldSuccessGreenBar);
+                        cls.Utils.MsgTaskDlg(Handle, "Pfade aktualisiert", $"{docWord} bei {addrWord} {wurdeWord} erfolgreich angepasst.", TaskDialogIcon.ShieldSuccessGreenBar);
 
                         // Liste neu anzeigen
                         OrphanedDocumentsToolStripMenuItem_Click(this, EventArgs.Empty);
