@@ -298,7 +298,7 @@ namespace Adressen
             FrmGroupFilter? frmFilter = null;
             SortedSet<string> sset;
             var options = new GroupFilter();
-            bool visSearch = filterRemoveToolStripMenuItem.Visible;
+            bool filterActive = filterRemoveToolStripMenuItem.Visible;
             if (tabControl.SelectedTab == addressTabPage)
             {
                 if (_context == null) return;
@@ -313,7 +313,7 @@ namespace Adressen
                 sset = allContactMemberships;
             }
 
-            frmFilter = new FrmGroupFilter(sset, visSearch, _settings.ColorScheme);
+            frmFilter = new FrmGroupFilter(sset, filterActive, _settings.ColorScheme);
             try
             {
                 if (frmFilter.ShowDialog(this) != DialogResult.OK) return;
@@ -510,7 +510,7 @@ namespace Adressen
                     isSelectionChanging = false;
                 }
 
-                // 3. UI SetButtonsAndMenuState()
+                // 3. UI SetCommonButtonState()
                 bool hasRows = (contactDGV.Rows.Count > 0);
                 SetCommonButtonState(hasRows);
                 googlebackupToolStripMenuItem.Enabled = hasRows;
@@ -646,7 +646,7 @@ namespace Adressen
 
         private void ContactBindingSource_CurrentChanged(object? sender, EventArgs e)
         {
-            // getting globals and/or local locks in clean (refactored) design
+            // While a filter or a selection change rebuilds the list, nothing is tracked or loaded.
             if (_isFiltering || isSelectionChanging) return;
             if(contactBSource.Current is Contact nowSelected)
             {
@@ -886,13 +886,13 @@ namespace Adressen
             // 2. Type-to-Search
             // Wir prüfen ASCII-Werte (65-90) ODER die Ziffern-Keycodes (48-57)
             if (e.Modifiers == Keys.None &&
-                ((k >= 65 && k <= 90) || (e.KeyCode >= Keys.D0 && e.KeyCode <= Keys.D9)))
+                ((e.KeyCode >= Keys.A && e.KeyCode <= Keys.Z) || (e.KeyCode >= Keys.D0 && e.KeyCode <= Keys.D9)))
             {
                 // 2.1 Fokussieren (hilft auch bei Pieps-Vermeidung)
                 searchTSTextBox.Focus();
 
                 // 2.2 Text anfügen (Shift prüfen für Großbuchstaben/Sonderzeichen)
-                searchTSTextBox.Text += (e.Shift || k < 65) ? ((char)k).ToString() : ((char)(k + 32)).ToString();
+                searchTSTextBox.Text += (e.Shift || e.KeyCode < Keys.A) ? ((char)k).ToString() : ((char)(k + 32)).ToString();
 
                 // 2.3 Cursor ans Ende
                 searchTSTextBox.SelectionStart = searchTSTextBox.Text.Length;
