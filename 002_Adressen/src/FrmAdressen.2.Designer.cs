@@ -58,7 +58,7 @@ namespace Adressen {
             findDuplicatesToolStripMenuItem.Text = "Alle doppelt vorkommenden";
             findDuplicatesToolStripMenuItem.Click += FindDuplicatesToolStripMenuItem_Click;
             // 
-            // ExtraToolStripMenuItem
+            // extraToolStripMenuItem
             // 
             extraToolStripMenuItem.DropDownItems.AddRange(new ToolStripItem[] { birthdaysToolStripMenuItem, toolStripSeparator17, optionsToolStripMenuItem, toolStripSeparator3, authentMenuItem, browserPeopleMenuItem});
             extraToolStripMenuItem.Name = "extraToolStripMenuItem";
@@ -109,7 +109,7 @@ namespace Adressen {
             browserPeopleMenuItem.Text = "Google-&Kontakte im Browser";
             browserPeopleMenuItem.Click += BrowserPeopleMenuItem_Click;
             // 
-            // HelpMenu
+            // helpToolStripMenuItem
             // 
             helpToolStripMenuItem.DropDownItems.AddRange(new ToolStripItem[] { helpdokuTSMenuItem, wordHelpToolStripMenuItem, toolStripSeparator12, termsofuseToolStripMenuItem, privacypolicyToolStripMenuItem, licenseTxtToolStripMenuItem, toolStripSeparator19, updateCheckToolStripMenuItem, websiteToolStripMenuItem, githubToolStripMenuItem, pWAToolStripMenuItem, toolStripSeparator5, aboutToolStripMenuItem});
             helpToolStripMenuItem.Name = "helpToolStripMenuItem";
@@ -427,7 +427,7 @@ namespace Adressen {
             min2TrayTSButton.Visible = false;
             min2TrayTSButton.Click += Min2TrayTSButton_Click;
             // 
-            // StatusStrip
+            // statusStrip
             // 
             statusStrip.Items.AddRange(new ToolStripItem[] { sepTSStatusLabel, toolStripStatusLabel, toolStripProgressBar, springSpacer, tsBtnFritzMonitor, btnUpdateAvailable });
             statusStrip.LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow;
@@ -486,7 +486,7 @@ namespace Adressen {
             btnUpdateAvailable.Visible = false;
             btnUpdateAvailable.Click += BtnUpdateAvailable_ButtonClick;
             // 
-            // splitContainer1
+            // splitContainer
             // 
             splitContainer.BackColor = SystemColors.ControlLightLight;
             splitContainer.BorderStyle = BorderStyle.FixedSingle;
@@ -494,13 +494,13 @@ namespace Adressen {
             splitContainer.Location = new Point(0, 49);
             splitContainer.Name = "splitContainer";
             // 
-            // splitContainer1.Panel1
+            // splitContainer.Panel1
             // 
             splitContainer.Panel1.BackColor = SystemColors.ControlDark;
             splitContainer.Panel1.Controls.Add(tabControl);
             splitContainer.Panel1MinSize = 410;
             // 
-            // splitContainer1.Panel2
+            // splitContainer.Panel2
             // 
             splitContainer.Panel2.BackColor = SystemColors.ControlLightLight;
             splitContainer.Panel2.Controls.Add(tabulation);
@@ -668,7 +668,7 @@ namespace Adressen {
 			contactDGV.KeyDown += ContactDGV_KeyDown;
 			contactDGV.MouseDown += ContactDGV_MouseDown;
 			// 
-			// TabulationControl
+			// tabulation
 			// 
 			tabulation.Alignment = TabAlignment.Bottom;
 			tabulation.Controls.Add(tabPageDetail);

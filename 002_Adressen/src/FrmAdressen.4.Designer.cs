@@ -257,7 +257,7 @@ partial class FrmAdressen {
     // ColumnHeader1
     // 
     ColumnHeader1.Text = "Name";
-    ColumnHeader1.Width = RapidNavigationMs;
+    ColumnHeader1.Width = 250;
     // 
     // ColumnHeader2
     // 

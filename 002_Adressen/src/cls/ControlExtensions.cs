@@ -34,11 +34,11 @@ namespace Adressen.cls
                             if (propertyInfo is not null)
                             {
                                 var maxLength = propertyInfo.GetCustomAttribute<MaxLengthAttribute>();
-                                var maxLength1 = propertyInfo.GetCustomAttribute<StringLengthAttribute>();
+                                var stringLength = propertyInfo.GetCustomAttribute<StringLengthAttribute>();
 
                                 // MaxLength wins over StringLength when both are present; a
                                 // property with neither leaves the box unchanged.
-                                int? length = maxLength is not null ? maxLength.Length : maxLength1?.MaximumLength;
+                                int? length = maxLength is not null ? maxLength.Length : stringLength?.MaximumLength;
                                 // Zero or negative limits are skipped, because a MaxLength of zero
                                 // on a TextBoxBase would not mean "no input".
                                 if (length.HasValue && length.Value > 0)

@@ -2,10 +2,10 @@ using System.Collections.Generic;
 
 namespace Adressen.cls;
 
-/// <summary>Specifikace sloupce (název a DDL) pro porovnávání schématu.</summary>
+/// <summary>A column (name and DDL) to compare against the schema.</summary>
 internal sealed record ColumnSpec(string Name, string Ddl);
 
-/// <summary>Stav databáze zjištěný při kontrole.</summary>
+/// <summary>State of the database as found by the check.</summary>
 internal enum DbState { Fresh, Current, NeedsUpgrade, Legacy, TooNew }
 
 /// <summary>
