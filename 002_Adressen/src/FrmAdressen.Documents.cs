@@ -245,7 +245,7 @@ namespace Adressen {
         }
 
         // hier nur das Öffnen von Dokumenten aus dem Dokumente-Container (ListView), 
-        // das Löschen ist im PreviewKeyDown-EventHandler abgehandelt worden
+        // das Löschen übernimmt DokuMinusTSButton_Click
         private void DokuListView_MouseDoubleClick(object sender, MouseEventArgs? e) {
             if(e == null) return;
             ListViewHitTestInfo info = ((ListView)sender).HitTest(e.Location);

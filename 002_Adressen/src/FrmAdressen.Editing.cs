@@ -357,7 +357,7 @@ public partial class FrmAdressen : Form
 
     void MonthCalendar_DateSelected(object? sender, DateRangeEventArgs e)
     {
-        //Wert in das Textfeld anwenden (mit deinem gewünschten Format)
+        //Wert in das Textfeld anwenden (im Format dd.MM.yyyy)
         DateTime selected = e.Start;
         // The text is set while the field may be unfocused, so MaskedTextBox_TextChanged returns
         // early; the value reaches the entity through the binding, not through that handler.

@@ -630,7 +630,7 @@ public partial class FrmAdressen : Form
 
         if (activeBs == null || activeDgv == null) return;
 
-        // 🛡️ ROLLBACK-SCHUTZ: Bearbeitungen des letzten Datensatzes bestätigen,
+        // Bearbeitungen des letzten Datensatzes bestätigen,
         // BEVOR die DataSource überschrieben wird.
         if (activeBs.Current != null)
         {
@@ -856,7 +856,7 @@ public partial class FrmAdressen : Form
         }
 
         // Pfeil unten oder Enter -> Grid aktivieren / Fokus verschieben
-        if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Enter || e.KeyCode == Keys.Down)
+        if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Down)
         {
             // The grid only takes focus when at least one row is displayed; the key press is
             // swallowed either way.

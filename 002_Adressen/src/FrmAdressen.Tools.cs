@@ -791,7 +791,7 @@ public partial class FrmAdressen : Form
         // 1. Check reliable window state instead of just Visible
         if (!this.Visible)
         {
-            // App is in the Tray -> Use your existing restoration logic
+            // App is in the Tray -> RestoreFromTray
             RestoreFromTray();
         }
         else if (this.WindowState == FormWindowState.Minimized)
