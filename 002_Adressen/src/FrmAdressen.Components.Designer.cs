@@ -234,7 +234,7 @@ partial class FrmAdressen {
     // 
     // dokuListView
     // 
-    dokuListView.Columns.AddRange(new ColumnHeader[] { ColumnHeader1, ColumnHeader2, ColumnHeader3 });
+    dokuListView.Columns.AddRange(new ColumnHeader[] { nameColumnHeader, sizeColumnHeader, modifiedColumnHeader });
     dokuListView.Dock = DockStyle.Fill;
     dokuListView.Font = new Font("Segoe UI", 10F);
     dokuListView.FullRowSelect = true;
@@ -254,22 +254,22 @@ partial class FrmAdressen {
     dokuListView.MouseMove += DokuListView_MouseMove;
     dokuListView.Resize += DokuListView_Resize;
     // 
-    // ColumnHeader1
+    // nameColumnHeader
     // 
-    ColumnHeader1.Text = "Name";
-    ColumnHeader1.Width = 250;
+    nameColumnHeader.Text = "Name";
+    nameColumnHeader.Width = 250;
     // 
-    // ColumnHeader2
+    // sizeColumnHeader
     // 
-    ColumnHeader2.Text = "Größe";
-    ColumnHeader2.TextAlign = HorizontalAlignment.Right;
-    ColumnHeader2.Width = 80;
+    sizeColumnHeader.Text = "Größe";
+    sizeColumnHeader.TextAlign = HorizontalAlignment.Right;
+    sizeColumnHeader.Width = 80;
     // 
-    // ColumnHeader3
+    // modifiedColumnHeader
     // 
-    ColumnHeader3.Text = "Geändert";
-    ColumnHeader3.TextAlign = HorizontalAlignment.Right;
-    ColumnHeader3.Width = 120;
+    modifiedColumnHeader.Text = "Geändert";
+    modifiedColumnHeader.TextAlign = HorizontalAlignment.Right;
+    modifiedColumnHeader.Width = 120;
     // 
     // dokuImages
     // 
@@ -297,7 +297,7 @@ partial class FrmAdressen {
     searchPictureBox.SizeMode = PictureBoxSizeMode.CenterImage;
     searchPictureBox.TabIndex = 0;
     searchPictureBox.TabStop = false;
-    searchPictureBox.Click += StartPictureBox_Click;
+    searchPictureBox.Click += SearchPictureBox_Click;
     // 
     // searchTextBox
     // 

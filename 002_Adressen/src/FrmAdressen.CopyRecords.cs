@@ -71,7 +71,7 @@ namespace Adressen {
         /// repositioning below can tell a programmatic change from a user one; finally always
         /// resets it.
         /// </summary>
-        private async void copyTSButton_Click(object? sender, EventArgs e) {
+        private async void CopyTSButton_Click(object? sender, EventArgs e) {
             if(await this.ContactChanges_Check(false) == false)
                 return;
             this.isSelectionChanging = true;
@@ -87,7 +87,7 @@ namespace Adressen {
                     // Falls ein Suchfilter DB-Addresse findet, ist Adresstabelle noch sichtbar bis zum "Abrequirieren" durch delete Suchfilter
                     // Also: bei aktivem Suchfilter löschen, damit wir wirklich im Kontakttabelle stehen bleiben.
                     if(!string.IsNullOrEmpty(this.searchTSTextBox.Text) || this.filterRemoveToolStripMenuItem.Visible) {
-                        await this.Clear_Search_Remove_Filter(); // Your method that resets the UI
+                        await this.Clear_Search_Remove_Filter();
                     }
                     if(this._allGoogleContacts == null) this._allGoogleContacts = new BindingList<Contact>();
                     this._allGoogleContacts.Add(newContact);
@@ -131,7 +131,7 @@ namespace Adressen {
                         // Falls ein Suchfilter DB-Addresse findet, ist Adresstabelle noch sichtbar bis zum "Abrequirieren" durch delete Suchfilter
                         // Also: bei aktivem Suchfilter löschen, damit wir wirklich im Kontakttabelle stehen bleiben.
                         if(!string.IsNullOrEmpty(this.searchTSTextBox.Text) || this.filterRemoveToolStripMenuItem.Visible) {
-                            await this.Clear_Search_Remove_Filter(); // Your method that resets the UI
+                            await this.Clear_Search_Remove_Filter();
                         }
                         this._lastProcessedEntry = null; /* to anticipate data-fields selection change save-back on row-change after an address is selected */
                         // Id 0 marks the row as new; the photo key is reset as well so that its

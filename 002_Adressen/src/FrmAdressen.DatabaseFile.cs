@@ -505,7 +505,7 @@ public partial class FrmAdressen : Form
                 }
 
                 // Setze die Datenbank-Version (user_version) auf die aktuelle Version
-                tempContext.Database.ExecuteSqlRaw($"PRAGMA user_version = {AdressenDbContext.DbVersion}");
+                tempContext.Database.ExecuteSqlRaw("PRAGMA user_version = 5");
             }
         }
         catch (Exception ex)
@@ -1006,11 +1006,11 @@ auch später wieder geändert werden.";
                     if (isLocal)
                     {
                         CreateDatabaseWithSchemaFrom(targetPath, _context!);
-                        ExecuteCopyResAusgabe(targetPath, _context!);
+                        CopyShownAddressesTo(targetPath, _context!);
                     }
                     else
                     {
-                        AuswahlBlockErzeugen(targetPath, _context!);
+                        SaveShownContactsAsDatabase(targetPath, _context!);
                     }
                 });
                 progressPage.Navigate(readyPage);

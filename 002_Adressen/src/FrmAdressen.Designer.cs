@@ -61,7 +61,7 @@ namespace Adressen
             splitterAutomaticToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             toolStripSeparator11 = new System.Windows.Forms.ToolStripSeparator();
             statusbarToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-            filterlToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            filterToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             groupFilterToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             manageGroupsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             toolStripSeparator9 = new System.Windows.Forms.ToolStripSeparator();
@@ -247,9 +247,9 @@ namespace Adressen
             labelLastMod = new System.Windows.Forms.Label();
             tabPageDoku = new System.Windows.Forms.TabPage();
             dokuListView = new System.Windows.Forms.ListView();
-            ColumnHeader1 = new System.Windows.Forms.ColumnHeader();
-            ColumnHeader2 = new System.Windows.Forms.ColumnHeader();
-            ColumnHeader3 = new System.Windows.Forms.ColumnHeader();
+            nameColumnHeader = new System.Windows.Forms.ColumnHeader();
+            sizeColumnHeader = new System.Windows.Forms.ColumnHeader();
+            modifiedColumnHeader = new System.Windows.Forms.ColumnHeader();
             dokuImages = new System.Windows.Forms.ImageList(components);
             dokuTopPanel = new System.Windows.Forms.Panel();
             searchPictureBox = new System.Windows.Forms.PictureBox();
@@ -323,7 +323,7 @@ namespace Adressen
             // 
             // menuStrip
             // 
-            menuStrip.Items.AddRange(new System.Windows.Forms.ToolStripItem[] { fileToolStripMenuItem, editToolStripMenuItem, viewToolStripMenuItem, filterlToolStripMenuItem, extraToolStripMenuItem, helpToolStripMenuItem, filterRemoveToolStripMenuItem });
+            menuStrip.Items.AddRange(new System.Windows.Forms.ToolStripItem[] { fileToolStripMenuItem, editToolStripMenuItem, viewToolStripMenuItem, filterToolStripMenuItem, extraToolStripMenuItem, helpToolStripMenuItem, filterRemoveToolStripMenuItem });
             menuStrip.Location = new System.Drawing.Point(0, 0);
             menuStrip.Name = "menuStrip";
             menuStrip.Size = new System.Drawing.Size(1237, 24);
@@ -635,13 +635,13 @@ namespace Adressen
             statusbarToolStripMenuItem.Text = "Status&zeile";
             statusbarToolStripMenuItem.Click += StatusbarToolStripMenuItem_Click;
             // 
-            // filterlToolStripMenuItem
+            // filterToolStripMenuItem
             // 
-            filterlToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] { groupFilterToolStripMenuItem, manageGroupsToolStripMenuItem, toolStripSeparator9, adressenMitBriefToolStripMenuItem, adressenOhneBriefToolStripMenuItem, toolStripSeparator20, photoPlusFilterToolStripMenuItem, photoMinusFilterToolStripMenuItem, toolStripSeparator22, mailPlusFilterToolStripMenuItem, mailMinusFilterToolStripMenuItem, toolStripSeparator23, telephonePlusFilterToolStripMenuItem, telephoneMinusFilterToolStripMenuItem, toolStripSeparator24, mobilePlusFilterToolStripMenuItem, mobileMinusFilterToolStripMenuItem, faxTSSeparator, faxPlusFilterToolStripMenuItem, faxMinusFilterToolStripMenuItem, toolStripSeparator25, internetPlusToolStripMenuItem, internetMinusToolStripMenuItem, internetTSSeparator, companyPlusFilterToolStripMenuItem, companyMinusFilterToolStripMenuItem, companyTSSeparator, datePlusFilterMenuItem, dateMinusFilterMenuItem, toolStripSeparator26, addressCompletePlusToolStripMenuItem, addressCompleteMinusToolStripMenuItem, addressCompleteTSSeparator, todayModifiedToolStripMenuItem, modifiedLast7DaysToolStripMenuItem, modifiedLast30DaysToolStripMenuItem, toolStripSeparator18, orphanedDocumentsToolStripMenuItem, findDuplicatesToolStripMenuItem });
-            filterlToolStripMenuItem.Name = "filterlToolStripMenuItem";
-            filterlToolStripMenuItem.Size = new System.Drawing.Size(45, 20);
-            filterlToolStripMenuItem.Text = "Filter";
-            filterlToolStripMenuItem.DropDownOpening += FilterlToolStripMenuItem_DropDownOpening;
+            filterToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] { groupFilterToolStripMenuItem, manageGroupsToolStripMenuItem, toolStripSeparator9, adressenMitBriefToolStripMenuItem, adressenOhneBriefToolStripMenuItem, toolStripSeparator20, photoPlusFilterToolStripMenuItem, photoMinusFilterToolStripMenuItem, toolStripSeparator22, mailPlusFilterToolStripMenuItem, mailMinusFilterToolStripMenuItem, toolStripSeparator23, telephonePlusFilterToolStripMenuItem, telephoneMinusFilterToolStripMenuItem, toolStripSeparator24, mobilePlusFilterToolStripMenuItem, mobileMinusFilterToolStripMenuItem, faxTSSeparator, faxPlusFilterToolStripMenuItem, faxMinusFilterToolStripMenuItem, toolStripSeparator25, internetPlusToolStripMenuItem, internetMinusToolStripMenuItem, internetTSSeparator, companyPlusFilterToolStripMenuItem, companyMinusFilterToolStripMenuItem, companyTSSeparator, datePlusFilterMenuItem, dateMinusFilterMenuItem, toolStripSeparator26, addressCompletePlusToolStripMenuItem, addressCompleteMinusToolStripMenuItem, addressCompleteTSSeparator, todayModifiedToolStripMenuItem, modifiedLast7DaysToolStripMenuItem, modifiedLast30DaysToolStripMenuItem, toolStripSeparator18, orphanedDocumentsToolStripMenuItem, findDuplicatesToolStripMenuItem });
+            filterToolStripMenuItem.Name = "filterToolStripMenuItem";
+            filterToolStripMenuItem.Size = new System.Drawing.Size(45, 20);
+            filterToolStripMenuItem.Text = "Filter";
+            filterToolStripMenuItem.DropDownOpening += FilterToolStripMenuItem_DropDownOpening;
             // 
             // groupFilterToolStripMenuItem
             // 

@@ -200,7 +200,7 @@ namespace Adressen
                 // Only when no path came from the arguments does the most recent file replace the
                 // path; an empty recent list gives an empty path, and then nothing is opened
                 // below.
-                if (!argsPath && _settings.ReloadRecent)
+                if (!databaseFromArgs && _settings.ReloadRecent)
                 {
                     _databaseFilePath = _settings.RecentFiles.Count > 0 ? _settings.RecentFiles[0] : string.Empty;
                 }
@@ -211,7 +211,7 @@ namespace Adressen
                 Opacity = 1;
                 // mit Adresse wurde diese als Parameter mitgegeben oder wenn lt. Einstellung die zuletzt verwendete
                 // Datei standardmäßig soll
-                if ((_settings.ReloadRecent || argsPath) && !string.IsNullOrEmpty(_databaseFilePath))
+                if ((_settings.ReloadRecent || databaseFromArgs) && !string.IsNullOrEmpty(_databaseFilePath))
                 {
                     await ConnectSQLDatabaseAsync(_databaseFilePath);
                 }

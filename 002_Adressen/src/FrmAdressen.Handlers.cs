@@ -153,8 +153,6 @@ public partial class FrmAdressen
         dgv.CurrentCell = dgv.Rows[e.RowIndex].Cells[e.ColumnIndex];
     }
 
-    private void CopyTSButton_Click(object? sender, EventArgs e) => copyTSButton_Click(sender, e);
-
     #endregion
 
     #region Registerkarten

@@ -80,7 +80,7 @@ public partial class FrmAdressen
             else if (File.Exists(arg))
             {
                 _databaseFilePath = Path.GetFullPath(arg);
-                argsPath = true;
+                databaseFromArgs = true;
             }
         }
 
@@ -430,7 +430,7 @@ public partial class FrmAdressen
     /// Copies the addresses shown (filtered and sorted as in the list) with their groups, photo and
     /// documents into the database at targetPath.
     /// </summary>
-    private void ExecuteCopyResAusgabe(string targetPath, AdressenDbContext source)
+    private void CopyShownAddressesTo(string targetPath, AdressenDbContext source)
     {
         var shown = addressBSource.OfType<Adresse>().ToList();
         using var target = new AdressenDbContext(targetPath);
@@ -458,7 +458,7 @@ public partial class FrmAdressen
     /// <summary>
     /// The contacts shown become the addresses of a new database at targetPath.
     /// </summary>
-    private void AuswahlBlockErzeugen(string targetPath, AdressenDbContext? source) => SaveGoogleContactsLocal(targetPath).GetAwaiter().GetResult();
+    private void SaveShownContactsAsDatabase(string targetPath, AdressenDbContext? source) => SaveGoogleContactsLocal(targetPath).GetAwaiter().GetResult();
 
     #endregion
 

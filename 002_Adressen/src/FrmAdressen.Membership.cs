@@ -509,7 +509,7 @@ namespace Adressen
             _pendingPhotoDelete = false;
         }
 
-        private void StartPictureBox_Click(object sender, EventArgs e)
+        private void SearchPictureBox_Click(object sender, EventArgs e)
         {
             // The first click clears the search and the next click focuses the search box.
             if (searchTextBox.Text.Length > 0)

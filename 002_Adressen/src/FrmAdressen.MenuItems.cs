@@ -68,14 +68,14 @@ namespace Adressen
                           currentIndex);
         }
 
-        private void FilterlToolStripMenuItem_DropDownOpening(object sender, EventArgs e)
+        private void FilterToolStripMenuItem_DropDownOpening(object sender, EventArgs e)
         {
             // Menu entries are enabled only for the visible tab and only when its grid has rows.
             bool hasAddress = tabControl.SelectedTab == addressTabPage && addressDGV.Rows.Count > 0;
             bool hasContact = tabControl.SelectedTab == contactTabPage && contactDGV.Rows.Count > 0;
             bool hasAnyData = hasAddress || hasContact;
 
-            foreach (ToolStripItem item in filterlToolStripMenuItem.DropDownItems)
+            foreach (ToolStripItem item in filterToolStripMenuItem.DropDownItems)
             {
                 // This entry applies only to addresses, so it stays disabled on the contact tab
                 // even when contacts are loaded.

@@ -79,7 +79,7 @@ public partial class FrmAdressen
             }
             else if (isContactMode && _lastActiveContact != null && changes)
             {
-                if (dropDown.OwnerItem == filterlToolStripMenuItem)
+                if (dropDown.OwnerItem == filterToolStripMenuItem)
                     return;
 
                 e.Cancel = true;

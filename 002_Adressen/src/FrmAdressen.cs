@@ -48,7 +48,7 @@ namespace Adressen
         private readonly Dictionary<Control, string> editControlsDictionary;
 
         private readonly string[] dataFields;
-        private readonly bool argsPath;
+        private readonly bool databaseFromArgs;
         #endregion
 
 
@@ -467,9 +467,9 @@ namespace Adressen
         private TabPage tabPageDetail;
         private TabPage tabPageDoku;
         private ListView dokuListView;
-        private ColumnHeader ColumnHeader1;
-        private ColumnHeader ColumnHeader2;
-        private ColumnHeader ColumnHeader3;
+        private ColumnHeader nameColumnHeader;
+        private ColumnHeader sizeColumnHeader;
+        private ColumnHeader modifiedColumnHeader;
         private ToolStripButton dokuPlusTSButton;
         private ToolStripButton dokuMinusTSButton;
         private ToolStripButton dokuShowTSButton;
@@ -488,7 +488,7 @@ namespace Adressen
         private ToolStripMenuItem privacypolicyToolStripMenuItem;
         private ToolStripSeparator toolStripSeparator19;
         private ToolStripMenuItem licenseTxtToolStripMenuItem;
-        private ToolStripMenuItem filterlToolStripMenuItem;
+        private ToolStripMenuItem filterToolStripMenuItem;
         private ToolStripMenuItem adressenMitBriefToolStripMenuItem;
         private ToolStripMenuItem mailPlusFilterToolStripMenuItem;
         private ToolStripMenuItem mailMinusFilterToolStripMenuItem;

@@ -301,7 +301,7 @@ public class MainWindowDataTests
             var ids = w.Addresses.Cast<Adresse>().Select(a => a.Id).ToList();
             w.Context.Adressen.Where(a => ids.Contains(a.Id)).Include(a => a.Foto).Load();
             w.Call("CreateDatabaseWithSchemaFrom", target, w.Context);
-            w.Call("ExecuteCopyResAusgabe", target, w.Context);
+            w.Call("CopyShownAddressesTo", target, w.Context);
 
             using var copy = new AdressenDbContext(target);
             var saved = copy.Adressen.Local.Single();
