@@ -1,6 +1,6 @@
 // Stand-in for the uno / unoidl types of LibreOffice's .NET bridge (cli_basetypes, cli_uretypes,
 // cli_oootypes, cli_cppuhelper), which can't be had here: only the types and members that LibreHelper
-// (001_part/src/Program.cs) uses. Bootstrap.bootstrap() connects to the modelled office in Office.cs.
+// (LibreHelper/src/Program.cs) uses. Bootstrap.bootstrap() connects to the modelled office in Office.cs.
 namespace uno
 {
     public struct Any

@@ -1,7 +1,7 @@
 /*
  * Stand-in for user32.dll and winspool.drv, which do not exist on Linux (Mono maps neither).
- * Exports the functions the program's NativeMethods (002_Adressen/src/cls/NativeMethods.cs), LibreHelper
- * (001_part/src/Program.cs) and the Termine form (src/WindowsApplication1/Form2.vb) declare, answering as a
+ * Exports the functions the program's NativeMethods (Adressen/src/cls/NativeMethods.cs), LibreHelper
+ * (LibreHelper/src/Program.cs) and the Termine form (src/WindowsApplication1/Form2.vb) declare, answering as a
  * Windows desktop would on which no other program but the stand-in office has a window:
  *   - EnumWindows enumerates nothing but, while the office of the UNO stand-in (stubs/Uno) has a document open,
  *     its Writer window (title and visibility; SetForegroundWindow finds it); window text, class name,
