@@ -638,7 +638,7 @@ public partial class FrmAdressen : Form
     #endregion NAVIGATIONS- UND DATENMANIPULATIONSBUTTONS
 
     /// <summary>
-    /// Wird ausgelöst, wenn der Benutzer beim Ansehen von Entweder der LocalDGV/AddressDGV oder GoogleDGV/ContactDGV bei einem angezeigten, noch nicht gespeicherten Datensatz Tippt.
+    /// Wird ausgelöst, wenn der Benutzer beim Ansehen von Entweder der addressDGV oder der contactDGV bei einem angezeigten, noch nicht gespeicherten Datensatz Tippt.
     /// </summary>
     async void CreateRecordFromTyping(Control senderControl)
     {

@@ -856,11 +856,9 @@ namespace Adressen
             var current = addressBSource.Current as Adressen.cls.Adresse;
             if (current != null)
             {
-                #region SQLite Stub
                 // The tags come from the groups loaded with the current address. With no current
                 // address, the tag set stays empty.
                 foreach (var g in current.Gruppen) curAddressMemberships.Add(g.Name);
-                #endregion
             }
 
             UpdateMembershipTags();
@@ -900,7 +898,6 @@ namespace Adressen
                         {
                             if (addressBSource.Current is Adressen.cls.Adresse currentAddr)
                             {
-                                #region SQLite Stub
                                 // The group is matched by name without regard to case, so a tag
                                 // still finds its group when the spelling differs only in case.
                                 var groupToRemove = currentAddr.Gruppen.FirstOrDefault(g => g.Name.Equals(membershipToRemove, StringComparison.OrdinalIgnoreCase));
@@ -913,7 +910,6 @@ namespace Adressen
                                     UpdatePlaceholderVis();
                                     UpdateSaveButton();
                                 }
-                                #endregion
                             }
                         }
                     }

@@ -12,7 +12,7 @@ using Microsoft.EntityFrameworkCore;
 namespace Adressen;
 
 /// <summary>
-/// Constructor, detail loading, grid helpers and the event handlers the Designer wires.
+/// Constructor, detail loading and grid helpers.
 /// </summary>
 public partial class FrmAdressen
 {
